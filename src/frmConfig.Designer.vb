@@ -1,0 +1,61 @@
+Partial Class frmConfig
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents chkClaerLog As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDownLoad As System.Windows.Forms.CheckBox
+    Friend WithEvents nudAutoOffTime As System.Windows.Forms.NumericUpDown
+    Friend WithEvents chkChangePara As System.Windows.Forms.CheckBox
+    Friend WithEvents nudExpireNotice As System.Windows.Forms.NumericUpDown
+    Friend WithEvents chkSetCylinder As System.Windows.Forms.CheckBox
+    Friend WithEvents tpgProperty As System.Windows.Forms.TabPage
+    Friend WithEvents nudAutoCalInterval As System.Windows.Forms.NumericUpDown
+    Friend WithEvents tpgDatabase As System.Windows.Forms.TabPage
+    Friend WithEvents tpgSensor As System.Windows.Forms.TabPage
+    Friend WithEvents Label36 As System.Windows.Forms.Label
+    Friend WithEvents tmrWait As System.Windows.Forms.Timer
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents nudThreshold As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label19 As System.Windows.Forms.Label
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents cmbBumpTime As System.Windows.Forms.ComboBox
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkInitOrder As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents rdoCalAllgas As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoCal4gas As System.Windows.Forms.RadioButton
+    Friend WithEvents Panel4 As System.Windows.Forms.Panel
+    Friend WithEvents rdoBumpAllgas As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoBump4gas As System.Windows.Forms.RadioButton
+    Friend WithEvents chkFastBump As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox6 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents chkEveryTime As System.Windows.Forms.CheckBox
+    Friend WithEvents nudWaitTime As System.Windows.Forms.NumericUpDown
+    Friend WithEvents nudPoffSuccess As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox7 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox10 As System.Windows.Forms.GroupBox
+    Friend WithEvents Panel6 As System.Windows.Forms.Panel
+    Friend WithEvents Label26 As System.Windows.Forms.Label
+    Friend WithEvents txtReNewUserPassword As System.Windows.Forms.TextBox
+    Friend WithEvents Label27 As System.Windows.Forms.Label
+    Friend WithEvents txtNewUserPassword As System.Windows.Forms.TextBox
+    Friend WithEvents GroupBox9 As System.Windows.Forms.GroupBox
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents txtReNewMaintePassword As System.Windows.Forms.TextBox
+    Friend WithEvents Label25 As System.Windows.Forms.Label
+    Friend WithEvents txtNewMaintePassword As System.Windows.Forms.TextBox
+    Friend WithEvents pnlCX2 As System.Windows.Forms.Panel
+    Friend WithEvents btnMail As System.Windows.Forms.Button
+    Friend WithEvents chkCalAfterFailBump As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDispH2 As System.Windows.Forms.CheckBox
+    Friend WithEvents GroupBox11 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkBump2AlarmCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents chkCal2AlarmCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents tpgImage As System.Windows.Forms.TabPage
+    Friend WithEvents btnLogoPath As System.Windows.Forms.Button
+
+End Class

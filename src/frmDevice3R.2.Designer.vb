@@ -1,0 +1,62 @@
+Partial Public Class frmDevice3R
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents chkNotice As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel3 As System.Windows.Forms.Panel
+    Friend WithEvents cmbNoticeChk As System.Windows.Forms.ComboBox
+    Friend WithEvents lblNoticeChk As System.Windows.Forms.Label
+    Friend WithEvents rdoNoticeLimitTypeDisable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoNoticeLimitTypeEnable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoNoticeLimitTypeNone As System.Windows.Forms.RadioButton
+    Friend WithEvents Label37 As System.Windows.Forms.Label
+    Friend WithEvents nudContrast As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblContrast As System.Windows.Forms.Label
+    Friend WithEvents nudNoticeInterval As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label38 As System.Windows.Forms.Label
+    Friend WithEvents dtpBattery As System.Windows.Forms.DateTimePicker
+    Friend WithEvents Label40 As System.Windows.Forms.Label
+    Friend WithEvents txtIRRom As System.Windows.Forms.TextBox
+    Friend WithEvents lblIRROM As System.Windows.Forms.Label
+    Friend WithEvents grpTWA As System.Windows.Forms.GroupBox
+    Friend WithEvents rdoA1H As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTWA As System.Windows.Forms.RadioButton
+    Friend WithEvents pnlHidden As System.Windows.Forms.Panel
+    Friend WithEvents txtSPENo As System.Windows.Forms.TextBox
+    Friend WithEvents Label39 As System.Windows.Forms.Label
+    Friend WithEvents chkAlarmFunction As System.Windows.Forms.CheckBox
+    Friend WithEvents txtIRSum As System.Windows.Forms.TextBox
+    Friend WithEvents chkIrDAAnytime As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBTFunction As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLogOverwirte As System.Windows.Forms.CheckBox
+    Friend WithEvents grpBuzzer As System.Windows.Forms.GroupBox
+    Friend WithEvents rdoBuzzerHigh As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoBuzzerLow As System.Windows.Forms.RadioButton
+    Friend WithEvents chkLongEnagy As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLCDBackground As System.Windows.Forms.CheckBox
+    Friend WithEvents GasSelect As System.Windows.Forms.TabPage
+    Friend WithEvents pnlGasSelectMode As System.Windows.Forms.Panel
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkVibration As System.Windows.Forms.CheckBox
+    Friend WithEvents chkStealth As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbLEL As System.Windows.Forms.ComboBox
+    Friend WithEvents Label43 As System.Windows.Forms.Label
+    Friend WithEvents chkDispCalMax As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSaveDefault As System.Windows.Forms.CheckBox
+    Friend WithEvents pnlNotice As System.Windows.Forms.Panel
+    Friend WithEvents pnlCalRemainder As System.Windows.Forms.Panel
+    Friend WithEvents pnlCalInterval As System.Windows.Forms.Panel
+    Friend WithEvents Label44 As System.Windows.Forms.Label
+    Friend WithEvents txtBattery As System.Windows.Forms.TextBox
+    Friend WithEvents txtBLEPno As System.Windows.Forms.TextBox
+    Friend WithEvents lblBLEPno As System.Windows.Forms.Label
+    Friend WithEvents cmbHcAlt As System.Windows.Forms.ComboBox
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents txtIRSno As System.Windows.Forms.TextBox
+    Friend WithEvents txtRadio4 As System.Windows.Forms.TextBox
+    Friend WithEvents txtRadio3 As System.Windows.Forms.TextBox
+    Friend WithEvents txtRadio2 As System.Windows.Forms.TextBox
+    Friend WithEvents txtRadio1 As System.Windows.Forms.TextBox
+    Friend WithEvents txtRadio0 As System.Windows.Forms.TextBox
+    Friend WithEvents chkRNZ As System.Windows.Forms.CheckBox
+
+End Class

@@ -1,0 +1,54 @@
+Partial Class frmDevice3R
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents cmbCalChk As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCalChk As System.Windows.Forms.Label
+    Friend WithEvents chkCalLimitDisp As System.Windows.Forms.CheckBox
+    Friend WithEvents pnlCalLimit As System.Windows.Forms.Panel
+    Friend WithEvents rdoCalLimitTypeDisable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoCalLimitTypeEnable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoCalLimitTypeNone As System.Windows.Forms.RadioButton
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents pnlMandown As System.Windows.Forms.Panel
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents nudMandown3 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents nudMandown2 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents nudMandown1 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents chkManDown As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPanic As System.Windows.Forms.CheckBox
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents chkPasswordProtection As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAlarmLatching As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDemanZero As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAutoZero As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbDestination As System.Windows.Forms.ComboBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents chkIDDisp As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLunchBreak As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbBeep As System.Windows.Forms.ComboBox
+    Friend WithEvents chkAutoBacklight As System.Windows.Forms.CheckBox
+    Friend WithEvents nudBeepTime As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label25 As System.Windows.Forms.Label
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents nudBacklight As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label29 As System.Windows.Forms.Label
+    Friend WithEvents txtUserPassword As System.Windows.Forms.TextBox
+    Friend WithEvents chkUserPassword As System.Windows.Forms.CheckBox
+    Friend WithEvents txtMaintePassword As System.Windows.Forms.TextBox
+    Friend WithEvents chkMaintePassword As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDModeSetting As System.Windows.Forms.CheckBox
+    Friend WithEvents chkKeyTone As System.Windows.Forms.CheckBox
+    Friend WithEvents btnRestore As System.Windows.Forms.Button
+    Friend WithEvents chkDispFollower As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDispSuppress As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbIRUnit As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbDateFormat As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbLanguage As System.Windows.Forms.ComboBox
+    Friend WithEvents lblIRUnit As System.Windows.Forms.Label
+    Friend WithEvents lblDateFormat As System.Windows.Forms.Label
+    Friend WithEvents lblLanguage As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class frmLog
+    Inherits System.Windows.Forms.Form
+
+End Class 'frmLog
