@@ -7,9 +7,6 @@ Partial Public Class CradleGX3R
 
 #Region "ststemSetup"
 
-    ''' <summary> 取出郵件的伺服器設定 </summary>
-    Public Property MailSetting As BaseCommunication.StructureCommandResponse51
-
     ''' <summary> 寫入郵件的伺服器設定 </summary>
     Friend Function MailSettingWrite(ByVal MailSetting As BaseCommunication.StructureCommandResponse51) As Integer
         Try

@@ -399,9 +399,6 @@ Partial Public Class CradleGX3R : Inherits BaseCradle
 #End Region
 
 #Region "Standby Property"
-    '- DATE/TIME                                           
-    Public Property DateTime() As Date
-
     ''' <summary>
     ''' Holds the cradle date and time.
     ''' </summary>

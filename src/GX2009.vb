@@ -12,7 +12,7 @@ Partial Public Class GX2009
     ''' Writes the user ID and caches the ID the device returns in m_User. Returns 0 on success, the
     ''' send code on a communication failure, or -9 on any exception.
     ''' </summary>
-    Public Function UserIDWrite(ByVal user As String) As Integer
+    Public Overloads Function UserIDWrite(ByVal user As String) As Integer
         Try
 
             ' Each command sets m_CommTimeOut itself instead of relying on the value left by an

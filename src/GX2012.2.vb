@@ -7,7 +7,7 @@ Partial Public Class GX2012
     ''' Reads the station ID addressed by "****" into m_Station rather than into an indexed list
     ''' slot.
     ''' </summary>
-    Public Function StationIDRead(ByVal current As Boolean) As Integer
+    Public Overloads Function StationIDRead(ByVal current As Boolean) As Integer
 
         Try
 

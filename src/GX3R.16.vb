@@ -8,12 +8,6 @@ Imports DockingE2.mdlCalibrationStation
 Partial Public Class GX3R
     Inherits DockingE2.BaseDevice
 
-    ''' <summary>
-    ''' Doubles single quotes so text can sit inside a '...' SQL literal without ending it early.
-    ''' </summary>
-    Private Shared Function SqlText(ByVal value As Object) As String
-        Return Replace(CStr(value), "'", "''")
-    End Function
 
 #Region "Event Save"
 

@@ -443,11 +443,5 @@ Partial Public Class frmConfig
             m_SettingForInput.WaitingTimeForAutoPowerOffAfterSuccess = sender.Value
         End If
     End Sub
-    '******************************************************************************
-    'FUNCTION      : set_SettingForInput(Setting時：新增 20110803.)
-    '
-    'Modify_Date   : 2010/07/08  Modify_Name : 
-    '******************************************************************************
-    Private Property m_SettingForInput() As Setting
 
 End Class

@@ -213,7 +213,6 @@ Partial Public Class frmMain
         Next cradle
     End Sub
 
-    Delegate Function DelegateSolenoidSignal(ByVal Name As String, ByVal sig As Signal.EnumSignal) As Signal.EnumSignal
     ''' <summary>
     ''' Lights the named lamp green and turns the other three off, so at most one of the four shows.
     ''' Any other name changes only the named lamp.

@@ -9,44 +9,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class frmTrend
     Inherits System.Windows.Forms.Form
 
-    '-----------------------------------------------------------------------------
-    ' 関数       ：Rectangle
-    ' 機能       ：指定されたデバイス コンテキストに矩形を描画
-    ' 返り値     ：Boolean
-    ' 機能説明   ：成功の場合、0 以外の値を戻す 
-    '              失敗の場合、0 を戻す
-    ' 備考       ：
-    '-----------------------------------------------------------------------------
-    Private Declare Function Rectangle Lib "gdi32.dll" (ByVal hdc As IntPtr, ByVal ulCornerX As Int32, ByVal ulCornerY As Int32, ByVal lrCornerX As Int32, ByVal lrCornerY As Int32) As Boolean
-
-    '-----------------------------------------------------------------------------
-    ' 関数       ：SetROP2
-    ' 機能       ：現在選択中のペンと背景色とパターンの混合モードを設定
-    ' 返り値     ：Boolean
-    ' 機能説明   ：成功の場合、0 以外の値を戻す 
-    '              失敗の場合、0 を戻す
-    ' 備考       ：
-    '-----------------------------------------------------------------------------
-    Private Declare Function SetROP2 Lib "gdi32.dll" (ByVal hdc As IntPtr, ByVal fnDrawMode As Int32) As Boolean
-
-    '-----------------------------------------------------------------------------
-    ' 関数       ：GetStockObject
-    ' 機能       ：デフォルトのブラシを検索
-    ' 返り値     ：ブラシのハンドル
-    ' 機能説明   ：同上
-    ' 備考       ：
-    '-----------------------------------------------------------------------------
-    Private Declare Function GetStockObject Lib "gdi32.dll" (ByVal fnObject As Int32) As Int32
-
-    '-----------------------------------------------------------------------------
-    ' 関数       ：SelectObject
-    ' 機能       ：指定されたオブジェクトをデバイス コンテキストで選択
-    ' 返り値     ：オブジェクトのハンドル
-    ' 機能説明   ：同上        
-    ' 備考       ：
-    '-----------------------------------------------------------------------------
-    Private Declare Function SelectObject Lib "gdi32.dll" (ByVal hdc As IntPtr, ByVal hgdiObject As Int32) As Int32
-
     '00/10/21
     Private Sub picLogGraph_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLogGraph.MouseDown
         Try

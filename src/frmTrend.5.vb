@@ -10,8 +10,6 @@ Partial Public Class frmTrend
 
 #Region "API DECLARE"
 
-    Private Declare Function Rectangle Lib "gdi32.dll" (ByVal hdc As IntPtr, ByVal ulCornerX As Integer, ByVal ulCornerY As Integer, ByVal lrCornerX As Integer, ByVal lrCornerY As Integer) As Boolean
-
 #End Region
 
 #Region "EVENT HANDLER"
