@@ -1,0 +1,9 @@
+#!/usr/bin/env bash
+# Builds the program and the tests, then runs the tests under Mono and Xvfb.
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build tests/DockingE2.Tests/DockingE2.Tests.vbproj -nologo -v q
+export MONO_IOMAP=all
+runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
+out=tests/DockingE2.Tests/bin/Debug/net48
+xvfb-run -a mono "$runner" "$out/DockingE2.Tests.dll" --noresult --work="$out"
