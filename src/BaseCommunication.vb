@@ -21,6 +21,28 @@ Public MustInherit Class BaseCommunication
     Protected Const SUBS As Char = Chr(&H1A)
     Protected Const COMMA As Char = ","
 
+    ''' <summary>
+    ''' OK and NO_ERROR are 0, the value of err that means no error.
+    ''' </summary>
+    Public Enum EnumError
+        OK = 0
+        NO_ERROR = 0
+        NO_RESPONSE = -1
+    End Enum
+
+    ''' <summary>
+    ''' The data of the cradle pump command (BP,W: 1 on, 0 off) and the result that means success.
+    ''' </summary>
+    Public Class CradleInformation
+        Public Enum BalvePompCradleState
+            CommandReset = 0
+            CommandSet = 1
+        End Enum
+        Public Enum CommandStatus
+            Success = 0
+        End Enum
+    End Class
+
     Private m_Serial As clsSerial
     Private m_PortName As String
     Private m_BaudRate As Integer = 115200

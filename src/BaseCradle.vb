@@ -56,6 +56,15 @@ Public MustInherit Class BaseCradle
         ALARM
     End Enum
 
+    ''' <summary>
+    ''' Results of the instrument reads here (0 is success) and the err a low battery leaves on the
+    ''' instrument (apart from the -4, -5, -6, -9 the jobs set).
+    ''' </summary>
+    Protected Enum ErrorCode
+        SUCCESS = 0
+        BATTERY_ERROR = -7
+    End Enum
+
     Protected Shared m_Cnt As Integer = 0
 
     ' Threading Properties

@@ -353,7 +353,7 @@ Partial Public Class sereis03
     Private Function UserList2Csv(ByVal sep As String) As String
         Dim Ustr As String = ""
         ' Same fixed 128 lines, numbered from 1, as the station list.
-        For i = 0 To 127
+        For i As Integer = 0 To 127
             Ustr &= (i + 1) & sep & UserID.Read.List(i) & vbCrLf
         Next
         Return Ustr

@@ -29,7 +29,7 @@ Partial Public Class CX2
             strData = ""
             strDelimiter = ""
 
-            For k% = 0 To SensorCmdCount - 1
+            For k As Integer = 0 To SensorCmdCount - 1
                 ' Each channel becomes one field, and the fields are joined with commas, with no
                 ' comma before the first.
                 tempStr = g_ClsOther.GasValueAtFormatSendPoint(sensorValue(k%), m_Point.Read.Point(k%))
@@ -55,7 +55,7 @@ Partial Public Class CX2
 
             ' Each echoed field is 4 hex digits plus a comma, so channel j starts at 10 + (j - 1)
             ' * 5. For example, channel 2 starts at 15.
-            For j% = 1 To SensorCmdCount                  '读回的信息比较
+            For j As Integer = 1 To SensorCmdCount                  '读回的信息比较
                 Dim tempStr1 As String = ("&H" & flag.Substring(10 + (j% - 1) * 5, 4))
                 Me.m_TWAAlarm.Read.SensorValue(j% - 1) = g_ClsOther.CheckToGasValuePoint(tempStr1, m_Point.Read.Point(j% - 1))
             Next
@@ -334,7 +334,7 @@ Partial Public Class CX2
             strDelimiter = ""
 
             '另外一种强制校准方式,只有打***不改变值
-            For k% = 0 To SensorCmdCount - 1
+            For k As Integer = 0 To SensorCmdCount - 1
                 ' -100 is sent as asterisks, so that channel keeps its stored value on the device.
                 ' Every other value is scaled to the channel's decimal position.
                 If sensorValue(k%) = -100 Then
@@ -358,7 +358,7 @@ Partial Public Class CX2
                 i += 1
             Loop
 
-            For j% = 1 To SensorCmdCount                  '读回的信息比较
+            For j As Integer = 1 To SensorCmdCount                  '读回的信息比较
                 ' The echo uses 5-character fields, just like the data that was sent.
                 Dim tempStr1 As String = "&H" & flag.Substring(10 + (j% - 1) * 5, 4).Trim
                 If tempStr1 = "*****" Then

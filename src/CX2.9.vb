@@ -173,7 +173,7 @@ Partial Public Class CX2
     Private Sub Insert_ids(ByVal typ As Integer, ByVal newID As Long, _
                             ByVal logOleDB As OleDbCon, ByVal GetTime As Date _
                           )
-        Dim dr As OleDb.OleDbDataReader
+        Dim dr As System.Data.Common.DbDataReader
         Dim strSql As String
         Dim note As String = ""
         Dim operator1 As String = ""

@@ -1290,11 +1290,9 @@ Public Class Cradle03
         Dim subkey As String = ""
         Try
 
-            Dim search As Management.ManagementObjectSearcher = New Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
-
-            For Each queryObj As Management.ManagementObject In search.Get()
+            For Each queryObj As String In UsbDependents()
                 ' ToUpper makes the VID/PID match case-insensitive.
-                Dim dependent As String = CStr(queryObj("Dependent")).ToUpper
+                Dim dependent As String = queryObj.ToUpper
                 Dim i As Integer = InStr(dependent, "\VID_23B1&PID_0006\")
                 If Not i = 0 Then
                     ' Dependent is a WMI object path, in which backslashes inside the key are

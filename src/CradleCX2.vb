@@ -1079,10 +1079,9 @@ Public Class CradleCX2
         Try
             ' Scans every USB controller dependency. The result is True if any device with this
             ' vendor and product ID has a PortName equal to m_CommPort.
-            Dim searcher As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
-            For Each queryObj As ManagementObject In searcher.Get()
+            For Each queryObj As String In UsbDependents()
                 ' Upper-cased so the match does not depend on case.
-                pnp_id = CStr(queryObj("Dependent")).ToUpper
+                pnp_id = queryObj.ToUpper
                 idx = InStr(pnp_id, "\VID_23B1&PID_0005\")
                 If idx Then
                     ' Dependent is a WMI object path with doubled backslashes and a quoted device

@@ -1,3 +1,4 @@
+Imports DockingE2.General
 Public Class CradleEAGLE2
     Inherits BaseCradle
 
@@ -1285,14 +1286,10 @@ Public Class CradleEAGLE2
         Dim regKey As String = ""
 
         Try
-            Dim query As System.Management.ManagementObjectSearcher = _
-                New System.Management.ManagementObjectSearcher( _
-                "root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
-
-            For Each mo As System.Management.ManagementObject In query.Get()
+            For Each mo As String In UsbDependents()
                 ' Upper-cased so the marker search ignores case. Windows registry key names are
                 ' case-insensitive, so the upper-cased key still opens.
-                Dim dependent As String = CType(mo("Dependent"), String).ToUpper
+                Dim dependent As String = mo.ToUpper
                 Dim strIndx As Integer = InStr(dependent, "\DUMMYE2\")
 
                 If strIndx Then

@@ -49,7 +49,7 @@ Public Class CradleGX2009
 
         ' The frame is STX, "00", "01", the command, a comma, the sub-command, a comma, the data,
         ' ETX, a two-character checksum, then endStr (EOT for every caller here).
-        sndstr = ControlChars.Stx & h1 & h2 & cmd & "," & subcmd & "," & data & ControlChars.Etx
+        sndstr = STX & h1 & h2 & cmd & "," & subcmd & "," & data & ETX
 
         sndstr = sndstr & CalculateSum(sndstr) & endStr
 
@@ -76,7 +76,7 @@ Public Class CradleGX2009
                 ' 9.
                 If retStr.Length < 10 Then
                     ret = -4
-                ElseIf retStr.Substring(0, 1) <> ControlChars.Stx Then
+                ElseIf retStr.Substring(0, 1) <> STX Then
                     ret = -4
                 ElseIf retStr.Substring(0, 8) <> sndstr.Substring(0, 8) Then
                     ret = -4
@@ -91,7 +91,7 @@ Public Class CradleGX2009
                 ' Index 10 is the first data character: STX at 0, "0001" at 1 to 4, the command at
                 ' 5 and 6, a comma at 7, the sub-command at 8 and a comma at 9. Every parser in
                 ' this class reads its data from this offset.
-                If retStr.Substring(10, 1) = ControlChars.Nak Then
+                If retStr.Substring(10, 1) = NAK Then
                     ret = -3
                 End If
                 If retStr.Substring(10, 1) = ChrW(&H1A) Then
@@ -118,10 +118,10 @@ Public Class CradleGX2009
             ' NAK replies and header mismatches resend the original frame. The first 8 characters
             ' stay the same either way, so the header check still applies to the reply.
             If (ret < 0 AndAlso ret <> -1) And (ret <> -3) And (ret <> -4) Then
-                sndstr = ControlChars.Stx & h1 & h2 & cmd & "," & subcmd & "," & ControlChars.Nak & ControlChars.Etx
+                sndstr = STX & h1 & h2 & cmd & "," & subcmd & "," & NAK & ETX
                 sndstr = sndstr & CalculateSum(sndstr) & endStr
             Else
-                sndstr = ControlChars.Stx & h1 & h2 & cmd & "," & subcmd & "," & data & ControlChars.Etx
+                sndstr = STX & h1 & h2 & cmd & "," & subcmd & "," & data & ETX
                 sndstr = sndstr & CalculateSum(sndstr) & endStr
             End If
         Next i
@@ -153,7 +153,7 @@ Public Class CradleGX2009
         ' InStr is 1-based, so this length includes the ETX itself. The sum covers STX through
         ' ETX, the same span the sending side sums. With no ETX, InStr gives 0 and an empty string
         ' is summed.
-        s = cmdStr.Substring(0, InStr(cmdStr, ControlChars.Etx))
+        s = cmdStr.Substring(0, InStr(cmdStr, ETX))
         ' The two checksum characters sit just before the single trailing terminator, so a frame
         ' ends with ETX, two sum characters, then the terminator.
         sck = cmdStr.Substring(cmdStr.Length - 3, 2)
@@ -182,7 +182,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -214,11 +214,11 @@ Public Class CradleGX2009
 
             retry = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
                 If ret <> 0 Then
                     Return ret
                 End If
-                If ControlChars.Ack = respData.Substring(10, 1) Then
+                If ACK = respData.Substring(10, 1) Then
                     Exit Do
                 End If
                 ' Each try here is a full MakeCmdStrAndSendCmdStr call with its own retries. With
@@ -254,7 +254,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -290,7 +290,7 @@ Public Class CradleGX2009
 
             retry = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -334,7 +334,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -369,7 +369,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = position
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -407,7 +407,7 @@ Public Class CradleGX2009
 
             retry = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -448,7 +448,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -481,7 +481,7 @@ Public Class CradleGX2009
             hsubcmd = "W"
             parameter = value
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -516,7 +516,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -557,7 +557,7 @@ Public Class CradleGX2009
             respData = ""
             retry = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -599,7 +599,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -629,13 +629,13 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
             ' When the first data character is ACK, "----" is stored instead of data, which also
             ' keeps Read from being Nothing.
-            If respData.Substring(10, 1) <> ControlChars.Ack Then
+            If respData.Substring(10, 1) <> ACK Then
                 m_SUMValue.Read = respData.Substring(10, 4)
             Else
                 m_SUMValue.Read = "----"
@@ -664,7 +664,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
             If ret <> 0 Then
                 Return ret
             End If
@@ -702,7 +702,7 @@ Public Class CradleGX2009
             respData = ""
             retry = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -742,7 +742,7 @@ Public Class CradleGX2009
             respData = ""
             retry = 1
             Do
-                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+                ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
                 If ret <> 0 Then
                     Return ret
                 End If
@@ -781,7 +781,7 @@ Public Class CradleGX2009
             hsubcmd = "R"
             parameter = ""
             respData = ""
-            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, ControlChars.Eot, respData)
+            ret = MakeCmdStrAndSendCmdStr(hcmd, hsubcmd, parameter, EOT, respData)
 
             ' Only a numeric first data character changes the values. An empty reply makes
             ' Substring throw, and the method returns -9 with the defaults kept.
@@ -1304,14 +1304,13 @@ Public Class CradleGX2009
 
             Const QUERY_STRING = "SELECT * FROM Win32_USBControllerDevice"
 
-            Dim Query As New Management.ManagementObjectSearcher("root\CIMV2", QUERY_STRING)
 
             Try
-                For Each obj As Management.ManagementObject In Query.Get
+                For Each obj As String In UsbDependents()
 
                     ' In the Dependent reference, backslashes inside the device id are doubled and
                     ' the id ends with a closing quote. ToUpper makes the match ignore case.
-                    Dim antecedent As String = CStr(obj("Dependent")).ToUpper()
+                    Dim antecedent As String = obj.ToUpper()
 
                     Dim index As Integer = InStr(antecedent, "\VID_23B1&PID_0004\")
 

@@ -8,6 +8,30 @@ Public Class CradleGX2012
     Inherits BaseCradle
 
 
+    ' Frame characters, slot states of the RC reply, and the result codes of
+    ' MakeCmdStrAndSendCmdStr (the codes the other cradle classes return).
+    Private Const cSTX As Char = STX
+    Private Const cETX As Char = ETX
+    Private Const cSeparater As Char = COMMA
+    Private Const cNAK As Char = NAK
+    Private Const cAck As Char = ACK
+    Private Const cNOTUSED As String = "NOTUSED"
+    Private Const cBUSY As String = "BUSY"
+    Private Const E_TMOUT As Integer = -1
+    Private Const E_ChkSum As Integer = -2
+    Private Const E_RSPNS As Integer = -3
+    Private Const E_HEADER As Integer = -4
+    Private Const E_BUSY As Integer = -5
+    Private Const E_EXCEPTION As Integer = -9
+
+    ''' <summary>
+    ''' Levels of frmMain.WriteLogList: 1 is always listed, 2 (communication) only in the debug list mode.
+    ''' </summary>
+    Private Enum LOG_CODE As Short
+        LOG_TYPE_CRADLE_OK = 1
+        LOG_TYPE_COMMUNICATION = 2
+    End Enum
+
     ' Commandsets
     '   200913  Old
     '   201006  SerialNumber length
@@ -1007,11 +1031,11 @@ Retry:
                     End If
                     ' Reset Led on bti or bump if off
                     CradleLEDRead(EnumLEDPosition.BUMP)
-                    ' Both LEDs are switched off only when both positions report NG_ERROR. The
+                    ' Both LEDs are switched off only when both positions report BLINK_ORANGE (as docking left them). The
                     ' results of these reads and writes are not checked.
-                    If CradleLED.Read = EnumLED.NG_ERROR Then
+                    If CradleLED.Read = EnumLED.BLINK_ORANGE Then
                         CradleLEDRead(EnumLEDPosition.CAL)
-                        If CradleLED.Read = EnumLED.NG_ERROR Then
+                        If CradleLED.Read = EnumLED.BLINK_ORANGE Then
                             CradleLEDWrite(BaseCradle.EnumLED.OFF, BaseCradle.EnumLEDPosition.CAL)
                             CradleLEDWrite(BaseCradle.EnumLED.OFF, BaseCradle.EnumLEDPosition.BUMP)
                         End If
@@ -1102,17 +1126,16 @@ Retry:
         Try
             '   Get PortName value on Registory
             Dim serialId As String, id As Integer, prmPort As String
-            searcher = New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
 
             Try
                 '  ,,USB\VID_03EB&PID_2150\5&77604e6&0&6
                 '    Check a serial port "VID_23B1&PID_0003"
                 ' Retrieve a serial number for port to compare to the param
-                For Each obj In searcher.Get()
+                For Each dependent As String In UsbDependents()
                     ' Dependent is a WMI object path whose DeviceID is quoted with doubled
                     ' backslashes, for example DeviceID="USB\\VID_23B1&PID_0003\\XYZ1". It is
                     ' upper-cased before matching.
-                    prm = CStr(obj("Dependent")).ToUpper
+                    prm = dependent.ToUpper
                     id = InStr(prm, "\VID_23B1&PID_0003\")
                     If id <> 0 Then
                         'get serial number

@@ -776,7 +776,7 @@ Partial Public Class CradleGX3R
     '   パラメータ：string yymmddhhmmss
     '   戻り値: datetime
     '===========================================================================
-    Public Function yyMMddHHmmss2DateTime(ByVal dateTimeStr As String) As DateTime
+    Public Shared Function yyMMddHHmmss2DateTime(ByVal dateTimeStr As String) As DateTime
         Dim yyyy As String
         Dim month As String
         Dim dd As String

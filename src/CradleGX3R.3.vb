@@ -33,7 +33,7 @@ Partial Public Class CradleGX3R
                 ' becomes "001A". From 65536 up it grows to five digits, since PadLeft never
                 ' truncates.
                 Head = Hex(ReadAddress).PadLeft(4, "0"c)
-                Ret = MakeCmdStrAndSendCmdStr(CtrlCode, Command, Head, ControlChar.EOT, Log)
+                Ret = MakeCmdStrAndSendCmdStr(CtrlCode, Command, Head, EOT, Log)
                 If Ret <> 0 Then
                     SW.Close()
                     Return Ret
@@ -51,7 +51,7 @@ Partial Public Class CradleGX3R
 
                 ' Reading stops only at a block that is exactly two CR LF pairs. There is no upper
                 ' limit on ReadAddress.
-                If Log = ControlChar.CrLf & ControlChar.CrLf Then
+                If Log = ControlChars.CrLf & ControlChars.CrLf Then
                     Exit While
                 End If
 

@@ -3,7 +3,6 @@ Imports DockingE2.General
 Imports Microsoft.Win32
 Imports System.Threading
 Imports System.Threading.Thread
-Imports Interop.JRO
 Imports System.Management
 
 Partial Public Class CradleGX3R
@@ -295,12 +294,11 @@ Partial Public Class CradleGX3R
         Dim i As Integer
 
         Try
-            Dim objSearcher As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
             Dim strPortName As String
-            For Each hObject In objSearcher.Get()
+            For Each dependent As String In UsbDependents()
                 ' The Dependent value is a WMI object path. It is upper-cased so that the binary
                 ' InStr match ignores case.
-                work = CStr(hObject("Dependent")).ToUpper
+                work = dependent.ToUpper
                 ' InStr is 1-based and returns 0 when there is no match, so the nonzero result is
                 ' used as True.
                 AA = InStr(work, "\VID_0403+PID_6001+", vbBinaryCompare)

@@ -220,7 +220,7 @@ Public Class Cradles
     ''' <summary>
     ''' Unlike Remove, this indexer does not check bounds, so an out-of-range index throws.
     ''' </summary>
-    Default ReadOnly Property Capinets(ByVal idx As Integer) As BaseCradle
+    Default ReadOnly Property Item(ByVal idx As Integer) As BaseCradle
         Get
             Return List.Item(idx)
         End Get

@@ -210,6 +210,29 @@ Partial Public Class CradleGX3R : Inherits BaseCradle
     Protected Const m_BaudRate As Integer = 115200            'Communication Baud Rate
     Protected Const m_Parity As String = "EVEN"               'Communication Parity
 
+    ' Frame characters, and the result codes of MakeCmdStrAndSendCmdStr (the codes the other
+    ' cradle classes return: -1 timeout, -2 checksum, -3 NAK, -4 header, -5 EOF, -9 exception).
+    Private Const StartChr As Char = STX
+    Private Const EndChr As Char = ETX
+    Private Const CODE_STC_EOT As Char = EOT
+    Private Const CODE_STC_NAK As Char = NAK
+    Private Const CODE_STC_EOF As Char = SUBS
+    Private Const CODE_ER_NONE As Integer = 0
+    Private Const CODE_ER_TIMEOUT As Integer = -1
+    Private Const CODE_ER_CHKSUM As Integer = -2
+    Private Const CODE_ER_RESPONSE As Integer = -3
+    Private Const CODE_ER_HEADER As Integer = -4
+    Private Const CODE_ER_EOF As Integer = -5
+    Private Const CODE_ER_COM As Integer = -9
+
+    ''' <summary>
+    ''' Slot states the cradle's RC reply gives in place of an instrument model.
+    ''' </summary>
+    Private Enum EnumTnTsensor
+        NOTUSED
+        BUSY
+    End Enum
+
     Friend Sub SocketOpen()
         'CradleのIPアドレス　　　　'LAN Connection
         Dim ipStr() As String

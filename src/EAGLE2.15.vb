@@ -215,7 +215,7 @@ Partial Public Class EAGLE2
         ' Returns the SEQNO of the first matching header, or -1 when none matches.
         CheckDuplicate = 0
 
-        Dim sSql As String, Rst As OleDbDataReader
+        Dim sSql As String, Rst As System.Data.Common.DbDataReader
         sSql = "Select SEQNO From Log_Head Where "
         sSql = sSql & " SerialNo='" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "'"
         sSql = sSql & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "'"

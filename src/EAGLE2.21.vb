@@ -246,7 +246,7 @@ Partial Public Class EAGLE2
     Private Sub getLastBumpData()
         Dim dob As OleDbCon = Nothing
         Dim bContinue As Boolean
-        Dim Reader As OleDbDataReader
+        Dim Reader As System.Data.Common.DbDataReader
         Dim intMaxID As Integer
         Dim oTmp As Object
         Dim sSql As String
@@ -367,7 +367,7 @@ Partial Public Class EAGLE2
     ''' </summary>
     Private Sub Insert_ids(ByVal typ As Integer, ByVal newID As Int64, ByVal logOleDB As OleDbCon, ByVal GetTime As DateTime)
         Dim strOperator, strNote, sSql As String
-        Dim Reader As OleDbDataReader
+        Dim Reader As System.Data.Common.DbDataReader
         strNote = ""
         strOperator = ""
         sSql = "SELECT ID, NOTE, OPERATOR"

@@ -49,7 +49,7 @@ Partial Public Class EAGLE2
             ' The same argument is resent until the device echoes it back. A nonzero result from
             ' the send is returned at once without a retry.
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -104,7 +104,7 @@ Partial Public Class EAGLE2
             Dim stringCodeValue As String
 
             'argument(Gas 1),argument(Gas 2),argument(Gas 3),argument(Gas 4)
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
@@ -148,7 +148,7 @@ Partial Public Class EAGLE2
             Dim retVal As Integer
             Dim j As Integer = 1
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -187,7 +187,7 @@ Partial Public Class EAGLE2
             Dim stringCodeValue As String
 
             'argument(Gas 1),argument(Gas 2),argument(Gas 3),argument(Gas 4)
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
@@ -224,7 +224,7 @@ Partial Public Class EAGLE2
             Dim retVal As Integer
             Dim j As Integer = 1
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -270,7 +270,7 @@ Partial Public Class EAGLE2
             Dim stringCodeValue As String
 
             'argument(Gas 1)
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
@@ -321,7 +321,7 @@ Partial Public Class EAGLE2
             Dim stringCodeValue As String
 
             'argument(Gas 1),argument(Gas 2),argument(Gas 3),argument(Gas 4)
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
@@ -376,7 +376,7 @@ Partial Public Class EAGLE2
             Dim retVal As Integer
             Dim j As Integer = 1
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -421,14 +421,14 @@ Partial Public Class EAGLE2
             Dim cmd As String = "AP", act As String = "R"
             Dim argument As String = "", responseCmdStr As String = ""
 
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
 
             ' If the first data character is ACK, the reply carries no value and the cleared 0 is
             ' kept.
-            If responseCmdStr.Substring(10, 1) <> Chr(ACK) Then
+            If responseCmdStr.Substring(10, 1) <> ACK Then
                 ' The pattern is a single decimal digit at offset 10.
                 m_AlarmPattern.Read = CInt(responseCmdStr.Substring(10, 1))
             End If
@@ -454,7 +454,7 @@ Partial Public Class EAGLE2
             Dim retVal As Integer
             Dim j As Integer = 1
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -488,12 +488,12 @@ Partial Public Class EAGLE2
             Dim argument As String = "", responseCmdStr As String = ""
 
             'argument(Operation Time Setting value)
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
 
-            If responseCmdStr.Substring(10, 1) <> Chr(ACK) Then
+            If responseCmdStr.Substring(10, 1) <> ACK Then
                 ' The interval is four hex digits. For example, "001E" gives 30.
                 m_CalibrationInterval.Read = CInt("&H" & responseCmdStr.Substring(10, 4))
             End If
@@ -519,7 +519,7 @@ Partial Public Class EAGLE2
             Dim retVal As Integer
             Dim j As Integer = 1
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -554,12 +554,12 @@ Partial Public Class EAGLE2
             Dim tmp As Integer
 
             'argument(Operation Time Setting value)
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
 
-            If responseCmdStr.Substring(10, 1) <> Chr(ACK) Then
+            If responseCmdStr.Substring(10, 1) <> ACK Then
                 ' The device sends a single hex code from 0 to 7. This table must stay identical
                 ' to the ones in IntervalTrendCycleWrite.
                 Select Case CInt("&H" & responseCmdStr.Substring(10, 1))
@@ -626,7 +626,7 @@ Partial Public Class EAGLE2
             Dim retVal As Integer
             Dim j As Integer = 1
             Do While True
-                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+                retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
                 If retVal <> 0 Then
                     Return retVal
                 End If
@@ -643,7 +643,7 @@ Partial Public Class EAGLE2
 
             ' The echoed code is decoded with the same table as IntervalTrendCycleRead, so the
             ' stored value reflects what the device accepted.
-            If responseCmdStr.Substring(10, 1) <> Chr(ACK) Then
+            If responseCmdStr.Substring(10, 1) <> ACK Then
                 Select Case CInt("&H" & responseCmdStr.Substring(10, 1))
                     Case 0
                         tmp = 5
@@ -679,12 +679,12 @@ Partial Public Class EAGLE2
             Dim cmd As String = "XI", act As String = "R"
             Dim argument As String = "", responseCmdStr As String = ""
 
-            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, Chr(EOT), responseCmdStr, 10)
+            retVal = MakeCmdStrAndSendCmdStr(cmd, act, argument, EOT, responseCmdStr, 10)
             If retVal <> 0 Then
                 Return retVal
             End If
 
-            If responseCmdStr.Substring(10, 1) <> Chr(ACK) Then
+            If responseCmdStr.Substring(10, 1) <> ACK Then
                 ' The setting is a single decimal digit at offset 10.
                 m_IDVisibleOnOff.Read = CInt(responseCmdStr.Substring(10, 1))
             End If

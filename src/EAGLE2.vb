@@ -244,7 +244,7 @@ Partial Public Class EAGLE2
         Dim rtnCode As Integer '' errorcode
         Dim i As Integer
 
-        sendString = Chr(STX) & hdr & Sensor & cmd & "," & subcmd & "," & data & ChrW(ETX)
+        sendString = STX & hdr & Sensor & cmd & "," & subcmd & "," & data & ETX
         sendString += CalculateSum(sendString) & endStr
 
         i = 1
@@ -282,7 +282,7 @@ Partial Public Class EAGLE2
             If rtnCode = 0 Then
                 If retStr.Length < 10 Then rtnCode = -4
 
-                If Not (retStr.Substring(0, 1) = Chr(STX)) Then rtnCode = -4
+                If Not (retStr.Substring(0, 1) = STX) Then rtnCode = -4
 
                 ' The first 8 characters (STX, "00", "02", cmd and the comma) must echo the
                 ' request, so a reply to another command counts as -4.
@@ -319,10 +319,10 @@ Partial Public Class EAGLE2
                 ' (0x15) in place of the data. Every other failure, including a positive code,
                 ' resends the original packet.
                 If (rtnCode < 0 AndAlso Not (rtnCode = -1)) And Not (rtnCode = -3) And Not (rtnCode = -4) Then
-                    sendString = Chr(STX) & hdr & Sensor & cmd & "," & subcmd & "," & Chr(&H15) & ChrW(ETX)
+                    sendString = STX & hdr & Sensor & cmd & "," & subcmd & "," & Chr(&H15) & ETX
                     sendString += CalculateSum(sendString) & endStr
                 Else
-                    sendString = Chr(STX) & hdr & Sensor & cmd & "," & subcmd & "," & data & ChrW(ETX)
+                    sendString = STX & hdr & Sensor & cmd & "," & subcmd & "," & data & ETX
                     sendString += CalculateSum(sendString) & endStr
                 End If
             End If
@@ -344,7 +344,7 @@ Partial Public Class EAGLE2
 
         Dim rtnCode As Integer, i As Integer '' errorcode
 
-        sendString = Chr(STX) & hdr & Sensor & cmd & "," & subcmd & "," & data & ChrW(ETX)
+        sendString = STX & hdr & Sensor & cmd & "," & subcmd & "," & data & ETX
         sendString += CalculateSum(sendString) & endStr
 
         i = 1
@@ -386,7 +386,7 @@ Partial Public Class EAGLE2
                 SendStrReceiveBin = rtnCode
                 Exit Do
             Else
-                sendString = Chr(STX) & hdr & Sensor & cmd & "," & subcmd & "," & data & ChrW(ETX)
+                sendString = STX & hdr & Sensor & cmd & "," & subcmd & "," & data & ETX
                 sendString += CalculateSum(sendString) & endStr
             End If
             i += 1
@@ -397,7 +397,7 @@ Partial Public Class EAGLE2
         Dim afterETX As String, EscartETX As String
         ' InStr is 1-based, so its result is the length through the first ETX, and the sum covers
         ' everything up to and including that ETX.
-        afterETX = cmdStr.Substring(0, InStr(cmdStr, Chr(ETX)))
+        afterETX = cmdStr.Substring(0, InStr(cmdStr, ETX))
         ' The expected sum is the two characters just before the final terminator character. In a
         ' 20-character reply they are at indices 17 and 18.
         EscartETX = cmdStr.Substring(cmdStr.Length - 3, 2)
@@ -430,7 +430,7 @@ Partial Public Class EAGLE2
 
             ' Returns 0, an error code from MakeCmdStrAndSendCmdStr, or -9 on any exception, for
             ' example a reply too short for the fields parsed below.
-            rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, ChrW(EOT), retStr)
+            rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, EOT, retStr)
             If Not (rtnCode = 0) Then
                 GasSensorTypeRead = rtnCode
                 Exit Function
@@ -489,7 +489,7 @@ Partial Public Class EAGLE2
 
             loopCnt = 1
             Do
-                rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, ChrW(EOT), rtnStr)
+                rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, EOT, rtnStr)
                 If Not (rtnCode = 0) Then
                     GasSensorTypeWrite = rtnCode
                     Exit Function
@@ -542,7 +542,7 @@ Partial Public Class EAGLE2
             data = ""
             retStr = ""
 
-            rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, ChrW(EOT), retStr)
+            rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, EOT, retStr)
             If Not (rtnCode = 0) Then
                 GasPointRead = rtnCode
                 Exit Function
@@ -590,7 +590,7 @@ Partial Public Class EAGLE2
 
             loopCnt = 1
             Do
-                rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, ChrW(EOT), rtnStr)
+                rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, EOT, rtnStr)
                 If Not (rtnCode = 0) Then
                     GasPointWrite = rtnCode
                     Exit Function
@@ -641,7 +641,7 @@ Partial Public Class EAGLE2
             data = ""
             retStr = ""
 
-            rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, ChrW(EOT), retStr)
+            rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, EOT, retStr)
             If Not (rtnCode = 0) Then
                 ZeroSuppressRead = rtnCode
                 Exit Function
@@ -698,7 +698,7 @@ Partial Public Class EAGLE2
 
             loopCnt = 1
             Do
-                rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, ChrW(EOT), rtnStr)
+                rtnCode = MakeCmdStrAndSendCmdStr(cmd, subcmd, data, EOT, rtnStr)
                 If Not (rtnCode = 0) Then
                     ZeroSuppressWrite = rtnCode
                     Exit Function

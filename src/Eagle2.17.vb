@@ -137,7 +137,7 @@ Partial Public Class EAGLE2
             Sql = Sql & GasBase.vol_lo & ","
             Sql = Sql & GasBase.vol_hi & ","
 
-            For ii = 0 To 5
+            For ii As Integer = 0 To 5
                 ' Empty names and units are stored as a single space.
                 Sql = Sql & "'" & SqlText(IIf(Len(GasLists(ii).Names) > 0, GasLists(ii).Names, " ")) & "',"
                 Sql = Sql & GasLists(ii).FullScale & ","
@@ -167,7 +167,7 @@ Partial Public Class EAGLE2
 
         ' An event is inserted only when no row with the same RelNo, GasNo, Dates and Alarm_Type
         ' exists. Reading the same dump again therefore adds nothing.
-        For ii = 0 To mDataCount - 1
+        For ii As Integer = 0 To mDataCount - 1
             Sql = "SELECT count(*)"
             Sql = Sql & " FROM Trouble_Event"
             Sql = Sql & " Where RelNo=" & RelNo

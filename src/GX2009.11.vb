@@ -103,7 +103,7 @@ Partial Public Class GX2009
             Insert_ids(typ, newID, logOleDB, GetTime)
 
             Dim max As Integer
-            Dim dr As OleDb.OleDbDataReader
+            Dim dr As System.Data.Common.DbDataReader
             ' When this condition holds, the last bump values are not taken from the device. They
             ' are taken from the PORT row with the highest ID, which is the first row returned.
             If BumpVer AndAlso BumpFunc.Read = 0 Then
@@ -156,7 +156,7 @@ Partial Public Class GX2009
     End Function
 
     Private Sub Insert_ids(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As DockingE2.General.OleDbCon, ByVal GetTime As DateTime)
-        Dim dr As OleDb.OleDbDataReader
+        Dim dr As System.Data.Common.DbDataReader
 
         Dim strNote As String = ""
         Dim strOperator As String = ""

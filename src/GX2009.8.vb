@@ -345,7 +345,7 @@ Partial Public Class GX2009
 
                 ' A reading with the same header date as the previous row reuses that row, so
                 ' every sensor of one calibration shares a single history entry.
-                If mCount > 0 Then If DateTime.Compare(mDates(mCount - 1), GasBase.Dates) = 0 Then mCount -= 1
+                If mCount > 0 Then If Date.Compare(mDates(mCount - 1), GasBase.Dates) = 0 Then mCount -= 1
 
                 mDates(mCount) = GasBase.Dates
 

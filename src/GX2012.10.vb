@@ -16,7 +16,7 @@ Partial Public Class GX2012
     ''' always match on serial, user and station. Each type may add Dates and Types.
     ''' </summary>
     Private Function CheckDuplicate(ByVal logOleDB As OleDbCon, ByVal typ As HeaderTypeEnums) As Long
-        Dim dReader As OleDbDataReader
+        Dim dReader As System.Data.Common.DbDataReader
         Dim Fcount As Long = 0
         Dim SQL As String
 
@@ -96,8 +96,7 @@ Partial Public Class GX2012
         Try
             getAlarmSp(fpath, EndTrend, EndEvent, StrtPnt)
 
-            ' False converts to 0 here, so the caller gets neither enumRxConfirm nor
-            ' enumRxErrorDb.
+            ' No alarm trend: False converts to 0, the same as enumRxConfirm.
             If EndTrend = -1 Or StrtPnt = 0 Then
                 Return False
             Else

@@ -1,5 +1,4 @@
 Imports Microsoft.VisualBasic.FileIO.FileSystem
-Imports System.IO.File
 
 Partial Public Class GX2012 : Inherits BaseDevice
     '//////////////////////////////////////////////

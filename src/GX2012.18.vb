@@ -136,27 +136,27 @@ Partial Public Class GX2012
         ' this list in the same place.
         strSQL = strSQL & ") VALUES ("
         strSQL = strSQL & newID & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(BumpInterval.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(BumpReminder.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(BumpInterval.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(BumpReminder.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(BumpLimitChekALL) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(BumpPeriodCheckMethod.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(BumpPeriodCheckMethod.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(BumpCond.BumpTime) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(BumpCond.threshold) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(BumpCond.BumpFailCalTime) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(BumpCond.BumpFailCal) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(ConfirmationBeep.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(DataLogOverwriteOnOff.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(CalibrationInterval.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(CalibrationReminder.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(ConfirmationBeep.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(DataLogOverwriteOnOff.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(CalibrationInterval.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(CalibrationReminder.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(CalLimitChekALL) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(CalibrationPeriodCheckMethod.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(IDVisibleOnOff.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(CalibrationPeriodCheckMethod.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(IDVisibleOnOff.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(PumpOffDisplay) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(LCDBacklightTime.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(AutoZero.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(LCDBacklightTime.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(AutoZero.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(DemandZeroSpanFCDisp.Data1) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(PasswordOnOff.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(Password.Read())
+        strSQL = strSQL & logOleDB.Val2SqlStr(PasswordOnOff.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(Password.Read)
         strSQL = strSQL & ")"
         logOleDB.ExecuteSql(strSQL)
 
@@ -178,18 +178,18 @@ Partial Public Class GX2012
         strSQL = strSQL & "PEAK_BAR_DISP"
         strSQL = strSQL & ") VALUES ("
         strSQL = strSQL & newID & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(SPENo.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(SPENo.Read) & ","
         ' FACTORY_SERIAL takes ManufactureNumber and BOARD_TYPE takes Customize. DESTINATION below
         ' is filled from Language.
-        strSQL = strSQL & logOleDB.Val2SqlStr(ManufactureNumber.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(Customize.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(BumpFunc.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(OxyAlarmType.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(AlarmFunction.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(STEL_TWAFunction.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(Language.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(Battery.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(DispPeakBar.Read())
+        strSQL = strSQL & logOleDB.Val2SqlStr(ManufactureNumber.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(Customize.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(BumpFunc.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(OxyAlarmType.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(AlarmFunction.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(STEL_TWAFunction.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(Language.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(Battery.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(DispPeakBar.Read)
 
         strSQL = strSQL & ")"
 
@@ -214,14 +214,14 @@ Partial Public Class GX2012
         ' HC_MODE takes Data1 only. LBMode supplies three columns: LBMODE, BARHOLE_TIME and
         ' LEAK_BUZZER, in that order.
         strSQL = strSQL & logOleDB.Val2SqlStr(FlammablePattern.Data1) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(AlarmPattern.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(AlarmPattern.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(LBMode.Data1) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(LBMode.Data2) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(LBMode.Data3) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(ppmAuto.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(AlarmSilenceOnOff.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(LaunchBreakOnOff.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(DataLogClear.Read())
+        strSQL = strSQL & logOleDB.Val2SqlStr(ppmAuto.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(AlarmSilenceOnOff.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(LaunchBreakOnOff.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(DataLogClear.Read)
         strSQL = strSQL & ")"
         logOleDB.ExecuteSql(strSQL)
     End Sub
@@ -246,14 +246,14 @@ Partial Public Class GX2012
         strSQL = strSQL & "VOL_SPAN"
         strSQL = strSQL & ") VALUES ("
         strSQL = strSQL & newID & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(PressureOffset.Read()) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(FlowValueThreshold.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(PressureOffset.Read) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(FlowValueThreshold.Read) & ","
         ' The first five sensor zero values fill LEL_ZERO through VOL_ZERO in column order.
         ' PPM_ZERO then comes from ShDry.
         For i = 0 To 4
             strSQL = strSQL & logOleDB.Val2SqlStr(ZeroCalibration.Read.SensorValue(i)) & ","
         Next
-        strSQL = strSQL & logOleDB.Val2SqlStr(ShDry.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(ShDry.Read) & ","
         For i = 0 To 4
             ' The last span value has no trailing comma, so the value list closes cleanly before
             ' ")".
@@ -279,7 +279,7 @@ Partial Public Class GX2012
         ' splitting on the same character.
         strSQL = strSQL & logOleDB.Val2SqlStr(UserList2Csv(vbTab)) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(StationList2Csv(vbTab)) & ","
-        strSQL = strSQL & logOleDB.Val2SqlStr(HcTableNo.Read()) & ","
+        strSQL = strSQL & logOleDB.Val2SqlStr(HcTableNo.Read) & ","
         strSQL = strSQL & logOleDB.Val2SqlStr(HcTable2Csv(vbTab))
         strSQL = strSQL & ")"
         logOleDB.ExecuteSql(strSQL)

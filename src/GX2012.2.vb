@@ -384,7 +384,7 @@ Partial Public Class GX2012
 
             If rtnCode <> RTNTYPE.SUCCESS Then Return rtnCode
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
 
                 ' Each sensor field is five characters followed by a comma, so sensor si starts at
                 ' 10 + (si - 1) * 6. Sensor 1 starts at 10 and sensor 3 at 22. Trim strips the
@@ -458,7 +458,7 @@ Partial Public Class GX2012
 
             ' Values are parsed back from the verified reply rather than copied from sensorValue,
             ' so Read holds what the device returned.
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_FirstAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -491,7 +491,7 @@ Partial Public Class GX2012
 
             If rtnCode <> RTNTYPE.SUCCESS Then Return rtnCode
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_SecondAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -545,7 +545,7 @@ Partial Public Class GX2012
 
             Loop
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_SecondAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
 
@@ -578,7 +578,7 @@ Partial Public Class GX2012
 
             If rtnCode <> RTNTYPE.SUCCESS Then Return rtnCode
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_STELAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -632,7 +632,7 @@ Partial Public Class GX2012
 
             Loop
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_STELAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -664,7 +664,7 @@ Partial Public Class GX2012
 
             If rtnCode <> RTNTYPE.SUCCESS Then Return rtnCode
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_TWAAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -719,7 +719,7 @@ Partial Public Class GX2012
 
             Loop
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_TWAAlarm.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -751,7 +751,7 @@ Partial Public Class GX2012
 
             If rtnCode <> RTNTYPE.SUCCESS Then Return rtnCode
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_AutoCALDensity.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next
@@ -806,7 +806,7 @@ Partial Public Class GX2012
 
             Loop
 
-            For si = 1 To SensorCmdCount
+            For si As Integer = 1 To SensorCmdCount
                 rv = revCode.Substring(10 + (si - 1) * 6, 5).Trim
                 m_AutoCALDensity.Read.SensorValue(si - 1) = g_ClsOther.CheckToGasValuePoint(True, rv, m_Point.Read.Point(si - 1))
             Next

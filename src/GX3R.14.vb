@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports System.Runtime.InteropServices
+Imports DockingE2.General
 Imports BitStructure
 Imports DockingE2.BaseCommunication.StructureCommandResponse
 Imports DockingE2.BaseCommunication.StructureCommand

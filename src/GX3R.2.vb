@@ -94,11 +94,11 @@ Partial Public Class GX3R
                     ' first slot is O2, the second is Canister, and the rest are Gas.
                     Select Case i - 1
                         Case 0
-                            m_SensorType.Read.Type(i - 1) = SensorType.O2
+                            m_SensorType.Read.Type(i - 1) = SensorTypes.O2
                         Case 1
-                            m_SensorType.Read.Type(i - 1) = SensorType.Canister
+                            m_SensorType.Read.Type(i - 1) = SensorTypes.Canister
                         Case Else
-                            m_SensorType.Read.Type(i - 1) = SensorType.Gas
+                            m_SensorType.Read.Type(i - 1) = SensorTypes.Gas
                     End Select
                 End If
 

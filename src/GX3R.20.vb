@@ -263,7 +263,7 @@ Partial Public Class GX3R
 
     Private Sub Insert_ids(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As OleDbCon, ByVal GetTime As DateTime)
         Dim strSql As String
-        Dim rdrTmp As OleDb.OleDbDataReader
+        Dim rdrTmp As System.Data.Common.DbDataReader
         Dim strNote As String = ""
         Dim strOperator As String = ""
 

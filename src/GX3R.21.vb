@@ -96,7 +96,7 @@ Partial Public Class GX3R
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(SDMSnoBump(i - 1)) & ","
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(MainteDate(i - 1)) & ","
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(PartsDate(i - 1)) & ","
-				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(Channel(i - 1)) & ","
+				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(CalGroup(i - 1)) & ","
 				' The last value of a used slot is its 1-based slot number i.
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(i) & IIf(i < SensorCmdCount, ",", "")
 			Else
@@ -135,7 +135,7 @@ Partial Public Class GX3R
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(SDMSnoBump(i - 1)) & ","
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(MainteDate(i - 1)) & ","
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(PartsDate(i - 1)) & ","
-				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(Channel(i - 1)) & ","
+				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(CalGroup(i - 1)) & ","
 				' An unused slot gets 0 here instead of its slot number.
 				sqlcmd = sqlcmd & logOleDB.Val2SqlStr(0) & IIf(i < SensorCmdCount, ",", "")
 			End If

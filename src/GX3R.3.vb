@@ -40,7 +40,7 @@ Partial Public Class GX3R
             ' tested only after an echo mismatch. A transport error ends it at once without retry.
             ' A reply shorter than 10 + dat.Length characters throws and returns err_other.
             Do
-                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
                 If nRet <> ErrorCodeTypes.NormalEnd Then
                     'DOWNLOADエラー
                     TWAAlarmWrite = nRet
@@ -100,7 +100,7 @@ Partial Public Class GX3R
             ' values.
             dat = "0"
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitAlarmRead = nRet
@@ -115,7 +115,7 @@ Partial Public Class GX3R
             Next i
             'Alarm上限濃度
             dat = "1"
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitAlarmRead = nRet
@@ -153,7 +153,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = "0"
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitSTELRead = nRet
@@ -167,7 +167,7 @@ Partial Public Class GX3R
             'STEL上限濃度
 
             dat = "1"
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitSTELRead = nRet
@@ -205,7 +205,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = "0"
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitTWARead = nRet
@@ -218,7 +218,7 @@ Partial Public Class GX3R
             Next i
             'TWA上限濃度
             dat = "1"
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitTWARead = nRet
@@ -249,7 +249,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 AutoCALDensityRead = nRet
@@ -299,7 +299,7 @@ Partial Public Class GX3R
             Dim res As String = ""
             retryCounter = 1
             Do
-                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
                 If nRet <> ErrorCodeTypes.NormalEnd Then
                     'DOWNLOADエラー
                     AutoCALDensityWrite = nRet
@@ -361,7 +361,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = "0"
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitCalConsRead = nRet
@@ -374,7 +374,7 @@ Partial Public Class GX3R
             Next i
             'Cal Cons 上限濃度
             dat = "1"
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LimitCalConsRead = nRet
@@ -395,7 +395,7 @@ Partial Public Class GX3R
     ''' Index must lie within m_CalGroup. Entries hold the last successful read or echoed write, or
     ''' 0 after a failed read.
     ''' </summary>
-    Default ReadOnly Property CalGroup(ByVal Index As Integer) As Integer
+    ReadOnly Property CalGroup(ByVal Index As Integer) As Integer
         Get
             Return (m_CalGroup(Index))
         End Get
@@ -420,7 +420,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 CalGroupRead = nRet
@@ -460,7 +460,7 @@ Partial Public Class GX3R
                 stx = ","
             Next i
             Do
-                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat2, CStr(Chr(EOT)), res, 10, "02")
+                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat2, CStr(EOT), res, 10, "02")
                 If nRet <> ErrorCodeTypes.NormalEnd Then
                     'DOWNLOADエラー
                     CalGroupWrite = nRet
@@ -509,7 +509,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 LastCalibrationRead = nRet
@@ -558,7 +558,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 SDMSnoRead = nRet
@@ -591,7 +591,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
 
@@ -651,7 +651,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 SDMSnoBumpRead = nRet
@@ -686,7 +686,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 MainteDateRead = nRet
@@ -727,7 +727,7 @@ Partial Public Class GX3R
                 stx = ","
             Next i
             Do
-                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat2, CStr(Chr(EOT)), res, 10, "02")
+                nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat2, CStr(EOT), res, 10, "02")
                 If nRet <> ErrorCodeTypes.NormalEnd Then
                     'DOWNLOADエラー
                     MainteDateWrite = nRet
@@ -769,7 +769,7 @@ Partial Public Class GX3R
             Dim cmd2 As String = "R"
             dat = ""
             Dim res As String = ""
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 ZeroCalibrationRead = nRet
@@ -816,7 +816,7 @@ Partial Public Class GX3R
             Dim res As String = ""
             ' This write has no echo check and no retry, so success means only that the command
             ' round trip completed.
-            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(Chr(EOT)), res, 10, "02")
+            nRet = MakeCmdStrAndSendCmdStr(CmdCode, cmd2, dat, CStr(EOT), res, 10, "02")
             If nRet <> ErrorCodeTypes.NormalEnd Then
                 'DOWNLOADエラー
                 ZeroCalibrationWrite = nRet

@@ -1,4 +1,3 @@
-Imports Interop.JRO
 Imports System.Management
 Imports System.Drawing.Printing
 

@@ -76,7 +76,7 @@ Partial Public Class LogHeader
             m_frmCertificate.judgeChange(0)
 
             Dim OleDbCon As OleDbCon = Nothing
-            Dim rs As OleDbDataReader
+            Dim rs As System.Data.Common.DbDataReader
             Dim strSql As String
 
             Dim flgInsert As Boolean = False

@@ -23,7 +23,7 @@ Partial Public Class LogHeader
 
         Try
 
-            Dim rs As OleDb.OleDbDataReader
+            Dim rs As System.Data.Common.DbDataReader
 
 
             con = New OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10)

@@ -103,8 +103,8 @@ Partial Public Class frmConfig
         Dim OleDBCon_Dst As General.OleDbCon = Nothing
 
         Try
-            Dim datReader As OleDb.OleDbDataReader = Nothing
-            Dim datReader_Org As OleDb.OleDbDataReader = Nothing
+            Dim datReader As System.Data.Common.DbDataReader = Nothing
+            Dim datReader_Org As System.Data.Common.DbDataReader = Nothing
 
             Dim blnHave As Boolean
             Dim blnAnother As Boolean
@@ -625,7 +625,7 @@ Partial Public Class frmConfig
         Return 0
     End Function
 
-    Private Sub DataReaderToOleDbWithNewID(ByVal tblName As String, ByVal datReader As OleDb.OleDbDataReader, ByVal dstOleDB As General.OleDbCon, ByVal idAry As ArrayList, ByVal offsetID As Integer)
+    Private Sub DataReaderToOleDbWithNewID(ByVal tblName As String, ByVal datReader As System.Data.Common.DbDataReader, ByVal dstOleDB As General.OleDbCon, ByVal idAry As ArrayList, ByVal offsetID As Integer)
         While datReader.Read
 
             Dim valDelimeter As String

@@ -22,7 +22,7 @@ Partial Public Class frmConfig
     ''' <param name="datReader">DataReader</param>
     ''' <param name="dstOleDB">OleDB 연결 정보 클래스</param>
     ''' <param name="idAry">중복 방지를 위한 ID 배열</param>
-    Private Sub DataReaderToOleDbWithNewSEQ(tblName As String, datReader As OleDbDataReader, dstOleDB As General.OleDbCon _
+    Private Sub DataReaderToOleDbWithNewSEQ(tblName As String, datReader As System.Data.Common.DbDataReader, dstOleDB As General.OleDbCon _
                                             , idAry As ArrayList, relno As Integer)
         Dim i As Integer
 
@@ -108,7 +108,7 @@ Partial Public Class frmConfig
         ' whose SEQNO is 0.
         CheckDuplicate = 0
 
-        Dim rs As OleDbDataReader
+        Dim rs As System.Data.Common.DbDataReader
 
         ' Check the duplicate data and ignore the data
         Dim strSQL As String = "Select SEQNO From Log_Head Where "
@@ -505,7 +505,7 @@ Partial Public Class frmConfig
             srcOleDB = New General.OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10)
 
             Dim csvFileName As String
-            Dim datReader As OleDbDataReader
+            Dim datReader As System.Data.Common.DbDataReader
 
             ' IDS
             Dim sqlStr As String = "SELECT * FROM IDS WHERE"
@@ -763,7 +763,7 @@ Partial Public Class frmConfig
     ''' </summary>
     ''' <param name="datReader">DataReader</param>
     ''' <param name="fileName">CSV file name</param>
-    Private Sub DataReaderToCSV(datReader As OleDbDataReader, fileName As String)
+    Private Sub DataReaderToCSV(datReader As System.Data.Common.DbDataReader, fileName As String)
 
         ' FileMode.Create replaces an existing file of the same name.
         Dim fs As New FileStream(fileName, FileMode.Create)

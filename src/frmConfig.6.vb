@@ -23,7 +23,7 @@ Partial Public Class frmConfig
             fl_orgOleDb = New General.OleDbCon(g_Setting.DataLocation, "<database-password>", 1000, 10)
 
             Dim fl_sql As String
-            Dim fl_dr As System.Data.OleDb.OleDbDataReader
+            Dim fl_dr As System.Data.Common.DbDataReader
 
             'DeviceList
             fl_sql = "SELECT * FROM IDS WHERE"
@@ -246,7 +246,7 @@ Partial Public Class frmConfig
     End Sub
 
 
-    Private Sub DataReaderToOleDb(ByVal className As String, ByVal datReader As System.Data.OleDb.OleDbDataReader, ByVal dstOleDB As General.OleDbCon)
+    Private Sub DataReaderToOleDb(ByVal className As String, ByVal datReader As System.Data.Common.DbDataReader, ByVal dstOleDB As General.OleDbCon)
         Dim fl_sql As String
         Dim i As Integer
         Dim fl_comma As String
@@ -400,7 +400,7 @@ Partial Public Class frmConfig
                     Dim folderName As String
                     folderName = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend"
 
-                    Dim fl_dr As System.Data.OleDb.OleDbDataReader = fl_orgOleDb.SelectSql("SELECT DISTINCT FOLDERID, [NAMES], SERIALNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ")
+                    Dim fl_dr As System.Data.Common.DbDataReader = fl_orgOleDb.SelectSql("SELECT DISTINCT FOLDERID, [NAMES], SERIALNO FROM LOG_HEAD WHERE SERIALNO IN (" & serialNoStr & ") AND FOLDERID <> '-----' ")
                     While fl_dr.Read
                         If Dir(folderName & "\" & fl_dr.GetValue(2), FileAttribute.Directory) <> "" Then
                             My.Computer.FileSystem.DeleteDirectory(folderName & "\" & fl_dr.GetValue(2), FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -424,14 +424,14 @@ Partial Public Class frmConfig
         Dim fl_lvItem As ListViewItem
         Dim fl_col As Short
         Dim fl_orgOleDb As General.OleDbCon = Nothing
-        Dim fl_dr As System.Data.OleDb.OleDbDataReader
+        Dim fl_dr As System.Data.Common.DbDataReader
         Dim fl_boardType As Object
 
         Try
             fl_orgOleDb = New General.OleDbCon(g_Setting.DataLocation, "<database-password>", 1000, 10)
 
             fl_SQL = "SELECT IDS.SERIALNO, MODEL, STATION, USER,"
-            fl_SQL &= " LOAD_DATE, NOTE, ID"
+            fl_SQL &= " LOAD_DATE, NOTE, IDS.ID"
             fl_SQL &= " FROM IDS ,"
             fl_SQL &= " (SELECT MAX(T1.ID) AS ID, T1.SERIALNO"
             fl_SQL &= "  FROM IDS AS T1 INNER JOIN (SELECT SERIALNO, MAX(LOAD_DATE) AS MAX_LOAD_DATE FROM IDS GROUP BY SERIALNO) AS T2 ON T1.LOAD_DATE = T2.MAX_LOAD_DATE GROUP BY T1.SERIALNO) AS T"

@@ -408,9 +408,7 @@ Partial Public Class frmDevice3R
 
     Private Sub StationUserChrCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
-        ' Typing is filtered by g_ClsOther.CheckE2Chr, so changes to this form's CheckE2Chr do not
-        ' affect the keys accepted here.
-        If g_ClsOther.CheckE2Chr(Asc(e.KeyChar), True, True) Then
+        If CheckE2Chr(Asc(e.KeyChar), True, True) Then
             ' A name of 16 characters is full, and any key except backspace (code 8) is dropped.
             ' The length counts the whole text, so typing over a selection is also refused at 16.
             If Len(sender.text()) > 15 And Asc(e.KeyChar) <> 8 Then

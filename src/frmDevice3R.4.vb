@@ -153,7 +153,7 @@ Partial Public Class frmDevice3R
 #Region " Private "
 
     Private Sub initTableData()
-        Dim dr As OleDb.OleDbDataReader
+        Dim dr As System.Data.Common.DbDataReader
         Dim cn As General.OleDbCon = Nothing
 
         Try
@@ -206,7 +206,7 @@ Partial Public Class frmDevice3R
 
 
     Private Sub initSensor()
-        Dim dr As OleDb.OleDbDataReader
+        Dim dr As System.Data.Common.DbDataReader
         Dim cn As General.OleDbCon = Nothing
 
 

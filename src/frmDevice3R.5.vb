@@ -11,7 +11,7 @@ Partial Public Class frmDevice3R
     ''' failure is logged and shown as Message000, and the connection is still released.
     ''' </summary>
     Private Sub RefreshDevice()
-        Dim drData As OleDbDataReader
+        Dim drData As System.Data.Common.DbDataReader
         Dim oleC As General.OleDbCon = Nothing
         Dim strErrMsg As String, sqlFROM As String
         Dim nGTV As Integer

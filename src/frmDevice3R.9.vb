@@ -388,7 +388,7 @@ Partial Public Class frmDevice3R
     Private Sub txtSerialNo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSerialNo.KeyPress
         '//現在の文字の入力を一端キャンセル
         With g_ClsOther
-            If .CheckE2Chr(Asc(e.KeyChar), False, False) = True Then
+            If CheckE2Chr(Asc(e.KeyChar), False, False) = True Then
                 ' Len > 19 means 20 characters are already there, so a 21st is dropped. The length
                 ' limit does not block backspace (code 8).
                 If Len(sender.text) > 19 And Asc(e.KeyChar) <> 8 Then         '//19文字以上,バックスペース以外なら
@@ -408,7 +408,7 @@ Partial Public Class frmDevice3R
 
     Private Sub txtStationUser_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtUserID.KeyPress, txtStationID.KeyPress
         With g_ClsOther
-            If .CheckE2Chr(Asc(e.KeyChar), True, True) = True Then
+            If CheckE2Chr(Asc(e.KeyChar), True, True) = True Then
                 ' User and station IDs stop at 16 characters. CheckE2Chr gets different flags here
                 ' than for the serial number.
                 If Len(sender.text) > 15 And Asc(e.KeyChar) <> 8 Then         '//15文字以上,バックスペース以外なら

@@ -6,7 +6,7 @@ Partial Public Class frmLog
         Dim dbCon As General.OleDbCon = Nothing
         ' A node must be selected, or FullPath throws here.
         Dim strSearch As String = tvwHistory.SelectedNode.FullPath
-        Dim dataReader As OleDbDataReader
+        Dim dataReader As System.Data.Common.DbDataReader
         Dim intCh As Short
         Dim lvwItem As ListViewItem
         Dim i As Short

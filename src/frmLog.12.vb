@@ -14,7 +14,7 @@ Partial Public Class frmLog
         'DB Obj
         Dim dbObj As OleDbCon = Nothing
 
-        Dim rs As OleDbDataReader
+        Dim rs As System.Data.Common.DbDataReader
         Dim sState As String
 
         Dim iIndex As Short

@@ -38,7 +38,7 @@ Partial Public Class frmLog
 		Dim tnParentNode As TreeNode
 
         Dim strWhere As String
-        Dim drSeqNo As OleDbDataReader
+        Dim drSeqNo As System.Data.Common.DbDataReader
         Dim strComma As String
         Dim TmpString As String
         Dim lngTmpIndex As Integer

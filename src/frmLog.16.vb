@@ -50,7 +50,7 @@ Partial Public Class frmLog
         Dim i As Boolean
 
         Dim Columncount As Integer
-        Dim mydataset As System.Data.OleDb.OleDbDataReader
+        Dim mydataset As System.Data.Common.DbDataReader
         Dim datestart As String
 
         Dim myNodeCollection As System.Windows.Forms.TreeNodeCollection
@@ -874,17 +874,17 @@ Partial Public Class frmLog
                     olecon.ExecuteSql(mySQL)
 
                     mySQL = "DELETE"
-                    mySQL &= " FROM CHISTRORY"
+                    mySQL &= " FROM CHISTORY"
                     mySQL &= " WHERE "
-                    mySQL &= " AND DATES >= #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1), "s").Substring(0, 10) &
+                    mySQL &= " DATES >= #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1), "s").Substring(0, 10) &
                         "# AND DATES < #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                     mySQL &= " AND CAL_DATE_PC = #12/31/1899#"
                     olecon.ExecuteSql(mySQL)
 
                     mySQL = "DELETE"
-                    mySQL &= " FROM CHISTRORY"
+                    mySQL &= " FROM CHISTORY"
                     mySQL &= " WHERE "
-                    mySQL &= " AND CAL_DATE_PC >= #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1), "s").Substring(0, 10) &
+                    mySQL &= " CAL_DATE_PC >= #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1), "s").Substring(0, 10) &
                         "# AND CAL_DATE_PC < #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                     mySQL &= " AND CAL_DATE_PC <> #12/31/1899#"
                     olecon.ExecuteSql(mySQL)
@@ -892,14 +892,14 @@ Partial Public Class frmLog
                     mySQL = "DELETE"
                     mySQL &= " FROM BUMP"
                     mySQL &= " WHERE DATES >= #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1), "s").Substring(0, 10) &
-                        "# AND TEST_DATE < #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+                        "# AND DATES < #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                     mySQL &= " AND DATE_PC = #12/31/1899#"
                     olecon.ExecuteSql(mySQL)
 
                     mySQL = "DELETE"
                     mySQL &= " FROM BUMP"
                     mySQL &= " WHERE DATE_PC >= #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1), "s").Substring(0, 10) &
-                        "# AND TEST_DATE < #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
+                        "# AND DATE_PC < #" & Format(New Date(CInt(mySearchKey.Substring(0, 4)), CInt(mySearchKey.Substring(5, 2)), 1).AddMonths(1), "s").Substring(0, 10) & "#"
                     mySQL &= " AND DATE_PC <> #12/31/1899#"
                     olecon.ExecuteSql(mySQL)
 

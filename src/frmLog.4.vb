@@ -19,7 +19,7 @@ Partial Public Class frmLog
     ''' </summary>
     Private Sub RefreshHistoryTree()
         Dim cnMain As General.OleDbCon = Nothing
-        Dim clrMain As OleDb.OleDbDataReader
+        Dim clrMain As System.Data.Common.DbDataReader
         Dim strCol As String
         Dim intCol As Integer
         Dim nodeMain As TreeNode

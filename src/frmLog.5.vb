@@ -16,7 +16,7 @@ Partial Public Class frmLog
         Dim strPath As String 'ディレクトリーツリーのパス
         Dim nHistoryType As Integer '履歴タイプ
 
-        Dim rs As OleDbDataReader
+        Dim rs As System.Data.Common.DbDataReader
 
         Dim snx As String
         Dim objX As ListViewItem

@@ -53,7 +53,7 @@ Partial Public Class frmLog
 			If byteOD(tmp + 1) <> byteD(tmp + 1) Then ReDim Preserve chgDat(cnt) : chgDat(cnt) = "gas" & i + 1 & " SUBCOMB" & vbTab & byteD(tmp + 1) : cnt += 1
 
 			' The full byte is shown as eight binary digits. Example: 0x32 gives 00110010.
-			If byteOD(tmp + 2) <> byteD(tmp + 2) Then ReDim Preserve chgDat(cnt) : chgDat(cnt) = "gas" & i + 1 & " 単位・小数桁" & vbTab & VB.Right("00000000" & Dec2Bin(byteD(tmp + 2)), 8) : cnt += 1
+			If byteOD(tmp + 2) <> byteD(tmp + 2) Then ReDim Preserve chgDat(cnt) : chgDat(cnt) = "gas" & i + 1 & " 単位・小数桁" & vbTab & VB.Right("00000000" & g_ClsOther.Dec2Bin(byteD(tmp + 2)), 8) : cnt += 1
 			
 			'' 小数点桁数
 			Dim iKeta As Integer

@@ -62,69 +62,6 @@ Partial Public Class frmLog
 #End Region
     '--------------------------------------------------------------------------------
     '--------------------------------------------------------------------------------
-    ' Dec2Bin     - 10進数を2進数に変換する
-    '--------------------------------------------------------------------------------
-    ' hexNum      : Int    : I : 10進数の値
-    ' Dec2Bin     : String : R : 2進数に変換された値　文字列
-    '--------------------------------------------------------------------------------
-#Region "Dec2Bin"
-    ''' <summary>
-    ''' Dec2Bin     - 10進数を2進数に変換する
-    ''' </summary>
-    ''' <param name="hexNum">10進数の値</param>
-    ''' <returns>2進数に変換された値</returns>
-    ''' <remarks></remarks>
-    Public Function Dec2Bin(ByVal hexNum As Integer) As String
-
-
-        Dec2Bin = ""
-
-        ' Zero or a negative value skips the loop and returns "". For example, 6 gives "110".
-        Do While hexNum > 0
-            If hexNum Mod 2 = 0 Then
-                Dec2Bin = "0" + Dec2Bin
-            Else
-                Dec2Bin = "1" + Dec2Bin
-            End If
-            hexNum = Int(hexNum / 2)
-        Loop
-
-    End Function
-
-#End Region
-    '--------------------------------------------------------------------------------
-    '--------------------------------------------------------------------------------
-    ' Bin2Dec     - 2進数を10進数に変換する
-    '--------------------------------------------------------------------------------
-    ' binStr      : String : I : 2進数
-    ' Bin2Dec     : Int    : R : 10進数
-    '--------------------------------------------------------------------------------
-#Region "Bin2Dec"
-    ''' <summary>
-    ''' Bin2Dec     - 2進数を10進数に変換する
-    ''' </summary>
-    ''' <param name="binStr">2進数</param>
-    ''' <returns>10進数</returns>
-    ''' <remarks></remarks>
-    Public Function Bin2Dec(ByVal binStr As String) As Integer
-
-        Dim i As Integer, ln As Integer
-
-        Bin2Dec = 0
-        ln = Len(binStr)
-        ' Any character other than "1" counts as 0, so "1x1" gives 5 and "" gives 0. Past 31
-        ' significant bits the doubling overflows Integer.
-        For i = 1 To ln
-            Bin2Dec = Bin2Dec * 2
-            If Mid(binStr, i, 1) = "1" Then
-                Bin2Dec = Bin2Dec + 1
-            End If
-        Next i
-    End Function
-
-#End Region
-    '--------------------------------------------------------------------------------
-    '--------------------------------------------------------------------------------
     ' LogFile データの文字列化
     '--------------------------------------------------------------------------------
 #Region "logStr"
@@ -136,7 +73,7 @@ Partial Public Class frmLog
     ''' <param name="ln">長さ</param>
     ''' <returns>文字列</returns>
     ''' <remarks></remarks>
-    Public Function logStr(ByVal vData As Byte(), ByVal st As Integer, ByVal ln As Integer) As String
+    Public Shared Function logStr(ByVal vData As Byte(), ByVal st As Integer, ByVal ln As Integer) As String
 
         Dim i As Integer
         ' st + ln must stay inside vData, or indexing throws. ln = 0 makes an empty buffer and
@@ -168,7 +105,7 @@ Partial Public Class frmLog
 
         ' DBオープン処理
         Dim con As OleDbCon = Nothing
-        Dim dbr As OleDbDataReader
+        Dim dbr As System.Data.Common.DbDataReader
 
         Try
 

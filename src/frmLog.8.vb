@@ -22,7 +22,7 @@ Partial Public Class frmLog
         Dim Fail As Boolean = False
         Dim NodePath As String = tvwHistory.SelectedNode.FullPath
         Dim Judge As String = lvwHistory.SelectedItems(0).SubItems(6).Text
-        Dim OleDbReader As OleDbDataReader
+        Dim OleDbReader As System.Data.Common.DbDataReader
         Dim iRec As Integer
         Dim iLastCol As Short
         Dim confirmYN As Integer

@@ -26,7 +26,7 @@ Partial Public Class frmLog
         'データベースオブジェクトの定義
         Dim Sql As String
 
-        Dim Reader As System.Data.OleDb.OleDbDataReader
+        Dim Reader As System.Data.Common.DbDataReader
 
         Dim tmpStr As String
         Dim dblData As Single
@@ -321,7 +321,7 @@ Partial Public Class frmLog
                         'AlarmCheckテーブルのデータから判定を画面に設定する
                         seriaNo = Reader.GetValue(Reader.GetOrdinal("SERIALNO"))
 
-                        Dim readerAlarm As System.Data.OleDb.OleDbDataReader
+                        Dim readerAlarm As System.Data.Common.DbDataReader
 
                         ' Single quotes in the serial are doubled so they stay inside the string
                         ' literal. The date is written between # signs in LocaleDateFormat, as the

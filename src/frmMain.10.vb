@@ -1,5 +1,6 @@
 Option Strict Off
 Option Explicit On
+Option Infer On
 
 Imports VB = Microsoft.VisualBasic
 Imports System.Drawing.Imaging

@@ -123,7 +123,7 @@ Partial Public Class frmMain
     ''' Also catches exceptions thrown by ManualBump's cover lever read, such as a string shorter
     ''' than three characters.
     ''' </summary>
-    Private Sub btnBump_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnBump_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBump.Click
         Try
             ManualBump()
         Catch ex As Exception

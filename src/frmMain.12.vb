@@ -1,5 +1,6 @@
 Option Strict Off
 Option Explicit On
+Option Infer On
 Imports DockingE2.General.Common
 Imports DockingE2.General
 

@@ -28,7 +28,7 @@ Partial Public Class frmMain
         Dim m_after As Single
         Dim Lower As Single
         Dim Upper As Single
-        Dim ORACMSRs As OleDbDataReader
+        Dim ORACMSRs As System.Data.Common.DbDataReader
         Dim SQL As String
         Dim dt As Date
         Try
@@ -346,7 +346,7 @@ Partial Public Class frmMain
                             dev.err = ERR_COMMAND
                             Err.Raise(ERR_DEVICE_COMMAND, , Messe)
                         End If
-                        remain = RemainAirRefresh(cylinderCnt, frmMain.EnumStatus.BUMP)
+                        remain = RemainAirRefresh(cylinderCnt, BaseDevice.EnumStatus.Bump)
                     Else
                         remain = True
                     End If

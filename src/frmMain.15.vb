@@ -36,9 +36,8 @@ Partial Public Class frmMain
                 objCradle.Confirm = False
             Next
 
-            mgntSearch = New Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice")
-            For Each mgntObj In mgntSearch.Get
-                pnpID = CStr(mgntObj("Dependent")).ToUpper
+            For Each dependent As String In UsbDependents()
+                pnpID = dependent.ToUpper
                 ' InStr gives a 1-based position, or 0 when the text is absent. "If i" treats any
                 ' nonzero value as True.
                 i = InStr(pnpID, "\VID_0403+PID_6001+")
@@ -49,6 +48,16 @@ Partial Public Class frmMain
                     DeviceID = Mid(DeviceID, 1, Len(DeviceID) - 1)
                     key = "SYSTEM\CurrentControlSet\Enum\FTDIBUS\" + DeviceID + "\Device Parameters"
                 End If
+                ' The other five models are USB devices under the ids their ConfirmCommPort looks for.
+                For Each usbID As String In New String() {"\VID_23B1&PID_0003\", "\VID_23B1&PID_0004\", "\VID_23B1&PID_0005\", "\VID_23B1&PID_0006\", "\DUMMYE2\"}
+                    If i = 0 Then
+                        i = InStr(pnpID, usbID)
+                        If i Then
+                            DeviceID = Mid(pnpID, i, Len(pnpID) - i)
+                            key = "SYSTEM\CurrentControlSet\Enum\USB\" + DeviceID + "\Device Parameters"
+                        End If
+                    End If
+                Next
                 If i Then
                     rkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key)
                     If Not rkey Is Nothing Then
@@ -66,14 +75,24 @@ Partial Public Class frmMain
                                         If Not FTDIisSDM(serialno) Then
                                             Continue For
                                         End If
-                                        cradleList = New CradleGX3R(serialno)
-                                        cradleList.DeviceID = DeviceID
-                                        cradleList.Confirm = True
-                                        g_Cradles.Add(cradleList)
-
-                                        message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message625"), cradleList.CommPort, "", "")
-                                        WriteLogList(1, message)
+                                        objCradle = New CradleGX3R(serialno)
+                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0003\") Then
+                                        objCradle = New CradleGX2012(serialno)
+                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0004\") Then
+                                        objCradle = New CradleGX2009(serialno)
+                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0005\") Then
+                                        objCradle = New CradleCX2(serialno)
+                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0006\") Then
+                                        objCradle = New Cradle03(serialno)
+                                    Else
+                                        objCradle = New CradleEAGLE2(serialno)
                                     End If
+                                    objCradle.DeviceID = DeviceID
+                                    objCradle.Confirm = True
+                                    g_Cradles.Add(objCradle)
+
+                                    message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message625"), objCradle.CommPort, "", "")
+                                    WriteLogList(1, message)
                                 Else
                                     objCradle.Confirm = True
                                 End If
@@ -502,7 +521,7 @@ Partial Public Class frmMain
 
     Private Function LeastCalDate(ByVal serialno As String) As Date
         Dim objcon As DockingE2.General.OleDbCon = Nothing
-        Dim dr As OleDb.OleDbDataReader
+        Dim dr As System.Data.Common.DbDataReader
         Dim cmd As String
         Dim LoadDate As Date
         Dim i As Integer

@@ -46,7 +46,7 @@ Partial Public Class frmMain
             sqlStr &= " FROM IDS "
             sqlStr &= " WHERE SERIALNO = " & dbCon.Val2SqlStr(serialno) & " GROUP BY MODEL,ID"
 
-            Dim dr As OleDbDataReader = dbCon.SelectSql(sqlStr)
+            Dim dr As System.Data.Common.DbDataReader = dbCon.SelectSql(sqlStr)
 
             ' Each MODEL/ID pair for the serial forms its own row, and only the last row read is
             ' kept. With no rows, model stays empty, so the reminder lookup is skipped.
@@ -111,7 +111,7 @@ Partial Public Class frmMain
             End If
         End Try
     End Function
-    Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrint.Click
         Try
 
             Dim confirmMsgStr As String = g_ClsAppMessage.GetMessage("Message037")
@@ -166,7 +166,7 @@ Partial Public Class frmMain
     '******************************************************************************
     '機能：リストの保存イベントハンドラー
     '******************************************************************************
-    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Try
 
             Dim sfd As New SaveFileDialog()
@@ -203,7 +203,7 @@ Partial Public Class frmMain
     '******************************************************************************
     '機能：クリップボードの保存イベントハンドラー
     '******************************************************************************
-    Private Sub btnClipBoard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnClipBoard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClipBoard.Click
         Try
             Dim msInfo As MemoryStream = MakeDeviceListStream(vbTab)
             Dim srInfo As New StreamReader(msInfo)
@@ -527,9 +527,9 @@ Partial Public Class frmMain
     End Property
     Private Sub SetPortSignal_(ByVal isOn As Boolean)
         If isOn = True Then
-            sigPort.Status = Signal.EnumSignal.GREEN
+            sigPort.Signal = Signal.EnumSignal.GREEN
         Else
-            sigPort.Status = Signal.EnumSignal.OFF
+            sigPort.Signal = Signal.EnumSignal.OFF
         End If
 
     End Sub

@@ -175,7 +175,7 @@ Partial Public Class frmMain
         Me.MinimizeBox = False
     End Sub
 
-    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If e.KeyCode = Keys.F5 Then
             RefreshDeviceList()
         ElseIf e.KeyCode = Keys.D1 Or e.KeyCode = Keys.D2 Then
@@ -510,7 +510,7 @@ Partial Public Class frmMain
     Private Sub checkExpiration()
         Dim dbc As OleDbCon = Nothing
         Dim SQL As String
-        Dim dr As OleDbDataReader
+        Dim dr As System.Data.Common.DbDataReader
         Try
 
             dbc = New OleDbCon(g_SysDataLocation, "<DB_PASSWORD>", 1000, 10)
@@ -555,7 +555,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub lvwDevice_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lvwDevice_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwDevice.SelectedIndexChanged
         Dim bool_Selected As Boolean = False
         Dim bool_Busy As Boolean = False
         Dim bool_Canceled As Boolean = False
@@ -569,7 +569,7 @@ Partial Public Class frmMain
         Exit Sub
     End Sub
 
-    Private Sub btnAlarmCheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnAlarmCheck_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAlarmCheck.Click
         Try
             ManualAlarmCheck()
 

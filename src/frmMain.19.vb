@@ -437,7 +437,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Errors are shown to the user here instead of escaping the menu event handler.
     ''' </summary>
-    Private Sub mniSDMOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mniSDMOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mniSDMOpen.Click
         Try
             Call ShowSDMForm()
         Catch ex As Exception

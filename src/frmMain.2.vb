@@ -254,7 +254,7 @@ Partial Public Class frmMain
                 Dim OxyAlarmLimit As String
                 Dim AlarmPattern As String
                 Dim BeepMode As String
-                Dim dataSql As OleDb.OleDbDataReader
+                Dim dataSql As System.Data.Common.DbDataReader
                 Dim CommPort As String
                 Dim Status As String
                 Dim Address As String

@@ -1,3 +1,4 @@
+Option Infer On
 Imports DockingE2.General
 Imports System.IO.Ports
 
@@ -401,7 +402,7 @@ Partial Public Class frmMain
         Return result
     End Function
 
-    Private Sub mniReload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mniReload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mniReload.Click
         Try
             Dim bSelected As Boolean = False
 

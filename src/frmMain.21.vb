@@ -7,11 +7,6 @@ Imports System.Management
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Structure PrintAttr
-        Public Width As Single
-        Public StrFormat As System.Drawing.StringFormat
-    End Structure
-
     Private structure StructureSolenoidInfo
         Public name As String
         Public solenoidNo As Integer
@@ -101,6 +96,7 @@ Partial Public Class frmMain
         CALIBRATION = 4
         DOWNLOAD = 5
         CANCEL = 6
+        SAMPLING = BUMP
         CLEARLOG = 7
         DISCHARGE = 8
         ALARM_CHECK = 9
@@ -189,7 +185,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Resize
         ' 1041 is the Japanese locale. Only there are the log list and command panel resized, with
         ' a 3-pixel gap between them.
         If Threading.Thread.CurrentThread.CurrentUICulture.CompareInfo.LCID = 1041 Then
@@ -267,3 +263,10 @@ Partial Public Class frmMain
 #End Region
 
 End Class
+
+' Print column layout, shared by the list printouts of frmMain and frmLog.
+Public Structure PrintAttr
+    Public Width As Single
+    Public StrFormat As System.Drawing.StringFormat
+    Public ColumnName As String
+End Structure

@@ -178,7 +178,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region " List View Events "
-    Private Sub lvwDevice_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lvwDevice_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwDevice.DoubleClick
         Try
             ' Double-click always opens forms read-only. Edit mode is only entered when
             ' ShowDeviceForm gets False.
@@ -190,7 +190,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub lvwDevice_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub lvwDevice_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvwDevice.KeyDown
         Try
             If e.KeyCode = Keys.Return Then 'Enter
                 ' Alt+Enter is ignored. Plain Enter opens the selected devices read-only, the same
@@ -467,8 +467,8 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo2012(ByVal serialNo As String) As frmDevice2012
         Dim ofm As Form
         For Each ofm In Me.OwnedForms
-            If TypeOf (ofm) Is frmDevice Then
-                If CType(ofm, frmDevice).txtHeaderSerialNo.Text = serialNo Then
+            If TypeOf (ofm) Is frmDevice2012 Then
+                If CType(ofm, frmDevice2012).txtHeaderSerialNo.Text = serialNo Then
                     Return CType(ofm, frmDevice2012)
                 End If
             End If
@@ -482,8 +482,8 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo2009(ByVal serialNo As String) As frmDevice2009
         Dim ofm As Form
         For Each ofm In Me.OwnedForms
-            If TypeOf (ofm) Is frmDevice Then
-                If CType(ofm, frmDevice).txtHeaderSerialNo.Text = serialNo Then
+            If TypeOf (ofm) Is frmDevice2009 Then
+                If CType(ofm, frmDevice2009).txtHeaderSerialNo.Text = serialNo Then
                     Return CType(ofm, frmDevice2009)
                 End If
             End If
@@ -497,8 +497,8 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNoCX2(ByVal serialNo As String) As frmDeviceCX2
         Dim ofm As Form
         For Each ofm In Me.OwnedForms
-            If TypeOf (ofm) Is frmDevice Then
-                If CType(ofm, frmDevice).txtHeaderSerialNo.Text = serialNo Then
+            If TypeOf (ofm) Is frmDeviceCX2 Then
+                If CType(ofm, frmDeviceCX2).txtHeaderSerialNo.Text = serialNo Then
                     Return CType(ofm, frmDeviceCX2)
                 End If
             End If
@@ -514,8 +514,8 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo03(ByVal serialNo As String) As frmDevice03
         Dim ofm As Form
         For Each ofm In Me.OwnedForms
-            If TypeOf (ofm) Is frmDevice Then
-                If CType(ofm, frmDevice).txtHeaderSerialNo.Text = serialNo Then
+            If TypeOf (ofm) Is frmDevice03 Then
+                If CType(ofm, frmDevice03).txtHeaderSerialNo.Text = serialNo Then
                     Return CType(ofm, frmDevice03)
                 End If
             End If
@@ -529,8 +529,8 @@ Partial Public Class frmMain
     Public Function GetDeviceFormBySerialNo3R(ByVal serialNo As String) As frmDevice3R
         Dim ofm As Form
         For Each ofm In Me.OwnedForms
-            If TypeOf (ofm) Is frmDevice Then
-                If CType(ofm, frmDevice).txtHeaderSerialNo.Text = serialNo Then
+            If TypeOf (ofm) Is frmDevice3R Then
+                If CType(ofm, frmDevice3R).txtHeaderSerialNo.Text = serialNo Then
                     Return CType(ofm, frmDevice3R)
                 End If
             End If

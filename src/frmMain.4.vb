@@ -12,7 +12,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Builds the ListViewItemSorter used in lvwDevice_ColumnClick.
     ''' </summary>
-    Private m_Comp As DockingE2.General.Comparer
+    Private m_Comp As New DockingE2.General.Comparer
 
 #Region " Fields "
     Friend WithEvents mniOpen As System.Windows.Forms.MenuItem
@@ -41,7 +41,7 @@ Partial Public Class frmMain
             Dim iIndex As Integer
             Dim strMessage As String
             Dim sSql As String
-            Dim oDataReaer As OleDbDataReader
+            Dim oDataReaer As System.Data.Common.DbDataReader
             Dim aFiles() As String = Nothing
             Dim ret As DialogResult
             Dim frmPassword As frmPassword
@@ -229,7 +229,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region " Event Handlers "
-    Private Sub mniDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mniDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mniDownload.Click
         Dim strMessage As String
         Try
             Dim cradle As BaseCradle
@@ -289,7 +289,7 @@ Partial Public Class frmMain
             MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
-    Private Sub mniClearLogs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mniClearLogs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mniClearLogs.Click
         Dim strMessage As String
         Try
             Dim cradle As BaseCradle
@@ -343,7 +343,7 @@ Partial Public Class frmMain
             MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
-    Private Sub mniEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mniEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mniEdit.Click
         Dim strMessage As String
         Try
             Dim dvcSelected As BaseDevice
@@ -383,7 +383,7 @@ Partial Public Class frmMain
         End Try
 
     End Sub
-    Private Sub mniPowerOff_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mniPowerOff_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mniPowerOff.Click
         Dim strMessage As String
         Try
             Dim cradle As BaseCradle
@@ -425,7 +425,7 @@ Partial Public Class frmMain
             MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
-    Private Sub mnuMain_Popup(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuMain_Popup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMain.Popup
         Dim strCOMM As String
         Dim bResult As Boolean
         Dim dvcSelected As BaseDevice
@@ -513,10 +513,10 @@ Partial Public Class frmMain
         End Try
 
     End Sub
-    Private Sub mniAutoScroll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mniAutoScroll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mniAutoScroll.Click
         Me.mniAutoScroll.Checked = Not Me.mniAutoScroll.Checked
     End Sub
-    Private Sub lvwDevice_ColumnClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs)
+    Private Sub lvwDevice_ColumnClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvwDevice.ColumnClick
         Try
             sender.BeginUpdate()
             ' The sorter is rebuilt for the clicked column with the negation of the current
@@ -531,7 +531,7 @@ Partial Public Class frmMain
             MessageBox.Show(strMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
-    Private Sub btnCalibration_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCalibration_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCalibration.Click
         Try
             ManualCalibration()
         Catch ex As Exception

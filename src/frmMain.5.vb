@@ -10,10 +10,10 @@ Partial Public Class frmMain
     Friend WithEvents rdoDetails As System.Windows.Forms.RadioButton
 
     Dim m_EnableAutoProcess As Boolean
-    Dim m_LockBGProcess As String
+    Dim m_LockBGProcess As New Object
 
     Dim m_CommandThread As System.Threading.Thread
-    Dim m_selectedDeviceIDAry As ArrayList
+    Dim m_selectedDeviceIDAry As New ArrayList
 
 #Region " Calibration Manual "
 
@@ -284,8 +284,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub StartCalibrationProcess()
-        ' This serialises calibration with any other code locking the same object. SyncLock throws
-        ' if m_LockBGProcess is Nothing.
+        ' This serialises calibration with any other code locking the same object.
         SyncLock m_LockBGProcess
             Dim alarmBase As DateTime
             Dim process As Integer

@@ -566,9 +566,9 @@ Partial Public Class frmMain
 
 
                             'ウォームアップ待機
-                            WarmUpWait(autoSolenoidNo, EnumStatus.CANCEL)
+                            WarmUpWait(autoSolenoidNo, BaseDevice.EnumStatus.Calibration)
                             'ウォームアップ残り時間をゼロクリア
-                            RemainAirRefresh(autoSolenoidNo, EnumStatus.CANCEL)
+                            RemainAirRefresh(autoSolenoidNo, BaseDevice.EnumStatus.Calibration)
 
                             ' Valves 2, 3 and 4 each turn off the other two signals.
                             ' g_Setting.LastGas is updated only for valve 3.

@@ -189,7 +189,7 @@ Partial Public Class frmMain
                                         myDevice.err = -5
                                         Err.Raise(-2147220991, , strErrorMessage)
                                     End If
-                                    readypump = RemainAirRefresh(cylinderCnt, EnumStatus.CANCEL)
+                                    readypump = RemainAirRefresh(cylinderCnt, BaseDevice.EnumStatus.Calibration)
                                 Else
                                     readypump = True
                                 End If
@@ -412,7 +412,7 @@ Partial Public Class frmMain
                                         myDevice.err = -5
                                         Err.Raise(-2147220991, , strErrorMessage)
                                     End If
-                                    readypump = RemainAirRefresh(cylinderCnt, EnumStatus.CANCEL)
+                                    readypump = RemainAirRefresh(cylinderCnt, BaseDevice.EnumStatus.Calibration)
                                 Else
                                     readypump = True
                                 End If
@@ -524,7 +524,7 @@ Partial Public Class frmMain
                                         myDevice.err = -5
                                         Err.Raise(-2147220991, , strErrorMessage)
                                     End If
-                                    readypump = RemainAirRefresh(cylinderCnt, EnumStatus.CANCEL)
+                                    readypump = RemainAirRefresh(cylinderCnt, BaseDevice.EnumStatus.Calibration)
                                 Else
                                     readypump = True
                                 End If
@@ -561,7 +561,7 @@ Partial Public Class frmMain
                                         myDevice.err = -5
                                         Err.Raise(-2147220991, , strErrorMessage)
                                     End If
-                                    readypump = RemainAirRefresh(cylinderCnt, EnumStatus.CANCEL)
+                                    readypump = RemainAirRefresh(cylinderCnt, BaseDevice.EnumStatus.Calibration)
                                     If Not readypump Then
                                         Exit For
                                     End If

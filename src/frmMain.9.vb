@@ -12,7 +12,7 @@ Partial Public Class frmMain
     Friend WithEvents sigSolenoid3 As Signal
     Friend WithEvents sigSolenoid4 As Signal
 
-    Private Function RemainAirRefresh(ByVal cylinderCnt As Integer, ByVal Status As EnumStatus) As Boolean
+    Private Function RemainAirRefresh(ByVal cylinderCnt As Integer, ByVal Status As BaseDevice.EnumStatus) As Boolean
         Dim device As BaseDevice
         Dim flag As Boolean = False
 
@@ -35,7 +35,7 @@ Partial Public Class frmMain
     End Function
 
 #Region "WarmUpWait"
-    Private Sub WarmUpWait(ByVal cylinderCnt As Integer, ByVal Status As EnumStatus)
+    Private Sub WarmUpWait(ByVal cylinderCnt As Integer, ByVal Status As BaseDevice.EnumStatus)
         Dim device As BaseDevice
         Dim n As Integer = 0
         For Each cradle As BaseCradle In g_Cradles
@@ -254,8 +254,8 @@ Partial Public Class frmMain
     Private Function SolenoidSignal_(ByVal Name As String, ByVal sig As Signal.EnumSignal) As Signal.EnumSignal
         Dim s As Signal = g_ClsOther.GetControlByName(pnlSolenoidSignal.Controls, Name)
 
-        SolenoidSignal_ = s.State
-        s.State = sig
+        SolenoidSignal_ = s.Signal
+        s.Signal = sig
     End Function
 
     Public Sub stabirizeWait(ByVal sec As Integer)

@@ -7,7 +7,7 @@ Partial Public Class frmMain
     Friend WithEvents btnPrint As System.Windows.Forms.Button
 #End Region
 
-    Private Sub rdoLargeIcon_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub rdoLargeIcon_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rdoLargeIcon.CheckedChanged
         ' CheckedChanged fires on uncheck too, so only the newly checked button acts.
         If sender.Checked = True Then
             lvwDevice.View = View.LargeIcon
@@ -15,7 +15,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub rdoDetails_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub rdoDetails_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rdoDetails.CheckedChanged
         Dim isChecked As Boolean = sender.Checked = True
         If isChecked Then
             Dim i As Short
@@ -42,11 +42,11 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub chkConnectedDevice_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub chkConnectedDevice_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkConnectedDevice.CheckedChanged
         RefreshDeviceList()
     End Sub
 
-    Private Sub lstLog_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub lstLog_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lstLog.DoubleClick
         MessageBox.Show(lstLog.SelectedItem, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 

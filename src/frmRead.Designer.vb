@@ -20,8 +20,8 @@ Partial Class frmRead
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
     Friend WithEvents List1 As System.Windows.Forms.CheckedListBox
-    Friend WithEvents Dir1 As Microsoft.VisualBasic.Compatibility.VB6.DirListBox
-    Friend WithEvents Drive1 As Microsoft.VisualBasic.Compatibility.VB6.DriveListBox
+    Friend WithEvents Dir1 As System.Windows.Forms.ListBox
+    Friend WithEvents Drive1 As System.Windows.Forms.ComboBox
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
     Friend WithEvents chkAll As System.Windows.Forms.CheckBox
     Friend WithEvents cmdRead As System.Windows.Forms.Button
@@ -33,8 +33,8 @@ Partial Class frmRead
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmRead))
         Me.List1 = New System.Windows.Forms.CheckedListBox()
-        Me.Dir1 = New Microsoft.VisualBasic.Compatibility.VB6.DirListBox()
-        Me.Drive1 = New Microsoft.VisualBasic.Compatibility.VB6.DriveListBox()
+        Me.Dir1 = New System.Windows.Forms.ListBox()
+        Me.Drive1 = New System.Windows.Forms.ComboBox()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
         Me.chkDAT = New System.Windows.Forms.CheckBox()
@@ -61,6 +61,7 @@ Partial Class frmRead
         '
         resources.ApplyResources(Me.Drive1, "Drive1")
         Me.Drive1.FormattingEnabled = True
+        Me.Drive1.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.Drive1.Name = "Drive1"
         '
         'GroupBox1

@@ -3,14 +3,19 @@ Imports System.IO
 Public Class frmRead
 
     Dim m_doNot As Boolean
+    ''' <summary> The folder whose files are listed; Dir1 lists its subfolders, ".." first. </summary>
+    Dim m_Path As String = ""
 
     Private Sub frmRead_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         m_doNot = False
 
         Me.Font = g_Setting.Font
 
-        g_Drive = Microsoft.VisualBasic.Left$(Drive1.Drive, 2) & "\"
-        Drive1.Drive = g_Drive
+        For Each d As DriveInfo In DriveInfo.GetDrives()
+            Drive1.Items.Add(d.Name)
+        Next
+        g_Drive = Drive1.Items(0)
+        Drive1.Text = g_Drive
 
         chkTXT.Checked = g_Setting.frmNetwork_chkTest
         chkDAT.Checked = g_Setting.frmNetwork_chkLog
@@ -65,24 +70,40 @@ Public Class frmRead
 
         On Error GoTo err_handler
         cmdRead.Enabled = False
-        Dir1.Path = Microsoft.VisualBasic.Left$(Drive1.Drive, 2)
+        ShowFolder(Drive1.Text)
         Exit Sub
 
 err_handler:
         ' m_doNot blocks this handler from running again while Drive1 is set back to the last good
         ' drive.
         m_doNot = True
-        Drive1.Drive = g_Drive
+        Drive1.Text = g_Drive
         m_doNot = False
     End Sub
 
-    Private Sub Dir1_Change(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Dir1.Change
+    Private Sub ShowFolder(ByVal path As String)
+        Dir1.Items.Clear()
+        Dir1.Items.Add("..")
+        For Each d As String In Directory.GetDirectories(path)
+            Dir1.Items.Add(IO.Path.GetFileName(d))
+        Next
+        m_Path = path
+        Dir1_Change(Dir1, EventArgs.Empty)
+    End Sub
+
+    Private Sub Dir1_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Dir1.DoubleClick
+        If Dir1.SelectedItem Is Nothing Then Exit Sub
+        Dim folder As String = IO.Path.GetFullPath(IO.Path.Combine(m_Path, CStr(Dir1.SelectedItem)))
+        If Directory.Exists(folder) Then ShowFolder(folder)
+    End Sub
+
+    Private Sub Dir1_Change(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim s As String
         Dim Match As Boolean
 
         ' Dir$ with a path returns the first entry and Dir$() returns the next; an empty string
         ' ends the loop, so an empty folder leaves the list empty.
-        s = Dir$(Dir1.Path & "\")
+        s = Dir$(m_Path & "\")
         List1.Items.Clear()
         Do Until s = ""
             If s <> "." And s <> ".." Then
@@ -122,7 +143,7 @@ err_handler:
 
         ' After this, g_Drive holds the folder path with a trailing backslash, so cmdRead can join
         ' it to a listed file name.
-        g_Drive = Dir1.Path & "\"   'changing made by dir1
+        g_Drive = m_Path & "\"   'changing made by dir1
         chkAll.Checked = False
         ' The list was rebuilt with nothing checked, so Read stays off until an item is checked.
         cmdRead.Enabled = False

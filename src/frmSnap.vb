@@ -1,3 +1,4 @@
+Imports DockingE2.General
 ''' <summary>
 ''' LogID, LogSerialNo, LogModel, LogType and LogSamDate are read in the Load event, so they must be
 ''' set before the form is shown.
@@ -788,7 +789,7 @@ Public Class frmSnap
     Private Sub LeakSnap()
         Dim vSql As String
         Dim vOLEDB As General.OleDbCon = Nothing
-        Dim vSR As OleDb.OleDbDataReader
+        Dim vSR As System.Data.Common.DbDataReader
         Dim vItem As ListViewItem
         Dim vFullScale As String
         Dim vFullScaleNumeric As Boolean
@@ -906,7 +907,7 @@ Public Class frmSnap
     Private Sub NormalSnap()
         Dim vSql As String
         Dim vOLEDB As General.OleDbCon = Nothing
-        Dim vSR As OleDb.OleDbDataReader
+        Dim vSR As System.Data.Common.DbDataReader
         Dim vItem As ListViewItem
         Dim vSubItem As ListViewItem.ListViewSubItem
         Dim vFullScale As String

@@ -48,7 +48,7 @@ Public Class frmStatus
         Dim strName As String
         Dim strCurName As String
         Dim strSQL As String
-        Dim rs As OleDb.OleDbDataReader
+        Dim rs As System.Data.Common.DbDataReader
 
         Dim device As BaseDevice
         Dim mydate As Date

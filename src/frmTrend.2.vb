@@ -361,7 +361,7 @@ Partial Public Class frmTrend
 
         ' Reads the per-sensor settings of the log named m_LogSamID into m_Graph.PointDatas, one
         ' slot per gas, in gas-number order.
-        Dim rdr As OleDb.OleDbDataReader
+        Dim rdr As System.Data.Common.DbDataReader
         Dim connSQLITE As OleDbCon = Nothing
         'センサの総数を把握
         Dim intIdx As Integer = 1

@@ -254,7 +254,7 @@ Partial Public Class frmTrend
 
                                             sqlText = sqlText & _
                                                       " WHERE SEQNO = " & m_Graph.DataSEQNO(i)
-                                            Dim dataReader As Data.OleDb.OleDbDataReader
+                                            Dim dataReader As System.Data.Common.DbDataReader
 
                                             Dim tmpOwner As String
 
@@ -573,7 +573,7 @@ Partial Public Class frmTrend
 
                                     sqlText = sqlText & _
                                               " WHERE SEQNO = " & m_Graph.DataSEQNO(pointIndex)
-                                    Dim dataReader As Data.OleDb.OleDbDataReader
+                                    Dim dataReader As System.Data.Common.DbDataReader
 
                                     dataReader = logDataBase.SelectSql(sqlText)
                                     dataReader.Read()
@@ -602,7 +602,7 @@ Partial Public Class frmTrend
 
                                     sqlText = sqlText & _
                                               " WHERE SEQNO = " & m_Graph.DataSEQNO(pointIndex)
-                                    Dim dataReader As Data.OleDb.OleDbDataReader
+                                    Dim dataReader As System.Data.Common.DbDataReader
 
                                     dataReader = logDataBase.SelectSql(sqlText)
                                     dataReader.Read()
@@ -629,7 +629,7 @@ Partial Public Class frmTrend
 
                                     sqlText = sqlText & _
                                               " WHERE SEQNO = " & m_Graph.DataSEQNO(pointIndex)
-                                    Dim dataReader As Data.OleDb.OleDbDataReader
+                                    Dim dataReader As System.Data.Common.DbDataReader
 
                                     dataReader = logDataBase.SelectSql(sqlText)
                                     dataReader.Read()
@@ -656,7 +656,7 @@ Partial Public Class frmTrend
 
                                     sqlText = sqlText & _
                                               " WHERE SEQNO = " & m_Graph.DataSEQNO(pointIndex)
-                                    Dim dataReader As Data.OleDb.OleDbDataReader
+                                    Dim dataReader As System.Data.Common.DbDataReader
 
                                     dataReader = logDataBase.SelectSql(sqlText)
                                     dataReader.Read()
@@ -683,7 +683,7 @@ Partial Public Class frmTrend
 
                                     sqlText = sqlText & _
                                               " WHERE SEQNO = " & m_Graph.DataSEQNO(pointIndex)
-                                    Dim dataReader As Data.OleDb.OleDbDataReader
+                                    Dim dataReader As System.Data.Common.DbDataReader
 
                                     dataReader = logDataBase.SelectSql(sqlText)
                                     dataReader.Read()
@@ -710,7 +710,7 @@ Partial Public Class frmTrend
 
                                     sqlText = sqlText & _
                                               " WHERE SEQNO = " & m_Graph.DataSEQNO(pointIndex)
-                                    Dim dataReader As Data.OleDb.OleDbDataReader
+                                    Dim dataReader As System.Data.Common.DbDataReader
 
                                     dataReader = logDataBase.SelectSql(sqlText)
                                     dataReader.Read()

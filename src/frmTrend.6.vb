@@ -43,7 +43,7 @@ Partial Public Class frmTrend
         Dim DataRCnt As Integer
         Dim GraphCnt As Integer
 
-        Dim rs As OleDb.OleDbDataReader
+        Dim rs As System.Data.Common.DbDataReader
 
         If m_LogModel = "EAGLE2" Then
             PointN = m_Graph.PointDatas.Count

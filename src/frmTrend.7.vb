@@ -63,7 +63,7 @@ Partial Public Class frmTrend
 
     Private Sub mnuHeaderSetup()
 
-        Dim rcd As OleDb.OleDbDataReader
+        Dim rcd As System.Data.Common.DbDataReader
         Dim sSQL As String
         Dim i As Integer
         Dim gas As Short

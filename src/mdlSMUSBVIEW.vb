@@ -770,5 +770,30 @@ Public Module mdlSMUSBVIEW
 
     End Function
 
+    ''' <summary>
+    ''' The Dependent paths WMI's Win32_USBControllerDevice gives for the USB devices present, e.g.
+    ''' \\PC\root\cimv2:Win32_PnPEntity.DeviceID="USB\\VID_23B1&amp;PID_0003\\XYZ1". Where WMI can't be
+    ''' had (Mono), the same paths are made from the device keys under HKLM\SYSTEM\CurrentControlSet\Enum.
+    ''' </summary>
+    Friend Function UsbDependents() As List(Of String)
+        Dim list As New List(Of String)
+        Try
+            For Each mo As Management.ManagementObject In New Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_USBControllerDevice").Get()
+                list.Add(CStr(mo("Dependent")))
+            Next
+        Catch ex As NotImplementedException
+            For Each bus As String In New String() {"FTDIBUS", "USB"}
+                Dim busKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\" & bus)
+                If busKey Is Nothing Then Continue For
+                For Each dev As String In busKey.GetSubKeyNames()
+                    For Each inst As String In busKey.OpenSubKey(dev).GetSubKeyNames()
+                        list.Add("Win32_PnPEntity.DeviceID=""" & bus & "\\" & dev & "\\" & inst & """")
+                    Next
+                Next
+                busKey.Close()
+            Next
+        End Try
+        Return list
+    End Function
 
 End Module

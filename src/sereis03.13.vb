@@ -310,7 +310,7 @@ Partial Public Class sereis03
                     mBumpSQL &= "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(i), LocaleDateFormat) & "#," & GasBase.LunchBreak & ",'',#12/31/1899#, 0,"
                 End If
 
-                For j = 0 To SensorCount - 1
+                For j As Integer = 0 To SensorCount - 1
                     mBumpSQL &= "'" & Replace(GasLists(j).Names, "'", "''") & "','" & GasLists(j).FullScale & "','" & GasLists(j).Digit & "'," & GasLists(j).Points & ",'" & Replace(GasLists(j).Units, "'", "''") & "'," & GasLists(j).Ratio & ","
                     mBumpSQL &= "" & GasLists(j).Enabled & ",'" & GasDataHist(j, i).Before & "','" & GasDataHist(j, i).After & "'," & GasDataHist(j, i).BumpJudge & ","
                     mBumpSQL &= GasLists(j).IR_Hi_FullScale & "," & GasLists(j).IR_Hi_Chg & "," & GasLists(j).IR_Hi_Point & ",'" & Replace(GasLists(j).IR_Hi_Unit, "'", "''") & "'"

@@ -188,7 +188,7 @@ Partial Public Class sereis03
         End Try
     End Function
     Friend Overrides Function InsertDeviceLog(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As OleDbCon, ByVal GetTime As Date) As Integer
-        Dim bumpReader As OleDbDataReader
+        Dim bumpReader As System.Data.Common.DbDataReader
         Dim i As Integer
         Dim strSql As String
         Dim flgBump As Boolean
@@ -244,7 +244,7 @@ Partial Public Class sereis03
 
     Private Sub Insert_ids(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As OleDbCon, ByVal GetTime As Date)
         Dim strNote, strOperator, strSql As String
-        Dim idsReader As OleDbDataReader
+        Dim idsReader As System.Data.Common.DbDataReader
 
         strNote = ""
         strOperator = ""

@@ -1114,7 +1114,7 @@ Partial Public Class sereis03
     End Function
 
     Public Overrides Function FlashMemoryDumpRead(ByVal FilePath As String) As Integer
-
+        Return GetBinDump(FilePath, 0, CInt(FLASH_SIZE \ IRDA_GETN) - 1)
     End Function
 
     ''' <summary>

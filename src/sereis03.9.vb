@@ -217,7 +217,7 @@ Partial Public Class sereis03
     ''' mask, 11 Tm13, 13 alarm trend.
     ''' </summary>
     Private Function CheckDuplicate(ByVal logOleDB As General.OleDbCon, ByVal typ As HeaderTypeEnums) As Long
-        Dim sdrTmp As OleDb.OleDbDataReader
+        Dim sdrTmp As System.Data.Common.DbDataReader
         Dim lSeqNo As Long = 0
 
         Dim sSql = "Select SEQNO From Log_Head Where "

@@ -1,0 +1,7 @@
+Public Class frmDevice03
+    Inherits frmDevice
+
+    Public Sub New(ByVal id As Integer)
+        MyBase.New(id)
+    End Sub
+End Class

@@ -1,0 +1,285 @@
+' Stands in for the six cradle models and their instruments: what each one answers where the
+' reply follows from the station's state (slot, serial numbers, readings, clock, pump, valves,
+' calibration, bump, alarm check, flash memory). Fixed settings are in <MODEL>.txt.
+Imports System.Text
+
+Partial Friend Class Station
+
+    Private Function NewSensor(ByVal short3 As String, ByVal name As String, ByVal unit As String, ByVal fs As Double, ByVal res As Double, ByVal air As Double, ByVal cal As Double, ParamArray alarms() As Double) As Sensor
+        Dim s As New Sensor With {.Short3 = short3.PadRight(3), .Name = name, .Unit = unit, .FullScale = fs, .Resolution = res, .Air = air, .CalGas = cal, .Alarms = alarms}
+        s.Decimals = If(res >= 1, 0, If(res >= 0.1, 1, 2))
+        Return s
+    End Function
+
+    Private Sub StandardSensors()
+        Sensors.Add(NewSensor("CH4", "CH4", "%LEL", 100, 1, 0, 50, 10, 50, 50, 0, 0))
+        Sensors.Add(NewSensor("O2", "OXYGEN", "vol%", 40, 0.1, 20.9, 12, 19.5, 18, 23.5, 0, 0))
+        Sensors.Add(NewSensor("H2S", "H2S", "ppm", 200, 0.1, 0, 25, 1, 10, 5, 5, 1))
+        Sensors.Add(NewSensor("CO", "CO", "ppm", 2000, 1, 0, 50, 25, 50, 1200, 200, 25))
+    End Sub
+
+    Private Sub SetupGX3R(ByVal n As String)
+        InstModel = "GX-3R" : InstRc = "GX-3R   "
+        CradleSerial = ("3R" & n & "C").PadRight(20) : InstSerial = ("3R" & n & "I").PadRight(20)
+        StandardSensors()
+        FlashSize = &H100000 : BlockSize = &H100
+    End Sub
+
+    Private Sub SetupEAGLE2(ByVal n As String)
+        InstModel = "EAGLE2" : InstRc = "EAGLE2"
+        CradleSerial = ("E2" & n & "C").PadRight(20) : InstSerial = ("E2" & n & "I").PadRight(20)
+        StandardSensors()
+        FlashSize = &H100000 : BlockSize = &H400
+    End Sub
+
+    Private Sub SetupGX2012(ByVal n As String)
+        InstModel = "GX-2012" : InstRc = "GX-2012"
+        CradleSerial = ("12" & n & "C").PadRight(20) : InstSerial = ("12" & n & "I").PadRight(20)
+        StandardSensors()
+        FlashSize = &H100000 : BlockSize = &H200
+    End Sub
+
+    Private Sub SetupGX2009(ByVal n As String)
+        InstModel = "GX-2009" : InstRc = "GX-2009"
+        CradleSerial = ("09" & n & "C").PadRight(20) : InstSerial = ("09" & n & "I").PadRight(20)
+        StandardSensors()
+        FlashSize = &H100000 : BlockSize = &H200
+    End Sub
+
+    Private Sub SetupCX2(ByVal n As String)
+        InstModel = "CX-2" : InstRc = "CX-2"
+        CradleSerial = ("CX" & n & "C").PadRight(20) : InstSerial = ("CX" & n & "I").PadRight(20)
+        Sensors.Add(NewSensor("CO", "CO", "ppm", 500, 1, 0, 50, 25, 50, 0, 200, 25))
+        Sensors.Add(NewSensor("H2S", "H2S", "ppm", 100, 0.1, 0, 25, 1, 10, 0, 5, 1))
+        FlashSize = 0 : BlockSize = 0
+    End Sub
+
+    Private Sub SetupS03(ByVal n As String)
+        InstModel = "GP-03" : InstRc = "GP-03"
+        CradleSerial = ("03" & n & "C").PadRight(20) : InstSerial = ("03" & n & "I").PadRight(20)
+        Sensors.Add(NewSensor("CH4", "CH4", "%LEL", 100, 1, 0, 50, 10, 50, 0, 0, 0))
+        FlashSize = &H20000 : BlockSize = &H40
+    End Sub
+
+    ''' <summary>The cradle's answer to RC,R: what sits in its slot.</summary>
+    Private Function CradleRc() As String
+        Select Case CradleModel
+            Case "SDM-3R" : Return "SDM-3R," & If(Docked, InstRc, "NOTUSED").PadRight(8)
+            Case "SDM-03" : Return If(Docked, InstRc.PadRight(12), "NOTUSED")
+            Case Else : Return If(Docked, InstRc, "NOTUSED").PadRight(7).Substring(0, 7)
+        End Select
+    End Function
+
+    ''' <summary>Replies that follow from state, common to all models; Nothing leaves the reply to the table.</summary>
+    Private Function Special(ByVal ch As String, ByVal cmd As String, ByVal subc As String, ByVal data As String, ByVal term As Char) As String
+        Dim m As String = ModelSpecial(ch, cmd, subc, data, term)
+        If m IsNot Nothing Then Return m
+        If ch = "01" OrElse ch = "00" Then
+            Select Case cmd & subc
+                Case "RCR" : Return CradleRc()
+                Case "R2R" : Return CradleModel
+                Case "INR" : Return CradleSerial
+                Case "INW" : CradleSerial = data.PadRight(20).Substring(0, 20) : Return CradleSerial
+                Case "HCR" : Return Stamp(Date.Now + CradleClockOffset)
+                Case "HCW" : CradleClockOffset = ParseStamp(data) - Date.Now : Return data
+                Case "BPR" : Return If(PumpOn, "1", "0")
+                Case "BPW" : PumpOn = (data = "1") : Return data
+                Case "SVR", "BCR" : Return Valve.ToString
+                Case "SVW", "BCW" : Valve = CInt(Val(data)) : Return data
+                Case "DDR" : Return If(PumpOn, "0500", "0000")
+                Case "JBS" : ChargeStart = Date.Now : Return If(data = "", ACK, data)
+                Case "JBE" : ChargeStart = Date.MinValue : Return If(data = "", ACK, data)
+                Case "JBR"
+                    ' charging state, then the charging time so far in seconds as 4 hex digits
+                    If ChargeStart = Date.MinValue OrElse Not Docked Then Return "0,0000"
+                    Return "1," & Hex(CInt(Math.Min(&HFFFF, (Date.Now - ChargeStart).TotalSeconds))).PadLeft(4, "0"c)
+                Case "HAR"
+                    ' 15 A/D channels and the cover lever: channel 3 sees the instrument's LED,
+                    ' channel 4 hears its buzzer (the alarm check compares them with and without).
+                    Dim a(14) As String
+                    For i As Integer = 0 To 14 : a(i) = "100" : Next
+                    a(3) = If(Docked AndAlso LedOn AndAlso Not FaultLed, "1300", "200")
+                    a(4) = If(Docked AndAlso BuzzerOn AndAlso Not FaultBuzzer, "1350", "150")
+                    Return String.Join(",", a) & ",CLOS"
+            End Select
+        Else
+            Select Case cmd & subc
+                Case "RCR" : Return InstRc
+                Case "INR" : Return InstSerial
+                Case "INW" : InstSerial = data.PadRight(20).Substring(0, 20) : Return InstSerial
+                Case "HCR" : Return Stamp(InstNow())
+                Case "HCW" : InstClockOffset = ParseStamp(data) - Date.Now : Return data
+                Case "DNR" : Return PerSensor(5, Function(s) s.Fmt(s.Reading(Concentration(s))))
+                Case "HAR"
+                    ' 18 A/D channels; channel 0 (Li-ion) and 1 (alkaline) carry the battery voltage
+                    Dim a(17) As String
+                    For i As Integer = 0 To 17 : a(i) = "0100" : Next
+                    a(0) = Battery.ToString("0000") : a(1) = Battery.ToString("0000")
+                    a(6) = (Battery \ 2).ToString("0000") : a(2) = (Battery \ 2).ToString("0000")
+                    Return String.Join(",", a)
+                Case "XCW"
+                    LogCount = 0 : BuildFlash()
+                    Return ACK
+                Case "ROW" : Return ACK
+                Case "RMS"
+                    ' alarm test: LED, buzzer, vibration on (1) or off (0); echoed as the state now
+                    Dim p() As String = data.Split(","c)
+                    LedOn = p(0) = "1" : BuzzerOn = p.Length > 1 AndAlso p(1) = "1"
+                    Return data
+                Case "RME" : LedOn = False : BuzzerOn = False : Return ACK
+            End Select
+        End If
+        Return Nothing
+    End Function
+
+    Private Function ModelSpecial(ByVal ch As String, ByVal cmd As String, ByVal subc As String, ByVal data As String, ByVal term As Char) As String
+        If CradleModel = "SDM-3R" AndAlso ch = "02" Then Return GX3RSpecial(cmd, subc, data)
+        Return Nothing
+    End Function
+
+    ' ---------------------------------------------------------------- GX-3R
+    Private Function GX3RSpecial(ByVal cmd As String, ByVal subc As String, ByVal data As String) As String
+        Select Case cmd & subc
+            Case "GJR"
+                Dim l As New List(Of String)
+                For i As Integer = 0 To 4
+                    If i < Sensors.Count Then
+                        Dim s = Sensors(i)
+                        l.Add(s.Short3 & s.Name.PadRight(10) & s.Fmt(s.FullScale) & s.Fmt(s.Resolution) & s.Unit.PadRight(4))
+                    Else
+                        l.Add(New String("*"c, 33))
+                    End If
+                Next
+                Return String.Join(",", l)
+            Case "A1R", "A2R", "A3R", "ASR", "AWR"
+                Dim k As Integer = Array.IndexOf({"A1", "A2", "A3", "AS", "AW"}, cmd)
+                Return PerSensor(5, Function(s) s.Fmt(s.Alarms(k)))
+            Case "A1W", "A2W", "A3W", "ASW", "AWW"
+                Dim k As Integer = Array.IndexOf({"A1", "A2", "A3", "AS", "AW"}, cmd)
+                SetPerSensor(data, Sub(s, v) s.Alarms(k) = v)
+                Return data
+            Case "SAR" : Return PerSensor(5, Function(s) s.Fmt(s.CalGas))
+            Case "SAW" : SetPerSensor(data, Sub(s, v) s.CalGas = v) : Return data
+            Case "SZW"
+                ' zero calibration in clean air: a sensor whose zero drifted by more than 10 % of
+                ' full scale (or oxygen off 20.9 by more than 2) fails and keeps its drift.
+                m_zeroResult = ""
+                For Each s In Sensors
+                    Dim ok As Boolean = Math.Abs(s.Reading(s.Air) - s.Air) <= If(s.Air > 0, 2.0, s.FullScale * 0.1)
+                    If ok Then s.Offset = 0 : If s.Air > 0 Then s.Span = 1
+                    m_zeroResult &= If(ok, "1", "0")
+                Next
+                Return ACK
+            Case "SZC" : Return m_zeroResult.PadRight(5, "-"c)
+            Case "SZR" : Return String.Join(",", Enumerable.Range(0, 6).Select(Function(i) If(i < Sensors.Count, Hex(CInt(8000 + Sensors(i).Offset * 10)).PadLeft(8, "0"c), "00000000"))) & ",+    0.0,+    0.0"
+            Case "S2W" : Return SpanCalibration(data, 20)
+            Case "S2C" : Return m_spanResult.PadRight(5, "-"c)
+            Case "S2R"
+                Dim sno As String = CradleSerial
+                Dim h = Function(i As Integer) Hex(CInt(If(i < Sensors.Count, Sensors(i).Span * 1000, 0))).PadLeft(8, "0"c)
+                Return sno & "," & h(0) & "," & h(0) & "," & sno & "," & h(1) & "," & sno & "," & h(2) & "," & h(2) & "," &
+                    sno & "," & h(3) & "," & h(3) & "," & sno & "," & h(4) & ",+    0.0"
+            Case "SOR" : Return String.Join(",", Enumerable.Range(0, 5).Select(Function(i) m_lastCal(i)))
+            Case "BOR" : Return String.Join(",", Enumerable.Range(0, 5).Select(Function(i) m_lastBump(i)))
+            Case "H1R", "H3R" : Return String.Join(",", Enumerable.Range(0, 5).Select(Function(i) If(cmd = "H1", m_calSdm(i), m_bumpSdm(i)).PadRight(20)))
+            Case "D2W" : Return Bump(data)
+            Case "D3W"
+                ' fast bump record: the instrument stores what the PC judged and answers its clock
+                Return Stamp(InstNow())
+        End Select
+        Return Nothing
+    End Function
+
+    Private m_zeroResult As String = ""
+    Private m_spanResult As String = ""
+    Private m_lastCal() As String = Enumerable.Repeat("000101000000,********,********", 5).ToArray()
+    Private m_lastBump() As String = Enumerable.Repeat("000101000000,********,********", 5).ToArray()
+    Private m_calSdm() As String = Enumerable.Repeat("", 5).ToArray()
+    Private m_bumpSdm() As String = Enumerable.Repeat("", 5).ToArray()
+
+    Private Sub SetPerSensor(ByVal data As String, ByVal setter As Action(Of Sensor, Double))
+        Dim p() As String = data.Split(","c)
+        For i As Integer = 0 To Math.Min(p.Length, Sensors.Count) - 1
+            If Not p(i).Contains("*") AndAlso p(i).Trim <> "" Then setter(Sensors(i), Num(p(i)))
+        Next
+    End Sub
+
+    ''' <summary>Span calibration with the gas values sent after the first skip characters (the
+    ''' cradle serial): a sensor reading within 50 % of the gas passes and is set to read it.</summary>
+    Private Function SpanCalibration(ByVal data As String, ByVal skip As Integer) As String
+        Dim sno As String = data.Substring(0, Math.Min(skip, data.Length)).Trim
+        Dim p() As String = data.Substring(Math.Min(skip + 1, data.Length)).Split(","c)
+        m_spanResult = ""
+        For i As Integer = 0 To Sensors.Count - 1
+            If i >= p.Length OrElse p(i).Contains("*") OrElse p(i).Trim = "" Then m_spanResult &= "-" : Continue For
+            Dim s = Sensors(i), gas As Double = Num(p(i))
+            Dim before As Double = s.Reading(gas)
+            Dim ok As Boolean = gas > 0 AndAlso Math.Abs(before - gas) <= gas * 0.5
+            ' adjusted so the gas reads as its value
+            If ok Then s.Span = (gas - s.Offset) / gas
+            m_spanResult &= If(ok, "1", "0")
+            m_lastCal(i) = Stamp(InstNow()) & "," & s.Fmt(before) & "," & s.Fmt(s.Reading(gas))
+            m_calSdm(i) = sno
+        Next
+        Return ACK
+    End Function
+
+    ''' <summary>GX-3R bump test (D2,W serial(20),threshold(2),5 gas values): each tested sensor
+    ''' reads the gas; it passes ("0") when the reading is within threshold*10 % of the gas,
+    ''' fails ("1") otherwise. Reply: judgements, then result and test gas per sensor, then the date.</summary>
+    Private Function Bump(ByVal data As String) As String
+        Dim sno As String = data.Substring(0, 20).Trim
+        Dim p() As String = data.Substring(21).Split(","c)
+        Dim limit As Double = Val(p(0)) * 10 / 100
+        Dim judge As String = "", fields As New List(Of String)
+        Dim now As String = Stamp(InstNow())
+        For i As Integer = 0 To 4
+            Dim g As String = If(i + 1 < p.Length, p(i + 1), "********")
+            If i >= Sensors.Count OrElse g.Contains("*") OrElse g.Trim = "" Then
+                judge &= "0" : fields.Add("********") : fields.Add("********")
+                Continue For
+            End If
+            Dim s = Sensors(i), gas As Double = Num(g)
+            Dim r As Double = s.Reading(gas)
+            Dim ok As Boolean = Math.Abs(r - gas) <= Math.Abs(gas - s.Air) * limit
+            judge &= If(ok, "0", "1")
+            fields.Add(s.Fmt(r)) : fields.Add(s.Fmt(gas))
+            m_lastBump(i) = now & "," & s.Fmt(gas) & "," & s.Fmt(r)
+            m_bumpSdm(i) = sno
+        Next
+        Return judge & "," & String.Join(",", fields) & "," & now
+    End Function
+
+    ' ---------------------------------------------------------------- flash memory
+    ''' <summary>Blank flash (0xFF) with LogCount power on/off records at the start of the power
+    ''' area: 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off.</summary>
+    Friend Sub BuildFlash()
+        If FlashSize = 0 Then Return
+        ReDim Flash(FlashSize - 1)
+        For i As Integer = 0 To Flash.Length - 1 : Flash(i) = &HFF : Next
+        Dim recSize As Integer = If(CradleModel = "SDM-03", &H40, &H100)
+        Dim t As Date = Date.Now.Date.AddDays(-1).AddHours(8)
+        For k As Integer = 0 To LogCount * 2 - 1
+            Dim a As Integer = k * recSize
+            If a + 9 > Flash.Length Then Exit For
+            Dim d As Date = t.AddHours(k * 4)
+            Flash(a) = CByte((k + 1) >> 8) : Flash(a + 1) = CByte((k + 1) And &HFF)
+            Flash(a + 2) = CByte(d.Year Mod 100) : Flash(a + 3) = CByte(d.Month) : Flash(a + 4) = CByte(d.Day)
+            Flash(a + 5) = CByte(d.Hour) : Flash(a + 6) = CByte(d.Minute) : Flash(a + 7) = CByte(d.Second)
+            Flash(a + 8) = CByte(If(k Mod 2 = 0, 1, 0))
+        Next
+    End Sub
+
+    ''' <summary>EP,R,&lt;4 hex block number&gt; answers the raw block, no frame, no checksum.</summary>
+    Private Function Binary(ByVal ch As String, ByVal cmd As String, ByVal subc As String, ByVal data As String) As Byte()
+        If ch <> "02" OrElse cmd <> "EP" OrElse subc <> "R" OrElse Flash Is Nothing Then Return Nothing
+        Dim blk As Integer = Convert.ToInt32(data.Trim, 16)
+        Dim b(BlockSize - 1) As Byte
+        If blk * BlockSize + BlockSize <= Flash.Length Then
+            Array.Copy(Flash, blk * BlockSize, b, 0, BlockSize)
+        Else
+            For i As Integer = 0 To b.Length - 1 : b(i) = &HFF : Next
+        End If
+        Return b
+    End Function
+End Class
