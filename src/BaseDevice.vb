@@ -373,7 +373,14 @@ Public MustInherit Class BaseDevice
     Public Property booleanTmp As Boolean
     Public Property booleanTmp2 As Boolean
     Public Property BaseFlow As Integer
-    Public Property FlowUpperLevel As Integer
+    ''' <summary>
+    ''' The flow reading above which the pump flow counts as over flow: the model's m_FlowError.
+    ''' </summary>
+    Public ReadOnly Property FlowUpperLevel() As Integer
+        Get
+            Return m_FlowError
+        End Get
+    End Property
     Public Property elem1name As String
     Public Property threadFlashMemoryPartRead As System.Threading.Thread
 
@@ -1038,40 +1045,17 @@ Public MustInherit Class BaseDevice
     Public MustOverride Function ZeroFollowerWrite(ByVal sensorValue() As Integer) As Integer
     Public MustOverride Function ZeroSuppressRead() As Integer
     Public MustOverride Function ZeroSuppressWrite(ByVal sensorValue() As Integer) As Integer
+    Friend MustOverride Function DownloadLogs() As Integer
+    Friend MustOverride Function FlashMemoryPartRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As Date) As Integer
+    Friend MustOverride Function getAllParameter() As Integer
+    Friend MustOverride Sub InsertBumpHist(ByVal logOleDB As General.OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
+    Friend MustOverride Sub InsertCalHist(ByVal logOleDB As General.OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
+    Friend MustOverride Function InsertDeviceLog(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As General.OleDbCon, ByVal GetTime As Date) As Integer
+    Public MustOverride Sub InsertLastCalHist(ByVal logOleDB As General.OleDbCon)
+    Friend MustOverride Sub MakeCalErrHeader(ByVal dates As Date)
+    Friend MustOverride Sub Prepare_read()
+    Friend MustOverride Function threadFlashRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As Date) As Integer
 #End Region 'Abstract Command Member
-
-#Region "Partial"
-    Friend Overridable Function DownloadLogs() As Integer
-        Throw New NotImplementedException("DownloadLogs")
-    End Function
-    Friend Overridable Function FlashMemoryPartRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As Date) As Integer
-        Throw New NotImplementedException("FlashMemoryPartRead")
-    End Function
-    Friend Overridable Function getAllParameter() As Integer
-        Throw New NotImplementedException("getAllParameter")
-    End Function
-    Friend Overridable Sub InsertBumpHist(ByVal logOleDB As General.OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
-        Throw New NotImplementedException("InsertBumpHist")
-    End Sub
-    Friend Overridable Sub InsertCalHist(ByVal logOleDB As General.OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
-        Throw New NotImplementedException("InsertCalHist")
-    End Sub
-    Friend Overridable Function InsertDeviceLog(ByVal typ As Integer, ByVal newID As Long, ByVal logOleDB As General.OleDbCon, ByVal GetTime As Date) As Integer
-        Throw New NotImplementedException("InsertDeviceLog")
-    End Function
-    Public Overridable Sub InsertLastCalHist(ByVal logOleDB As General.OleDbCon)
-        Throw New NotImplementedException("InsertLastCalHist")
-    End Sub
-    Friend Overridable Sub MakeCalErrHeader(ByVal dates As Date)
-        Throw New NotImplementedException("MakeCalErrHeader")
-    End Sub
-    Friend Overridable Sub Prepare_read()
-        Throw New NotImplementedException("Prepare_read")
-    End Sub
-    Friend Overridable Function threadFlashRead(ByVal FilePath As String, ByVal cradle As String, ByVal calDatePc As Date) As Integer
-        Throw New NotImplementedException("threadFlashRead")
-    End Function
-#End Region
 
 #Region "Log Helpers"
     ''' <summary>
@@ -1228,9 +1212,31 @@ Public MustInherit Class BaseDevice
         End If
     End Sub
 
+    ''' <summary>
+    ''' Writes the LastCalibration just read (date, before, after of each sensor) into this
+    ''' device's PORT row (ID), the columns Insert_port fills from it.
+    ''' </summary>
     Public Overridable Sub UpdatePortCal(ByVal logOleDB As General.OleDbCon)
+        UpdatePort(logOleDB, "CAL_DATE", "CAL_BEFORE", "CAL_AFTER", m_LastCalibration)
     End Sub
+
+    ''' <summary>
+    ''' Writes the LastBump (date, before, after of each sensor) into this device's PORT row (ID)
+    ''' as BUMP_DATE, BUMP_RESULT and BUMP_CONCENTRATION, as Insert_port does.
+    ''' </summary>
     Public Overridable Sub UpdatePortBump(ByVal logOleDB As General.OleDbCon)
+        UpdatePort(logOleDB, "BUMP_DATE", "BUMP_RESULT", "BUMP_CONCENTRATION", m_LastBump)
+    End Sub
+
+    Private Sub UpdatePort(ByVal logOleDB As General.OleDbCon, ByVal dateCol As String, ByVal beforeCol As String, ByVal afterCol As String, ByVal values As StructureCommandResponse19)
+        Dim sql As String = "UPDATE PORT SET "
+        For i As Integer = 1 To SensorCmdCount
+            sql &= IIf(i > 1, ",", "") & dateCol & i & "=" & logOleDB.Val2SqlStr(values.Read.CalDate(i - 1))
+            sql &= "," & beforeCol & i & "=" & logOleDB.Val2SqlStr(values.Read.Before(i - 1))
+            sql &= "," & afterCol & i & "=" & logOleDB.Val2SqlStr(values.Read.After(i - 1))
+        Next i
+        sql &= " WHERE ID=" & logOleDB.Val2SqlStr(ID)
+        logOleDB.ExecuteSql(sql)
     End Sub
 #End Region
 

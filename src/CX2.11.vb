@@ -24,24 +24,20 @@ Partial Public Class CX2
     Private Function CheckDuplicate(ByVal logOleDB As OleDbCon, ByVal typ As HeaderTypeEnums) As Long
         Dim dReader As System.Data.Common.DbDataReader
         Dim Fcount As Long
-        Dim SQL As String
+        Dim SQL As String = "Select SEQNO From Log_Head Where SerialNo=@p0 And UserID=@p1 And StationID=@p2 And Types=@p3"
+        Dim types As Integer = typ
 
-        SQL = "Select SEQNO From Log_Head Where "
-        SQL = SQL & " SerialNo='" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "'"
-        SQL = SQL & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "'"
-        SQL = SQL & " And StationID ='" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "'"
         Select Case typ
             Case HeaderTypeEnums.enumHeadInterval
-                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                SQL = SQL & " And Types=" & IIf(GasBase.Sampling = 0, 1, 9) & ";"
-            Case HeaderTypeEnums.enumHeadAlarm
-                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                SQL = SQL & " And Types=" & CInt(typ) & ";"
-            Case Else
-                SQL = SQL & " And Types=" & CInt(typ) & ";"
+                ' Interval headers are written with Types 1 (Sampling 0) or 9, as InsertInterval does.
+                If GasBase.Sampling = 0 Then types = 1
+                SQL &= " And Dates=@p4"
+            Case HeaderTypeEnums.enumHeadAlarm, HeaderTypeEnums.enumHeadAlarmEvent
+                SQL &= " And Dates=@p4"
         End Select
 
-        dReader = logOleDB.SelectSql(SQL)
+        dReader = logOleDB.SelectSql(SQL, g_ClsOther.ChkNulls(GasBase.SerialNo, 20), g_ClsOther.ChkNulls(GasBase.UserID, 16), _
+                                     g_ClsOther.ChkNulls(GasBase.StationID, 16), types, GasBase.Dates)
         If dReader.Read Then
             Fcount = CLng(dReader.GetValue(0))
         Else
@@ -52,43 +48,31 @@ Partial Public Class CX2
     End Function
 
     ''' <summary>
-    ''' Writes a Log_Head row for the header in GasBase and the two gases in GasLists, and returns
-    ''' its new SEQNO.
+    ''' Writes a Log_Head row for the header in GasBase and the gases in GasLists, and returns its
+    ''' new SEQNO.
     ''' </summary>
     Private Function InsertLogHead(ByVal logOleDB As OleDbCon, ByVal names As String, ByVal types As Integer, ByVal folderID As String) As Long
-        Dim sql As String
+        Dim cols As String = "SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi"
+        Dim vals As New List(Of Object)
         Dim logNo As Long
-        Dim ret As Object = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM Log_Head")
+        Dim ret As Object = ScalarOf(logOleDB, "SELECT MAX(SEQNO)+1 FROM Log_Head")
         If ret Is DBNull.Value Then logNo = 1 Else logNo = CLng(ret)
 
-        sql = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi"
-        For l As Integer = 1 To SensorCount
-            sql &= String.Format(",Gas{0}Name,Gas{0}Full,Gas{0}DESIT,Gas{0}Enable,Gas{0}Point,Gas{0}Unit,Gas{0}Max,Gas{0}Avr,Gas{0}Min,Gas{0}MaxDate,Gas{0}MinDate," & _
-                                 "Gas{0}Warning,Gas{0}Alarm,Gas{0}Stel,Gas{0}Twa,Gas{0}Ratio,Gas{0}_IRHiFs,Gas{0}_IRHiChg,Gas{0}_IRHiPnt,Gas{0}_IRHiUnit", l)
-        Next
-        sql &= ") Values (" & logNo & ","
-        sql &= "'" & IIf(Len(names) > 0, Replace(names, "'", "''"), " ") & "',"
-        sql &= "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
-        sql &= "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
-        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-        sql &= "'" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "',"
-        sql &= types & ",'" & Replace(Model, "'", "''") & "'," & RomNumber.Read & ","
-        sql &= GasBase.Interval & "," & GasBase.Sampling & ","
-        sql &= "'" & IIf(Len(folderID) > 0, Replace(folderID, "'", "''"), " ") & "',"
-        sql &= GasBase.Dcount & "," & GasBase.LunchBreak & ","
-        sql &= GasBase.LEL_lo & "," & GasBase.LEL_hi & "," & GasBase.ppm_lo & "," & GasBase.ppm_hi & "," & GasBase.vol_lo & "," & GasBase.vol_hi
+        vals.AddRange(New Object() {logNo, IIf(Len(names) > 0, names, " "), GasBase.Dates, GasBase.Last, g_ClsOther.ChkNulls(GasBase.UserID, 16), _
+            g_ClsOther.ChkNulls(GasBase.StationID, 16), g_ClsOther.ChkNulls(GasBase.SerialNo, 20), types, Model, RomNumber.Read, GasBase.Interval, _
+            GasBase.Sampling, IIf(Len(folderID) > 0, folderID, " "), GasBase.Dcount, GasBase.LunchBreak, _
+            GasBase.LEL_lo, GasBase.LEL_hi, GasBase.ppm_lo, GasBase.ppm_hi, GasBase.vol_lo, GasBase.vol_hi})
         For l As Integer = 0 To SensorCount - 1
+            cols &= String.Format(",Gas{0}Name,Gas{0}Full,Gas{0}DESIT,Gas{0}Enable,Gas{0}Point,Gas{0}Unit,Gas{0}Max,Gas{0}Avr,Gas{0}Min,Gas{0}MaxDate,Gas{0}MinDate," & _
+                                  "Gas{0}Warning,Gas{0}Alarm,Gas{0}Stel,Gas{0}Twa,Gas{0}Ratio,Gas{0}_IRHiFs,Gas{0}_IRHiChg,Gas{0}_IRHiPnt,Gas{0}_IRHiUnit", l + 1)
             With GasLists(l)
-                sql &= ",'" & IIf(Len(.Names) > 0, Replace(.Names, "'", "''"), " ") & "','" & .FullScale & "','" & .Digit & "',"
-                sql &= IIf(.Enabled, "True", "False") & "," & .Points & ",'" & IIf(Len(.Units) > 0, Replace(.Units, "'", "''"), " ") & "','"
-                sql &= .Max & "','" & .Avr & "','" & .Min & "',"
-                sql &= "#" & Format(.MaxDate, LocaleDateFormat) & "#,#" & Format(.MinDate, LocaleDateFormat) & "#,'"
-                sql &= .Warning & "','" & .Alarm & "','" & .Stel & "','" & .Twa & "'," & .Ratio & ","
-                sql &= .IR_Hi_FullScale & "," & .IR_Hi_Chg & "," & .IR_Hi_Point & ",'" & Replace(.IR_Hi_Unit, "'", "''") & "'"
+                ' Text columns take the values as text, as the other models write them.
+                vals.AddRange(New Object() {IIf(Len(.Names) > 0, .Names, " "), CStr(.FullScale), CStr(.Digit), .Enabled, .Points, IIf(Len(.Units) > 0, .Units, " "), _
+                    CStr(.Max), CStr(.Avr), CStr(.Min), .MaxDate, .MinDate, CStr(.Warning), CStr(.Alarm), CStr(.Stel), CStr(.Twa), .Ratio, _
+                    .IR_Hi_FullScale, .IR_Hi_Chg, .IR_Hi_Point, .IR_Hi_Unit})
             End With
         Next
-        logOleDB.ExecuteSql(sql & ");")
+        logOleDB.ExecuteSql("Insert Into Log_Head(" & cols & ") Values (" & ParamList(vals.Count) & ")", vals.ToArray())
         Return logNo
     End Function
 
@@ -137,16 +121,11 @@ Partial Public Class CX2
 
         logNo = InsertLogHead(logOleDB, GasBase.Names, IIf(GasBase.Sampling = 0, 1, 9), GasBase.FolderID)
 
-        ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM INTERVAL_EVENT")
+        ret = ScalarOf(logOleDB, "SELECT MAX(SEQNO)+1 FROM INTERVAL_EVENT")
         If ret Is DBNull.Value Then evNo = 1 Else evNo = CLng(ret)
+        sql = "Insert Into Interval_Event(SeqNo,RelNo,Datetimes,BaseDate,Gas1Event,Gas2Event,COMMONDATA) Values (@p0, @p1, @p2, @p3, @p4, @p5, @p6)"
         For l As Integer = 0 To mEventCount - 1
-            sql = "Insert Into Interval_Event(SeqNo,RelNo,Datetimes,BaseDate,Gas1Event,Gas2Event,COMMONDATA) Values ("
-            sql &= evNo & "," & logNo & ","
-            sql &= "#" & Format(GasEvents(l).Dates, LocaleDateFormat) & "#,"
-            sql &= "#" & Format(GasEvents(l).BaseDate, LocaleDateFormat) & "#,"
-            sql &= GasEvents(l).Gas1Event & "," & GasEvents(l).Gas2Event & ","
-            sql &= "'" & Replace(GasEvents(l).CommonData, "'", "''") & "');"
-            logOleDB.ExecuteSql(sql)
+            logOleDB.ExecuteSql(sql, evNo, logNo, GasEvents(l).Dates, GasEvents(l).BaseDate, GasEvents(l).Gas1Event, GasEvents(l).Gas2Event, GasEvents(l).CommonData)
             evNo += 1
         Next l
     End Sub
@@ -183,19 +162,15 @@ Partial Public Class CX2
             GasBase.Dcount = 0
             SeqNo = InsertLogHead(logOleDB, "Power Events", HeaderTypeEnums.enumHeadPower, "-----")
         Else
-            logOleDB.ExecuteSql("UPDATE LOG_HEAD SET [LAST] = #" & Format(Now, LocaleDateFormat) & "# where SeqNo = " & SeqNo)
+            logOleDB.ExecuteSql("UPDATE LOG_HEAD SET [LAST] = @p0 where SeqNo = @p1", Now, SeqNo)
         End If
 
         For i As Long = 0 To mDataCount - 1
-            sql = "SELECT count(*) FROM Power_Event Where RelNo=" & SeqNo
-            sql &= " And Dates=#" & Format(GasDatas(i).Dates, LocaleDateFormat) & "# ;"
-            If logOleDB.SelectSqlScalar(sql) = 0 Then
-                sqlScalar = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM Power_Event")
+            If ScalarOf(logOleDB, "SELECT count(*) FROM Power_Event Where RelNo=@p0 And Dates=@p1", SeqNo, GasDatas(i).Dates) = 0 Then
+                sqlScalar = ScalarOf(logOleDB, "SELECT MAX(SEQNO)+1 FROM Power_Event")
                 If sqlScalar Is DBNull.Value Then PowerSeqNo = 1 Else PowerSeqNo = CLng(sqlScalar)
-                sql = "Insert Into Power_Event(SeqNo,RelNo,LogCnt,Dates,Power_Type) Values ("
-                sql &= PowerSeqNo & "," & SeqNo & "," & GasDatas(i).GasNo & ","
-                sql &= "#" & Format(GasDatas(i).Dates, LocaleDateFormat) & "#," & GasDatas(i).Events & ");"
-                logOleDB.ExecuteSql(sql)
+                sql = "Insert Into Power_Event(SeqNo,RelNo,LogCnt,Dates,Power_Type) Values (@p0, @p1, @p2, @p3, @p4)"
+                logOleDB.ExecuteSql(sql, PowerSeqNo, SeqNo, GasDatas(i).GasNo, GasDatas(i).Dates, GasDatas(i).Events)
             End If
         Next
     End Sub
@@ -310,9 +285,9 @@ Partial Public Class CX2
                 SyncLock g_psDataLocation
                     DB.BeginTrans()
                     Try
-                        DB.ExecuteSql("DELETE FROM IDS WHERE ID = " & Me.ID)
-                        DB.ExecuteSql("DELETE FROM SETUP2012 WHERE ID = " & Me.ID)
-                        DB.ExecuteSql("DELETE FROM FACTORY2012 WHERE ID = " & Me.ID)
+                        DB.ExecuteSql("DELETE FROM IDS WHERE ID = @p0", Me.ID)
+                        DB.ExecuteSql("DELETE FROM SETUP2012 WHERE ID = @p0", Me.ID)
+                        DB.ExecuteSql("DELETE FROM FACTORY2012 WHERE ID = @p0", Me.ID)
                         InsertDeviceLog(0, Me.ID, DB, dtLastLoadDate)
                         If haveError Then
                             Cradle.CradleStatus = BaseCradle.EnumStatus.STS_FAILURE
@@ -349,5 +324,26 @@ Partial Public Class CX2
             Return -10
         End Try
         Return 0
+    End Function
+
+    ''' <summary>
+    ''' "@p0, @p1, ..." for n values.
+    ''' </summary>
+    Private Shared Function ParamList(ByVal n As Integer) As String
+        Dim names(n - 1) As String
+        For i As Integer = 0 To n - 1
+            names(i) = "@p" & i
+        Next
+        Return String.Join(", ", names)
+    End Function
+
+    ''' <summary>
+    ''' First column of the first row of a query whose values are the parameters @p0, @p1, ...
+    ''' </summary>
+    Private Shared Function ScalarOf(ByVal db As OleDbCon, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using dr As System.Data.Common.DbDataReader = db.SelectSql(sql, values)
+            If dr.Read() Then Return dr.GetValue(0)
+        End Using
+        Return Nothing
     End Function
 End Class

@@ -34,25 +34,20 @@ Partial Public Class GX2009
     Private Function CheckDuplicate(ByVal logOleDB As OleDbCon, ByVal typ As HeaderTypeEnums) As Long
         Dim dReader As System.Data.Common.DbDataReader
         Dim Fcount As Long
-        Dim SQL As String
+        Dim SQL As String = "Select SEQNO From Log_Head Where SerialNo=@p0 And UserID=@p1 And StationID=@p2 And Types=@p3"
+        Dim types As Integer = typ
 
-        SQL = "Select SEQNO From Log_Head Where "
-        SQL = SQL & " SerialNo='" & g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "'"
-        SQL = SQL & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "'"
-        SQL = SQL & " And StationID ='" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "'"
         Select Case typ
             Case HeaderTypeEnums.enumHeadInterval
                 ' Interval headers are written with Types 1 (Sampling 0) or 9, as InsertInterval does.
-                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                SQL = SQL & " And Types=" & IIf(GasBase.Sampling = 0, 1, 9) & ";"
+                If GasBase.Sampling = 0 Then types = 1
+                SQL &= " And Dates=@p4"
             Case HeaderTypeEnums.enumHeadAlarm, HeaderTypeEnums.enumHeadAlarmEvent
-                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                SQL = SQL & " And Types=" & CInt(typ) & ";"
-            Case Else
-                SQL = SQL & " And Types=" & CInt(typ) & ";"
+                SQL &= " And Dates=@p4"
         End Select
 
-        dReader = logOleDB.SelectSql(SQL)
+        dReader = logOleDB.SelectSql(SQL, g_ClsOther.ChkNulls(GasBase.SerialNo, 20), g_ClsOther.ChkNulls(GasBase.UserID, 16), _
+                                     g_ClsOther.ChkNulls(GasBase.StationID, 16), types, GasBase.Dates)
         If dReader.Read Then
             Fcount = CLng(dReader.GetValue(0))
         Else
@@ -334,7 +329,7 @@ Partial Public Class GX2009
             SQL = SQL & GasBase.vol_lo & ","
             SQL = SQL & GasBase.vol_hi & ","
 
-            ' The column list names five gases. SensorCount must be 4 so that the value groups
+            ' The column list names four gases. SensorCount must be 4 so that the value groups
             ' match the columns.
             For ListIdx = 0 To SensorCount - 1
                 SQL = SQL & "'" & IIf(Len(GasLists(ListIdx).Names) > 0, Replace(GasLists(ListIdx).Names, "'", "''"), " ") & "',"
@@ -824,4 +819,50 @@ Partial Public Class GX2009
         InsertCalHist(logOleDB, cradle, calDatePc)
     End Sub
 
+
+    ''' <summary>
+    ''' Replaces the serial/user/station's CLATESTHIST row with the last calibration of every
+    ''' sensor. Only sensor 1 has a ratio; the others and the IR-high columns get -101.
+    ''' </summary>
+    Public Overrides Sub InsertLastCalHist(ByVal logOleDB As OleDbCon)
+        Dim seqNo As Long
+        Dim obj As Object
+        Dim cols As String = "SeqNo,UserID,SerialNo,StationID,WriteDates,CalLimit"
+        Dim vals As New List(Of Object)
+
+        logOleDB.ExecuteSql("Delete From cLatestHist Where SerialNo=@p0 And UserID=@p1 And StationID=@p2", Me.SerialNo, Me.User, Me.Station)
+        obj = ScalarOf(logOleDB, "SELECT MAX(SEQNO)+1 FROM cLatestHist")
+        If obj Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(obj)
+
+        vals.AddRange(New Object() {seqNo, User, SerialNo, Station, Now, CalibrationPeriodCheckMethod.Read})
+        For k As Integer = 0 To SensorCmdCount - 1
+            cols &= String.Format(",Gas{0}Name,Gas{0}Full,Gas{0}Desit,Gas{0}Point,Gas{0}Unit,Gas{0}Ratio,Gas{0}Enable,Gas{0}AutoCal,Gas{0}CalDate,Gas{0}Before,Gas{0}After," & _
+                                  "Gas{0}_IRHiFs,Gas{0}_IRHiChg,Gas{0}_IRHiPnt,Gas{0}_IRHiUnit", k + 1)
+            vals.AddRange(New Object() {Name.Read.Data(k), FullScale.Read.Data(k), Digit.Read.Data(k), Point.Read.Point(k), Unit.Read.Data(k), _
+                IIf(k = 0, Ratio.Read.Data(0), -101), ch2port(CShort(k)) <> -1, AutoCALDensity.Read.SensorValue(k), LastCalibration.Read.CalDate(k), _
+                LastCalibration.Read.Before(k), LastCalibration.Read.After(k), -101, -101, -101, "-101"})
+        Next
+        logOleDB.ExecuteSql("Insert Into cLatestHist (" & cols & ") Values (" & ParamList(vals.Count) & ")", vals.ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' "@p0, @p1, ..." for n values.
+    ''' </summary>
+    Private Shared Function ParamList(ByVal n As Integer) As String
+        Dim names(n - 1) As String
+        For i As Integer = 0 To n - 1
+            names(i) = "@p" & i
+        Next
+        Return String.Join(", ", names)
+    End Function
+
+    ''' <summary>
+    ''' First column of the first row of a query whose values are the parameters @p0, @p1, ...
+    ''' </summary>
+    Private Shared Function ScalarOf(ByVal db As OleDbCon, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using dr As System.Data.Common.DbDataReader = db.SelectSql(sql, values)
+            If dr.Read() Then Return dr.GetValue(0)
+        End Using
+        Return Nothing
+    End Function
 End Class

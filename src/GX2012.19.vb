@@ -234,27 +234,41 @@ Partial Public Class GX2012
         Dim seqNo As Long
         Dim obj As Object
         Dim cols As String = "SeqNo,UserID,SerialNo,StationID,WriteDates,CalLimit"
-        Dim vals As String
+        Dim vals As New List(Of Object)
 
-        logOleDB.ExecuteSql("Delete From cLatestHist Where SerialNo=" & logOleDB.Val2SqlStr(Me.SerialNo) & _
-                            " And UserID=" & logOleDB.Val2SqlStr(Me.User) & " And StationID =" & logOleDB.Val2SqlStr(Me.Station))
-        obj = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM cLatestHist")
+        logOleDB.ExecuteSql("Delete From cLatestHist Where SerialNo=@p0 And UserID=@p1 And StationID=@p2", Me.SerialNo, Me.User, Me.Station)
+        obj = ScalarOf(logOleDB, "SELECT MAX(SEQNO)+1 FROM cLatestHist")
         If obj Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(obj)
 
-        vals = seqNo & "," & logOleDB.Val2SqlStr(User) & "," & logOleDB.Val2SqlStr(SerialNo) & "," & logOleDB.Val2SqlStr(Station) & ","
-        vals &= "#" & Format(Now, LocaleDateFormat) & "#," & CalibrationPeriodCheckMethod.Read
+        vals.AddRange(New Object() {seqNo, User, SerialNo, Station, Now, CalibrationPeriodCheckMethod.Read})
         For k As Integer = 0 To SensorCmdCount - 1
             cols &= String.Format(",Gas{0}Name,Gas{0}Full,Gas{0}Desit,Gas{0}Point,Gas{0}Unit,Gas{0}Ratio,Gas{0}Enable,Gas{0}AutoCal,Gas{0}CalDate,Gas{0}Before,Gas{0}After," & _
                                   "Gas{0}_IRHiFs,Gas{0}_IRHiChg,Gas{0}_IRHiPnt,Gas{0}_IRHiUnit", k + 1)
-            vals &= "," & logOleDB.Val2SqlStr(Name.Read.Data(k)) & "," & logOleDB.Val2SqlStr(FullScale.Read.Data(k)) & ","
-            vals &= logOleDB.Val2SqlStr(Digit.Read.Data(k)) & "," & logOleDB.Val2SqlStr(Point.Read.Point(k)) & ","
-            vals &= logOleDB.Val2SqlStr(Unit.Read.Data(k)) & ","
-            vals &= logOleDB.Val2SqlStr(IIf(k = 0, Ratio.Read.Data(0), -101)) & ","
-            vals &= IIf(ch2port(CShort(k)) <> -1, "True", "False") & ","
-            vals &= logOleDB.Val2SqlStr(AutoCALDensity.Read.SensorValue(k)) & ",#" & Format(LastCalibration.Read.CalDate(k), LocaleDateFormat) & "#,"
-            vals &= logOleDB.Val2SqlStr(LastCalibration.Read.Before(k)) & "," & logOleDB.Val2SqlStr(LastCalibration.Read.After(k)) & ","
-            vals &= "-101,-101,-101,'-101'"
+            vals.AddRange(New Object() {Name.Read.Data(k), FullScale.Read.Data(k), Digit.Read.Data(k), Point.Read.Point(k), Unit.Read.Data(k), _
+                IIf(k = 0, Ratio.Read.Data(0), -101), ch2port(CShort(k)) <> -1, AutoCALDensity.Read.SensorValue(k), LastCalibration.Read.CalDate(k), _
+                LastCalibration.Read.Before(k), LastCalibration.Read.After(k), -101, -101, -101, "-101"})
         Next
-        logOleDB.ExecuteSql("Insert Into cLatestHist (" & cols & ") Values (" & vals & ");")
+        logOleDB.ExecuteSql("Insert Into cLatestHist (" & cols & ") Values (" & ParamList(vals.Count) & ")", vals.ToArray())
     End Sub
+
+    ''' <summary>
+    ''' "@p0, @p1, ..." for n values.
+    ''' </summary>
+    Private Shared Function ParamList(ByVal n As Integer) As String
+        Dim names(n - 1) As String
+        For i As Integer = 0 To n - 1
+            names(i) = "@p" & i
+        Next
+        Return String.Join(", ", names)
+    End Function
+
+    ''' <summary>
+    ''' First column of the first row of a query whose values are the parameters @p0, @p1, ...
+    ''' </summary>
+    Private Shared Function ScalarOf(ByVal db As OleDbCon, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using dr As System.Data.Common.DbDataReader = db.SelectSql(sql, values)
+            If dr.Read() Then Return dr.GetValue(0)
+        End Using
+        Return Nothing
+    End Function
 End Class

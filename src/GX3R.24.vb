@@ -299,4 +299,242 @@ Partial Public Class GX3R
     End Sub
 #End Region
 
+#Region "History"
+    ''' <summary>
+    ''' Log_Head row of a calibration (Types 3) or bump test (Types 10) history, made once per
+    ''' detector; returns its SEQNO.
+    ''' </summary>
+    Private Function HistHeader(ByVal logOleDB As OleDbCon, ByVal typ As HeaderTypeEnums, ByVal names As String) As Long
+        Dim relNo As Long = CheckDuplicate(logOleDB, typ)
+        If relNo >= 0 Then Return relNo
+
+        Dim sql As String
+        Dim ret As Object = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM Log_Head")
+        If ret Is DBNull.Value Then relNo = 1 Else relNo = CLng(ret)
+
+        sql = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,A1H"
+        For i As Integer = 1 To SensorCount
+            sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "DESIT,Gas" & i & "Enable,Gas" & i & "Point,Gas" & i & "Unit,"
+            sql &= "Gas" & i & "Max,Gas" & i & "Avr,Gas" & i & "Min,Gas" & i & "MaxDate,Gas" & i & "MinDate,Gas" & i & "Warning,Gas" & i & "Alarm,Gas" & i & "Stel,Gas" & i & "Twa,Gas" & i & "Ratio,Gas" & i & "Third,"
+            sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
+        Next i
+        sql &= ") Values ("
+        sql &= relNo & ",'" & names & "',"
+        sql &= "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
+        sql &= "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
+        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
+        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
+        sql &= "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
+        sql &= CInt(typ) & ","
+        sql &= "'" & Model & "',"
+        sql &= "'" & RomNumber.Read & "',"
+        sql &= GasBase.Interval & ","
+        sql &= GasBase.Sampling & ","
+        sql &= "'-----',"
+        sql &= GasBase.Dcount & ","
+        sql &= GasBase.LunchBreak & ","
+        sql &= GasBase.LEL_lo & "," & GasBase.LEL_hi & ","
+        sql &= GasBase.ppm_lo & "," & GasBase.ppm_hi & ","
+        sql &= GasBase.vol_lo & "," & GasBase.vol_hi & ","
+        sql &= GasBase.A1H & ","
+        For i As Integer = 0 To SensorCount - 1
+            sql &= "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','"
+            sql &= GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
+            sql &= IIf(GasLists(i).Enabled, "True", "False") & ","
+            sql &= GasLists(i).Points & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "','"
+            sql &= GasLists(i).Max & "','" & GasLists(i).Avr & "','" & GasLists(i).Min & "',"
+            sql &= "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
+            sql &= GasLists(i).Warning & "','" & GasLists(i).Alarm & "','" & GasLists(i).Stel & "','" & GasLists(i).Twa & "',"
+            sql &= GasLists(i).Ratio & ",'" & GasLists(i).AlarmH & "',"
+            sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
+            sql &= IIf(i = SensorCount - 1, ");", ",")
+        Next i
+        logOleDB.ExecuteSql(sql)
+        Return relNo
+    End Function
+
+    ''' <summary>
+    ''' WriteDates, Dates, LunchBreak, cradle, cal_Date_Pc/Date_Pc and process_err of history row
+    ''' j: only rows at or after calDatePc belong to the station's run and carry its cradle and err.
+    ''' </summary>
+    Private Function HistRowHead(ByVal j As Integer, ByVal cradle As String, ByVal calDatePc As Date) As String
+        Dim s As String = "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(j), LocaleDateFormat) & "#," & GasBase.LunchBreak & ","
+        If calDatePc <> #12/31/1899# AndAlso mDates(j) >= calDatePc Then
+            Return s & "'" & Replace(cradle, "'", "''") & "',#" & Format(calDatePc, LocaleDateFormat) & "#," & err & ","
+        End If
+        Return s & "'',#12/31/1899#, 0,"
+    End Function
+
+    ''' <summary>
+    ''' Stores the calibration history rows (mDates, GasDataHist) under the detector's
+    ''' 'Calibration Histories' header; a row whose date is already stored is skipped.
+    ''' </summary>
+    Friend Overrides Sub InsertCalHist(ByVal logOleDB As OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
+        Dim relNo As Long = HistHeader(logOleDB, HeaderTypeEnums.enumHeadHistory, "Calibration Histories")
+        Dim sql As String
+        Dim ret As Object
+        Dim seqNo As Long
+        For j As Integer = 0 To mCount - 1
+            ret = logOleDB.SelectSqlScalar("SELECT count(*) FROM cHistory Where RelNo=" & relNo & " And Dates=#" & Format(mDates(j), LocaleDateFormat) & "#")
+            If ret = 0 Then
+                ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM cHistory")
+                If ret Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(ret)
+                sql = "Insert Into cHistory (SeqNo,RelNo,UserID,StationID,SerialNo,WriteDates,Dates,LunchBreak,cradle,cal_Date_Pc,process_err"
+                For i As Integer = 1 To SensorCount
+                    sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "Ratio,Gas" & i & "Enable,Gas" & i & "Before,Gas" & i & "After,"
+                    sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit,"
+                    sql &= "Gas" & i & "Warning,Gas" & i & "Alarm,Gas" & i & "Third,Gas" & i & "Applied,Gas" & i & "Judge,"
+                    sql &= "Gas" & i & "Applied_Zero,Gas" & i & "Zero_Judge,Gas" & i & "Before_Zero,Gas" & i & "After_Zero"
+                Next i
+                sql &= ") Values (" & seqNo & "," & relNo & ",'"
+                sql &= g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
+                sql &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
+                sql &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
+                sql &= HistRowHead(j, cradle, calDatePc)
+                For i As Integer = 0 To SensorCount - 1
+                    With GasDataHist(i, j)
+                        sql &= "'" & Replace(GasLists(i).Names, "'", "''") & "','" & GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
+                        sql &= GasLists(i).Points & ",'" & Replace(GasLists(i).Units, "'", "''") & "'," & GasLists(i).Ratio & "," & GasLists(i).Enabled & ",'"
+                        sql &= .Before & "','" & .After & "',"
+                        sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "',"
+                        sql &= .Warn & "," & .Alarm & ",'" & .AlarmH & "','" & .Applied & "'," & .BumpJudge & ",'"
+                        sql &= .AppliedZero & "','" & .JudgeZero & "','" & .BeforeZero & "','" & .AfterZero & "'"
+                    End With
+                    sql &= IIf(i = SensorCount - 1, ");", ",")
+                Next i
+                logOleDB.ExecuteSql(sql)
+            End If
+        Next j
+    End Sub
+
+    ''' <summary>
+    ''' Stores the bump test rows (mDates, GasDataHist) under the detector's 'Bump Test' header; a
+    ''' row whose date is already stored is skipped.
+    ''' </summary>
+    Friend Overrides Sub InsertBumpHist(ByVal logOleDB As OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
+        Dim relNo As Long = HistHeader(logOleDB, HeaderTypeEnums.enumHeadBumpTest, "Bump Test")
+        Dim sql As String
+        Dim ret As Object
+        Dim seqNo As Long
+        For j As Integer = 0 To mCount - 1
+            ret = logOleDB.SelectSqlScalar("SELECT count(*) FROM bump Where RelNo=" & relNo & " And Dates=#" & Format(mDates(j), LocaleDateFormat) & "#")
+            If ret = 0 Then
+                ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM bump")
+                If ret Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(ret)
+                sql = "Insert Into bump (SeqNo,RelNo,UserID,StationID,SerialNo,WriteDates,Dates,LunchBreak,cradle,Date_Pc,process_err"
+                For i As Integer = 1 To SensorCount
+                    sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "Ratio,Gas" & i & "Enable,Gas" & i & "Before,Gas" & i & "After,Gas" & i & "Judge,"
+                    sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
+                Next i
+                sql &= ") Values (" & seqNo & "," & relNo & ",'"
+                sql &= g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
+                sql &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
+                sql &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
+                sql &= HistRowHead(j, cradle, calDatePc)
+                For i As Integer = 0 To SensorCount - 1
+                    sql &= "'" & Replace(GasLists(i).Names, "'", "''") & "','" & GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
+                    sql &= GasLists(i).Points & ",'" & Replace(GasLists(i).Units, "'", "''") & "'," & GasLists(i).Ratio & "," & GasLists(i).Enabled & ",'"
+                    sql &= GasDataHist(i, j).Before & "','" & GasDataHist(i, j).After & "'," & GasDataHist(i, j).BumpJudge & ","
+                    sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
+                    sql &= IIf(i = SensorCount - 1, ");", ",")
+                Next i
+                logOleDB.ExecuteSql(sql)
+            End If
+        Next j
+    End Sub
+
+    ''' <summary>
+    ''' Keeps one latest-calibration row per serial number, user and station (deleted and written
+    ''' again) from the detector's LastCalibration and gas settings.
+    ''' </summary>
+    Public Overrides Sub InsertLastCalHist(ByVal logOleDB As OleDbCon)
+        Dim sql As String
+        Dim seqNo As Long
+        Dim ret As Object
+
+        sql = "Delete From cLatestHist Where "
+        sql &= " SerialNo='" & Replace(g_ClsOther.ChkNulls(SerialNo, 20), "'", "''") & "'"
+        sql &= " And UserID='" & g_ClsOther.ChkNullsQuotes(User, 16) & "'"
+        sql &= " And StationID ='" & g_ClsOther.ChkNullsQuotes(Station, 16) & "'"
+        logOleDB.ExecuteSql(sql)
+
+        ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM cLatestHist")
+        If ret Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(ret)
+
+        sql = "Insert Into cLatestHist (SeqNo,UserID,SerialNo,StationID,WriteDates,CalLimit"
+        For i As Integer = 1 To SensorCmdCount
+            sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "Ratio,Gas" & i & "Enable,Gas" & i & "AutoCal,Gas" & i & "CalDate,Gas" & i & "Before,Gas" & i & "After,"
+            sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
+        Next i
+        sql &= ") Values (" & seqNo & ",'"
+        sql &= g_ClsOther.ChkNullsQuotes(User, 16) & "','"
+        sql &= Replace(g_ClsOther.ChkNulls(SerialNo, 20), "'", "''") & "','"
+        sql &= g_ClsOther.ChkNullsQuotes(Station, 16) & "',"
+        sql &= "#" & Format(Now(), LocaleDateFormat) & "#,"
+        sql &= CalibrationPeriodCheckMethod.Read & ","
+        For idx As Integer = 0 To SensorCmdCount - 1
+            sql &= "'" & Replace(Name.Read.Data(idx), "'", "''") & "',"
+            sql &= FullScale.Read.Data(idx) & "," & Digit.Read.Data(idx) & "," & Point.Read.Point(idx) & ",'"
+            sql &= Replace(g_ClsOther.CodeUnitStr(Unit.Read.Data(idx)), "'", "''") & "',"
+            ' The GX-3R has no relative sensitivity and no IR high range: -101.
+            sql &= -101 & ","
+            sql &= IIf(GasCombination.Read.Sensor(idx) > 0, "True", "False") & ","
+            sql &= AutoCALDensity.Read.SensorValue(idx) & ","
+            sql &= "#" & Format(LastCalibration.Read.CalDate(idx), LocaleDateFormat) & "#,"
+            sql &= LastCalibration.Read.Before(idx) & "," & LastCalibration.Read.After(idx) & ","
+            sql &= "-101,-101,-101,'-101'"
+            sql &= IIf(idx = SensorCmdCount - 1, ");", ",")
+        Next idx
+        logOleDB.ExecuteSql(sql)
+    End Sub
+#End Region
+
+#Region "EXTRA gas"
+    ''' <summary>
+    ''' Entry 1 of the slot-5 gas table (LIData row 4) is the "EXTRA" gas, whose settings are the
+    ''' detector's own. When slot 5 is set to it, the entry takes the gas data, alarm points and
+    ''' limits just read for slot 5, so the table lists the gas actually in use.
+    ''' </summary>
+    Private Sub EXTRA2LI()
+        Const slot As Integer = 4
+        With LIData(slot, 1)
+            .Name3 = AllGasData.Read.GasName3(slot)
+            .Name = AllGasData.Read.GasName(slot)
+            .FullScale = AllGasData.Read.FullScale(slot)
+            .Digit = AllGasData.Read.Digit(slot)
+            .Point = Point.Read.Point(slot)
+            .Unit = AllGasData.Read.Unit(slot)
+            .Warn = FirstAlarm.Read.SensorValue(slot)
+            .Alarm = SecondAlarm.Read.SensorValue(slot)
+            .AlarmH = ThirdAlarm.Read.SensorValue(slot)
+            .Stel = STELAlarm.Read.SensorValue(slot)
+            .Twa = TWAAlarm.Read.SensorValue(slot)
+            .AutoCal = AutoCALDensity.Read.SensorValue(slot)
+            .AlarmLoLimit = LimitAlarm.Under.SensorValue(slot)
+            .AlarmHiLimit = LimitAlarm.Upper.SensorValue(slot)
+            .StelLoLimit = LimitSTEL.Under.SensorValue(slot)
+            .StelHiLimit = LimitSTEL.Upper.SensorValue(slot)
+            .TWALoLimit = LimitTWA.Under.SensorValue(slot)
+            .TWAHiLimit = LimitTWA.Upper.SensorValue(slot)
+            .CalLoLimit = LimitCalCons.Under.SensorValue(slot)
+            .CalHiLimit = LimitCalCons.Upper.SensorValue(slot)
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Reads every setting again after the instrument form changed the gas table (False) or
+    ''' restored the alarm settings (True), and stores them as a new device log, without a log
+    ''' download.
+    ''' </summary>
+    Friend Sub getExtra(ByVal afterRecovery As Boolean)
+        Dim keep As Integer = intTmp
+        intTmp = 0
+        Try
+            getAllParameter()
+        Finally
+            intTmp = keep
+        End Try
+    End Sub
+#End Region
+
 End Class

@@ -208,25 +208,119 @@ Public Module mdlCalibrationStation
         Return CultureInfo.CurrentCulture.TextInfo.ListSeparator
     End Function
 
-    Public Sub setSolenoidGas(ByVal zero As Integer, ByVal gas2 As Integer, ByVal gas3 As Integer)
+    ''' <summary>
+    ''' Builds dtbSolenoidAndGas, one row per cylinder of the run, from the columns of dtbGasGroup
+    ''' chosen for it: the STD= column on valve 2 (GAS1), a GAS2= column on valve 3 and a GAS3=
+    ''' column on valve 4, in the order of dtbGasGroup. gas1, gas2 and gas3 name these columns by
+    ''' index where the caller knows them (below 1: by caption only). Columns: CylinderName (the
+    ''' caption), SolenoidNo, Application (devices using the cylinder, counted by getSolenoid),
+    ''' GasGroupColumn, then one column per gas (named like the gas) holding its concentration in
+    ''' each cylinder that contains it.
+    ''' </summary>
+    Public Sub setSolenoidGas(ByVal gas1 As Integer, ByVal gas2 As Integer, ByVal gas3 As Integer)
+        dtbSolenoidAndGas.Rows.Clear()
+        dtbSolenoidAndGas.Columns.Clear()
+        dtbSolenoidAndGas.Columns.Add("CylinderName", GetType(String))
+        dtbSolenoidAndGas.Columns.Add("SolenoidNo", GetType(Integer))
+        dtbSolenoidAndGas.Columns.Add("Application", GetType(Integer))
+        dtbSolenoidAndGas.Columns.Add("GasGroupColumn", GetType(Integer))
+        ' The header rows of dtbGasGroup hold the gases; the device rows below them hold counts.
+        Dim headerRows As Integer = Math.Min(Math.Max(g_MixCnt, 1), dtbGasGroup.Rows.Count)
+        For i As Integer = 1 To dtbGasGroup.Columns.Count - 1
+            Dim caption As String = dtbGasGroup.Columns(i).Caption
+            Dim solenoid As Integer
+            If i = gas1 OrElse caption.StartsWith("STD=") Then
+                solenoid = 2
+            ElseIf i = gas2 OrElse caption.StartsWith("GAS2=") Then
+                solenoid = 3
+            ElseIf i = gas3 OrElse caption.StartsWith("GAS3=") Then
+                solenoid = 4
+            Else
+                Continue For
+            End If
+            Dim row As DataRow = dtbSolenoidAndGas.NewRow()
+            row("CylinderName") = caption
+            row("SolenoidNo") = solenoid
+            row("Application") = 0
+            row("GasGroupColumn") = i
+            For r As Integer = 0 To headerRows - 1
+                Dim cell As Object = dtbGasGroup.Rows(r)(i)
+                If cell Is DBNull.Value OrElse CStr(cell) = "" OrElse CStr(cell) = "---(---)" Then Continue For
+                Dim gas As String = CStr(cell)
+                If Not dtbSolenoidAndGas.Columns.Contains(gas) Then dtbSolenoidAndGas.Columns.Add(gas, GetType(Single))
+                Dim name As String = "", value As String = ""
+                g_ClsOther.PickupNumeric(gas, name, value)
+                row(gas) = If(IsNumeric(value), CSngComma(value), 0)
+            Next
+            dtbSolenoidAndGas.Rows.Add(row)
+        Next
     End Sub
 
+    ''' <summary>
+    ''' Whether channel index of a GX-2012 takes part in a run: its HC channel (gas name "HC")
+    ''' only while the instrument is in HC mode (flammable pattern not 0); every other channel.
+    ''' </summary>
     Public Function isEnableHC(ByVal index As Integer, ByVal dev As BaseDevice) As Boolean
-        Return True
+        If Trim(dev.Name.Read.Data(index)) <> "HC" Then Return True
+        Return dev.FlammablePattern.Data1 <> 0
     End Function
 
-    Public Function IsSameGas(ByVal gas1 As String, ByVal gas2 As String) As Boolean
-        Return gas1 = gas2
+    ''' <summary>Whether an instrument's gas ("NAME(conc unit)") is the gas of a cylinder.</summary>
+    Public Function IsSameGas(ByVal deviceGas As String, ByVal cylinderGas As String) As Boolean
+        Return Trim(deviceGas) = Trim(cylinderGas)
     End Function
 
-    Public Function IsDependGas(ByVal gas1 As String, ByVal gas2 As String) As Boolean
-        Return False
+    ''' <summary>
+    ''' Whether a cylinder is the nitrogen zero gas an instrument's gas needs: CO2 is zeroed with
+    ''' N2 (cylinders "N2(CO2 0ppm)", "N2(0)").
+    ''' </summary>
+    Public Function IsDependGas(ByVal deviceGas As String, ByVal cylinderGas As String) As Boolean
+        Return Trim(cylinderGas).StartsWith("N2(") AndAlso Trim(deviceGas).StartsWith("CO2(")
     End Function
 
+    ''' <summary>
+    ''' State of the docked instruments: one is selected; one is in a process (automatic, manual,
+    ''' confirm, calibration, bump or pause); the main window is cancelling a process.
+    ''' </summary>
     Public Sub ElemNumbers(ByRef isSelected As Boolean, ByRef isBusy As Boolean, ByRef isCanceled As Boolean)
+        isSelected = False
+        isBusy = False
+        For i As Integer = 0 To g_Cradles.Count - 1
+            Dim dev As BaseDevice = g_Cradles(i).Device
+            If dev Is Nothing Then Continue For
+            If dev.IsSelected Then isSelected = True
+            Select Case dev.Status
+                Case BaseDevice.EnumStatus.Auto, BaseDevice.EnumStatus.Manual, BaseDevice.EnumStatus.Confirm, _
+                     BaseDevice.EnumStatus.Calibration, BaseDevice.EnumStatus.Bump, BaseDevice.EnumStatus.Pause
+                    isBusy = True
+            End Select
+        Next
+        isCanceled = g_MainForm IsNot Nothing AndAlso g_MainForm.Status = frmMain.EnumStatus.CANCEL
     End Sub
 
+    ''' <summary>
+    ''' The power-on period of an instrument around day, from its power events (LOG_HEAD TYPES 7):
+    ''' from the last power-on before day to the first power-off after it (day when there is none).
+    ''' Without a power-on before day both ends are day.
+    ''' </summary>
     Public Sub PonPoff(ByVal model As String, ByVal serialNo As String, ByVal day As Date, ByRef powerOn As Date, ByRef powerOff As Date)
+        powerOn = day
+        powerOff = day
+        Dim db As New General.OleDbCon(g_Setting.DataLocation)
+        Try
+            Dim sql As String = "SELECT p.DATES FROM LOG_HEAD h, POWER_EVENT p WHERE h.SEQNO = p.RELNO" & _
+                " AND h.SERIALNO = @p0 AND h.TYPES = @p1 AND h.MODEL = @p2 AND p.DATES {0} @p3 AND p.POWER_TYPE {1} ORDER BY p.DATES {2}"
+            Dim dr As System.Data.Common.DbDataReader = db.SelectSql(String.Format(sql, "<", "<> 0", "DESC"), serialNo, CInt(HeaderTypeEnums.enumHeadPower), model, day)
+            Dim found As Boolean = dr.Read()
+            If found Then powerOn = CDate(dr.GetValue(0))
+            dr.Close()
+            If Not found Then Exit Sub
+            dr = db.SelectSql(String.Format(sql, ">", "= 0", "ASC"), serialNo, CInt(HeaderTypeEnums.enumHeadPower), model, day)
+            If dr.Read() Then powerOff = CDate(dr.GetValue(0))
+            dr.Close()
+        Finally
+            db.Disconnect()
+        End Try
     End Sub
 
 End Module

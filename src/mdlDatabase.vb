@@ -152,18 +152,17 @@ Module mdlDatabase
 
     ''' <summary>
     ''' At the start: makes the system database at fileName, or what it lacks, with the M_RIGHTUSE
-    ''' rows that are read before any is written. M_STDGAS starts empty: frmGas1Select then
-    ''' proposes the standard gases itself.
+    ''' row that is read before any code writes it (CERTIFICATE_COUNT, LogHeader.4.vb). The other
+    ''' objects are written where missing by their writers; M_STDGAS starts empty, and
+    ''' frmGas1Select then proposes the standard gases itself.
     ''' </summary>
     Public Sub CreateSystemDbIfMissing(ByVal fileName As String)
         MakeFolder(fileName)
         CreateTables(fileName, SystemTables, True)
         Dim db As New OleDbCon(fileName)
         Try
-            For Each row As String() In New String()() {New String() {"Password", ""}, New String() {"CERTIFICATE_COUNT", "0"}}
-                db.ExecuteSql("INSERT INTO M_RIGHTUSE ([OBJECT], ADMIN) SELECT @p0, @p1" & _
-                              " WHERE NOT EXISTS (SELECT * FROM M_RIGHTUSE WHERE [OBJECT] = @p0)", row(0), row(1))
-            Next
+            db.ExecuteSql("INSERT INTO M_RIGHTUSE ([OBJECT], ADMIN) SELECT @p0, @p1" & _
+                          " WHERE NOT EXISTS (SELECT * FROM M_RIGHTUSE WHERE [OBJECT] = @p0)", "CERTIFICATE_COUNT", "0")
         Finally
             db.Disconnect()
         End Try

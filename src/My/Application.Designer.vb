@@ -1,5 +1,3 @@
-Imports System.IO
-
 Namespace My
 
     ''' <summary>
@@ -18,15 +16,14 @@ Namespace My
 
         Protected Overrides Sub OnCreateMainForm()
             StartupDirectory = System.Windows.Forms.Application.StartupPath
-            curCul = Globalization.CultureInfo.CurrentCulture.Name
-            Directory.CreateDirectory(Path.Combine(StartupDirectory, "log"))
+            ' The first line also makes the log folder, which the other logs of the program expect.
             g_AppLog.WriteLine(General.AppLog.EnumLogMode.RELEASE, "Start " & System.Windows.Forms.Application.ProductName & " " & System.Windows.Forms.Application.ProductVersion)
 
-            g_Setting = New Setting(Path.Combine(StartupDirectory, "setting.ini"))
+            g_Setting = New Setting(StartupDirectory & "\setting.ini")
 
             ' The system database lies beside the program; the log database where the settings say.
-            g_SysDataLocation = Path.Combine(StartupDirectory, "SDMSystem.mdb")
-            If g_Setting.DataLocation = "" Then g_Setting.DataLocation = Path.Combine(StartupDirectory, "SDMLog.mdb")
+            g_SysDataLocation = StartupDirectory & "\SDMSystem.mdb"
+            If g_Setting.DataLocation = "" Then g_Setting.DataLocation = StartupDirectory & "\SDMLog.mdb"
             Try
                 CreateSystemDbIfMissing(g_SysDataLocation)
                 CreateLogDbIfMissing(g_Setting.DataLocation)

@@ -40,4 +40,12 @@ Namespace My
             End Get
         End Property
     End Class
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.DockingE2.My.MySettings
+            Get
+                Return Global.DockingE2.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
