@@ -22,6 +22,9 @@ Public MustInherit Class BaseCradle
         ''' </summary>
         DuplicateSerialNo = -1
         Standby
+        ' The names frmMain's device list reads these two states under.
+        CommError = DuplicateSerialNo
+        NoError = Standby
     End Enum
 
     Public Enum EnumStatus

@@ -1175,22 +1175,23 @@ Public MustInherit Class BaseDevice
     End Function
 
     ''' <summary>
-    ''' Interval trend sectors: startPos is the oldest written sector, limitPos the newest and
-    ''' sectorCount the number of written sectors (startPos -1 and 0 when the log is empty).
+    ''' Interval trend sectors: startPos is the oldest written sector, limitPos the newest (counted on
+    ''' past IntervalSectorEp when the log wraps, so it is never below startPos) and sectorCount the
+    ''' number of written sectors; startPos -1 and 0 sectors when the log is empty.
     ''' </summary>
     Protected Overridable Sub getAdderss(ByVal fpath As String, ByRef startPos As Long, ByRef limitPos As Long, ByRef sectorCount As Integer)
         sectorCount = ScanRing(fpath, IntervalSectorSp, IntervalSectorEp, IntervalSectorSz, False, startPos, limitPos)
+        If limitPos < startPos Then limitPos += IntervalSectorEp - IntervalSectorSp + IntervalSectorSz
     End Sub
 
     ''' <summary>
-    ''' Loads the next interval trend sector after pos into data and sets idx to 0. False when the
-    ''' sector at pos was the last one to read (sectorCount used up or pos = limitPos).
+    ''' Loads the interval trend sector after pos (IntervalSectorSp after IntervalSectorEp) into data
+    ''' and sets idx to 0. False when the sectorCount sectors getAdderss found are all read.
     ''' </summary>
     Protected Overridable Function NextOne(ByRef sectorCount As Integer, ByVal fileNo As Integer, ByVal limitPos As Long, ByRef pos As Long, ByRef idx As Integer, ByVal recSize As Integer, ByRef data() As Byte) As Boolean
-        Dim sectorStart As Long = IntervalSectorSp + ((pos - IntervalSectorSp) \ IntervalSectorSz) * IntervalSectorSz
         sectorCount -= 1
-        If sectorCount <= 0 OrElse sectorStart = limitPos Then Return False
-        pos = sectorStart + IntervalSectorSz
+        If sectorCount <= 0 Then Return False
+        pos = IntervalSectorSp + ((pos - IntervalSectorSp) \ IntervalSectorSz + 1) * IntervalSectorSz
         If pos > IntervalSectorEp Then pos = IntervalSectorSp
         idx = 0
         data = getFlashDump(fileNo, pos, recSize)
@@ -1229,14 +1230,18 @@ Public MustInherit Class BaseDevice
     End Sub
 
     Private Sub UpdatePort(ByVal logOleDB As General.OleDbCon, ByVal dateCol As String, ByVal beforeCol As String, ByVal afterCol As String, ByVal values As StructureCommandResponse19)
-        Dim sql As String = "UPDATE PORT SET "
+        Dim sets As New List(Of String)
+        Dim vals As New List(Of Object)
         For i As Integer = 1 To SensorCmdCount
-            sql &= IIf(i > 1, ",", "") & dateCol & i & "=" & logOleDB.Val2SqlStr(values.Read.CalDate(i - 1))
-            sql &= "," & beforeCol & i & "=" & logOleDB.Val2SqlStr(values.Read.Before(i - 1))
-            sql &= "," & afterCol & i & "=" & logOleDB.Val2SqlStr(values.Read.After(i - 1))
+            sets.Add(dateCol & i & "=@p" & vals.Count)
+            vals.Add(values.Read.CalDate(i - 1))
+            sets.Add(beforeCol & i & "=@p" & vals.Count)
+            vals.Add(values.Read.Before(i - 1))
+            sets.Add(afterCol & i & "=@p" & vals.Count)
+            vals.Add(values.Read.After(i - 1))
         Next i
-        sql &= " WHERE ID=" & logOleDB.Val2SqlStr(ID)
-        logOleDB.ExecuteSql(sql)
+        vals.Add(ID)
+        logOleDB.ExecuteSql("UPDATE PORT SET " & String.Join(",", sets.ToArray()) & " WHERE ID=@p" & (vals.Count - 1), vals.ToArray())
     End Sub
 #End Region
 

@@ -112,7 +112,7 @@ Partial Public Class GX2009
                         End If
 
                         ClearHeaderBuffer()
-                        SetHeader(DataBuff, DataLp, logOleDB, HeaderTypeEnums.enumHeadAlarm)
+                        SetHeader(DataBuff, DataLp, logOleDB, 1)
                         NextHead = False
 
                         ' This path must match the one built in InsertAlarmTrend, which reads the
@@ -378,6 +378,7 @@ Partial Public Class GX2009
 
         Try
             logOleDB.Begin()
+            ClearEventBuffer() ' events of the previous reader belong to no header here
             cFile = FreeFile()
             FileOpen(cFile, fpath, OpenMode.Binary, OpenAccess.Read)
 
@@ -404,7 +405,7 @@ Partial Public Class GX2009
                     DataLp = 0
 
                     'Insert Event Header
-                    SetHeader(DataBuff, DataLp, logOleDB, HeaderTypeEnums.enumHeadAlarmEvent)
+                    SetHeader(DataBuff, DataLp, logOleDB, 2)
 
                     DataLp += 2
 
@@ -577,6 +578,7 @@ Partial Public Class GX2009
         Try
             Dim i As Long
             logOleDB.Begin()
+            ClearEventBuffer() ' events of the previous reader belong to no header here
 
             fnum = FreeFile()
             FileOpen(fnum, fpath, OpenMode.Binary, OpenAccess.Read)

@@ -129,7 +129,7 @@ Partial Public Class GX2012
                         End If
 
                         ClearHeaderBuffer()
-                        SetHeader(DataBuff, DataLp, logOleDB, HeaderTypeEnums.enumHeadAlarm)
+                        SetHeader(DataBuff, DataLp, logOleDB, 1)
                         NextHead = False
 
                         ' This path must match the one built in InsertAlarmTrend, which reads the
@@ -431,6 +431,7 @@ Partial Public Class GX2012
 
         Try
             logOleDB.Begin()
+            ClearEventBuffer() ' events of the previous reader belong to no header here
             cFile = FreeFile()
             FileOpen(cFile, fpath, OpenMode.Binary, OpenAccess.Read)
 

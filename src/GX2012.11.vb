@@ -133,6 +133,7 @@ Partial Public Class GX2012
         Try
             Dim i As Long
             logOleDB.Begin()
+            ClearEventBuffer() ' events of the previous reader belong to no header here
 
             fnum = FreeFile()
             FileOpen(fnum, fpath, OpenMode.Binary, OpenAccess.Read)

@@ -287,7 +287,7 @@ Partial Public Class GX2012
                     ClearHeaderBuffer()
                     ClearSnapBuffer()
                     ptr = 0
-                    SetHeader(vLineBytes, ptr, logOleDB, HeaderTypeEnums.enumHeadSnapShot)
+                    SetHeader(vLineBytes, ptr, logOleDB, 3)
                     ' Skips the two bytes that follow the header before the gas data.
                     ptr = ptr + 2
 

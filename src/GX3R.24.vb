@@ -59,41 +59,70 @@ Partial Public Class GX3R
 
 #Region "Log download"
     ''' <summary>
+    ''' Inserts one row into table; the values go in as the parameters @p0, @p1, ... in the order
+    ''' of the columns.
+    ''' </summary>
+    Private Shared Sub InsertRow(ByVal logOleDB As OleDbCon, ByVal table As String, ByVal cols As List(Of String), ByVal vals As List(Of Object))
+        Dim marks(cols.Count - 1) As String
+        For i As Integer = 0 To cols.Count - 1
+            marks(i) = "@p" & i
+        Next
+        logOleDB.ExecuteSql("INSERT INTO " & table & " (" & String.Join(",", cols.ToArray()) & ") VALUES (" & String.Join(",", marks) & ")", vals.ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' MAX(SEQNO)+1 of table, 1 when it is empty.
+    ''' </summary>
+    Private Shared Function NextSeqNo(ByVal logOleDB As OleDbCon, ByVal table As String) As Long
+        Dim ret As Object = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM " & table)
+        If ret Is Nothing OrElse ret Is DBNull.Value Then Return 1
+        Return CLng(ret)
+    End Function
+
+    ''' <summary>
+    ''' The header columns of Log_Head and GasBase's values, Types and FolderID given.
+    ''' </summary>
+    Private Sub AddHeadColumns(ByVal cols As List(Of String), ByVal vals As List(Of Object), ByVal seqNo As Long, ByVal names As String, ByVal types As Integer, ByVal folderID As String)
+        cols.AddRange(New String() {"SeqNo", "[Names]", "Dates", "[Last]", "UserID", "StationID", "SerialNo", "Types", "Model", "RomNum", "[Interval]", "Sampling", "FolderID", "Dcount", "LunchBreak", "LEL_lo", "LEL_hi", "ppm_lo", "ppm_hi", "vol_lo", "vol_hi", "A1H"})
+        vals.AddRange(New Object() {seqNo, IIf(Len(names) > 0, names, " "), GasBase.Dates, GasBase.Last, g_ClsOther.ChkNulls(GasBase.UserID, 16), g_ClsOther.ChkNulls(GasBase.StationID, 16), g_ClsOther.ChkNulls(GasBase.SerialNo, 20), types, Model, RomNumber.Read, GasBase.Interval, GasBase.Sampling, IIf(Len(folderID) > 0, folderID, " "), GasBase.Dcount, GasBase.LunchBreak, GasBase.LEL_lo, GasBase.LEL_hi, GasBase.ppm_lo, GasBase.ppm_hi, GasBase.vol_lo, GasBase.vol_hi, GasBase.A1H})
+    End Sub
+
+    ''' <summary>
+    ''' The gas columns of Log_Head for gases 1 to count from GasLists.
+    ''' </summary>
+    Private Sub AddHeadGasColumns(ByVal cols As List(Of String), ByVal vals As List(Of Object), ByVal count As Integer)
+        For i As Integer = 0 To count - 1
+            Dim g As String = "Gas" & (i + 1)
+            With GasLists(i)
+                cols.AddRange(New String() {g & "Name", g & "Full", g & "DESIT", g & "Enable", g & "Point", g & "Unit", g & "UpperLimit", g & "Max", g & "Avr", g & "Min", g & "MaxDate", g & "MinDate", g & "Warning", g & "Alarm", g & "Stel", g & "Twa", g & "Ratio", g & "Third", g & "_IRHiFs", g & "_IRHiChg", g & "_IRHiPnt", g & "_IRHiUnit"})
+                vals.AddRange(New Object() {IIf(Len(.Names) > 0, .Names, " "), .FullScale, .Digit, .Enabled, .Points, IIf(Len(.Units) > 0, .Units, " "), .Upper_Limit, .Max, .Avr, .Min, .MaxDate, .MinDate, .Warning, .Alarm, .Stel, .Twa, .Ratio, .AlarmH, .IR_Hi_FullScale, .IR_Hi_Chg, .IR_Hi_Point, .IR_Hi_Unit})
+            End With
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Returns the SEQNO of a Log_Head row matching this header, or -1 when none exists. Rows
     ''' always match on serial, user and station; each type adds its Types (and Dates where one
     ''' row is kept per record).
     ''' </summary>
     Private Function CheckDuplicate(ByVal logOleDB As OleDbCon, ByVal typ As HeaderTypeEnums) As Long
-        Dim dReader As System.Data.Common.DbDataReader
-        Dim Fcount As Long
-        Dim SQL As String
-
-        SQL = "Select SEQNO From Log_Head Where "
-        SQL = SQL & " SerialNo='" & Replace(g_ClsOther.ChkNulls(GasBase.SerialNo, 20), "'", "''") & "'"
-        SQL = SQL & " And UserID='" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "'"
-        SQL = SQL & " And StationID ='" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "'"
-
+        Dim SQL As String = "Select SEQNO From Log_Head Where SerialNo=@p0 And UserID=@p1 And StationID=@p2 And Types=@p3"
+        Dim types As Integer = typ
+        ' InsertInterval stores Sampling 0 as Types 1 and any other as 9.
+        If typ = HeaderTypeEnums.enumHeadInterval Then types = IIf(GasBase.Sampling = 0, 1, 9)
         Select Case typ
-            Case HeaderTypeEnums.enumHeadInterval
-                ' InsertInterval stores Sampling 0 as Types 1 and any other as 9.
-                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                SQL = SQL & " And Types=" & IIf(GasBase.Sampling = 0, 1, 9) & ";"
-            Case HeaderTypeEnums.enumHeadAlarm, HeaderTypeEnums.enumHeadAlarmEvent
-                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
-                SQL = SQL & " And Types=" & CInt(typ) & ";"
+            Case HeaderTypeEnums.enumHeadInterval, HeaderTypeEnums.enumHeadAlarm, HeaderTypeEnums.enumHeadAlarmEvent
+                SQL &= " And Dates=@p4"
             Case Else
-                ' Trouble, power, setting and alarm check keep one header per detector.
-                SQL = SQL & " And Types=" & CInt(typ) & ";"
+                ' Histories, trouble, power, setting and alarm check keep one header per detector.
         End Select
 
-        dReader = logOleDB.SelectSql(SQL)
-        If dReader.Read Then
-            Fcount = CLng(dReader.GetValue(0))
-        Else
-            Fcount = -1
-        End If
+        Dim vals As New List(Of Object)(New Object() {g_ClsOther.ChkNulls(GasBase.SerialNo, 20), g_ClsOther.ChkNulls(GasBase.UserID, 16), g_ClsOther.ChkNulls(GasBase.StationID, 16), types})
+        If SQL.EndsWith("@p4") Then vals.Add(GasBase.Dates)
+        Dim Fcount As Long = -1
+        Dim dReader As System.Data.Common.DbDataReader = logOleDB.SelectSql(SQL, vals.ToArray())
+        If dReader.Read Then Fcount = CLng(dReader.GetValue(0))
         dReader.Close()
-
         Return Fcount
     End Function
 
@@ -136,69 +165,21 @@ Partial Public Class GX3R
             GasBase.Dcount = mEventCount - mUnitEventCount
         End If
 
-        Dim sql As String
-        Dim ret As Object
-        Dim logNo As Long
-        sql = "SELECT MAX(SEQNO)+1 FROM Log_Head"
-        ret = logOleDB.SelectSqlScalar(sql)
-        If ret Is DBNull.Value Then logNo = 1 Else logNo = CLng(ret)
-
-        sql = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,A1H"
-        For i As Integer = 1 To 6
-            sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "DESIT,Gas" & i & "Enable,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "UpperLimit,"
-            sql &= "Gas" & i & "Max,Gas" & i & "Avr,Gas" & i & "Min,Gas" & i & "MaxDate,Gas" & i & "MinDate,Gas" & i & "Warning,Gas" & i & "Alarm,Gas" & i & "Stel,Gas" & i & "Twa,Gas" & i & "Ratio,Gas" & i & "Third,"
-            sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
-        Next i
-        sql &= ") Values ("
-        sql &= logNo & ","
-        sql &= "'" & IIf(Len(GasBase.Names) > 0, Replace(GasBase.Names, "'", "''"), " ") & "',"
-        sql &= "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
-        sql &= "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
-        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-        sql &= "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-        sql &= IIf(GasBase.Sampling = 0, 1, 9) & ","
-        sql &= "'" & Model & "',"
-        sql &= "'" & RomNumber.Read & "',"
-        sql &= GasBase.Interval & ","
-        sql &= GasBase.Sampling & ","
-        sql &= "'" & IIf(Len(GasBase.FolderID) > 0, Replace(GasBase.FolderID, "'", "''"), " ") & "',"
-        sql &= GasBase.Dcount & ","
-        sql &= GasBase.LunchBreak & ","
-        sql &= GasBase.LEL_lo & "," & GasBase.LEL_hi & ","
-        sql &= GasBase.ppm_lo & "," & GasBase.ppm_hi & ","
-        sql &= GasBase.vol_lo & "," & GasBase.vol_hi & ","
-        sql &= GasBase.A1H & ","
+        Dim logNo As Long = NextSeqNo(logOleDB, "Log_Head")
+        Dim cols As New List(Of String)
+        Dim vals As New List(Of Object)
+        AddHeadColumns(cols, vals, logNo, GasBase.Names, IIf(GasBase.Sampling = 0, 1, 9), GasBase.FolderID)
         ' Six gas groups: the five sensors and the temperature channel.
-        For i As Integer = 0 To 5
-            sql &= "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','"
-            sql &= GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
-            sql &= IIf(GasLists(i).Enabled, "True", "False") & ","
-            sql &= GasLists(i).Points & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "','"
-            sql &= GasLists(i).Upper_Limit & "','" & GasLists(i).Max & "','" & GasLists(i).Avr & "','" & GasLists(i).Min & "',"
-            sql &= "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
-            sql &= GasLists(i).Warning & "','" & GasLists(i).Alarm & "','" & GasLists(i).Stel & "','" & GasLists(i).Twa & "',"
-            sql &= GasLists(i).Ratio & ",'" & GasLists(i).AlarmH & "',"
-            sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
-            sql &= IIf(i = 5, ");", ",")
-        Next i
-        logOleDB.ExecuteSql(sql)
+        AddHeadGasColumns(cols, vals, 6)
+        InsertRow(logOleDB, "Log_Head", cols, vals)
 
-        sql = "SELECT MAX(SEQNO)+1 FROM INTERVAL_EVENT"
-        ret = logOleDB.SelectSqlScalar(sql)
-        Dim evNo As Long
-        If ret Is DBNull.Value Then evNo = 1 Else evNo = CLng(ret)
         ' Every event row is inserted, unit events included; RelNo ties it to the header.
+        Dim evNo As Long = NextSeqNo(logOleDB, "INTERVAL_EVENT")
         For l As Integer = 0 To mEventCount - 1
-            sql = "Insert Into Interval_Event(SeqNo,RelNo,Datetimes,BaseDate,"
-            sql &= "Gas1Event,Gas2Event,Gas3Event,Gas4Event,Gas5Event,Gas6Event,COMMONDATA) Values ("
-            sql &= evNo & "," & logNo & ","
-            sql &= "#" & Format(GasEvents(l).Dates, LocaleDateFormat) & "#,"
-            sql &= "#" & Format(GasEvents(l).BaseDate, LocaleDateFormat) & "#,"
-            sql &= GasEvents(l).Gas1Event & "," & GasEvents(l).Gas2Event & "," & GasEvents(l).Gas3Event & ","
-            sql &= GasEvents(l).Gas4Event & "," & GasEvents(l).Gas5Event & "," & GasEvents(l).Gas6Event & ","
-            sql &= "'" & Replace(GasEvents(l).CommonData, "'", "''") & "');"
-            logOleDB.ExecuteSql(sql)
+            With GasEvents(l)
+                logOleDB.ExecuteSql("Insert Into Interval_Event(SeqNo,RelNo,Datetimes,BaseDate,Gas1Event,Gas2Event,Gas3Event,Gas4Event,Gas5Event,Gas6Event,COMMONDATA) Values (@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9,@p10)", _
+                    evNo, logNo, .Dates, .BaseDate, .Gas1Event, .Gas2Event, .Gas3Event, .Gas4Event, .Gas5Event, .Gas6Event, .CommonData)
+            End With
             evNo += 1
         Next l
     End Sub
@@ -307,62 +288,44 @@ Partial Public Class GX3R
     Private Function HistHeader(ByVal logOleDB As OleDbCon, ByVal typ As HeaderTypeEnums, ByVal names As String) As Long
         Dim relNo As Long = CheckDuplicate(logOleDB, typ)
         If relNo >= 0 Then Return relNo
-
-        Dim sql As String
-        Dim ret As Object = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM Log_Head")
-        If ret Is DBNull.Value Then relNo = 1 Else relNo = CLng(ret)
-
-        sql = "Insert Into Log_Head(SeqNo,[Names],Dates,[Last],UserID,StationID,SerialNo,Types,Model,RomNum,[Interval],Sampling,FolderID,Dcount,LunchBreak,LEL_lo,LEL_hi,ppm_lo,ppm_hi,vol_lo,vol_hi,A1H"
-        For i As Integer = 1 To SensorCount
-            sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "DESIT,Gas" & i & "Enable,Gas" & i & "Point,Gas" & i & "Unit,"
-            sql &= "Gas" & i & "Max,Gas" & i & "Avr,Gas" & i & "Min,Gas" & i & "MaxDate,Gas" & i & "MinDate,Gas" & i & "Warning,Gas" & i & "Alarm,Gas" & i & "Stel,Gas" & i & "Twa,Gas" & i & "Ratio,Gas" & i & "Third,"
-            sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
-        Next i
-        sql &= ") Values ("
-        sql &= relNo & ",'" & names & "',"
-        sql &= "#" & Format(GasBase.Dates, LocaleDateFormat) & "#,"
-        sql &= "#" & Format(GasBase.Last, LocaleDateFormat) & "#,"
-        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "',"
-        sql &= "'" & g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "',"
-        sql &= "'" & g_ClsOther.ChkNulls(GasBase.SerialNo, 20) & "',"
-        sql &= CInt(typ) & ","
-        sql &= "'" & Model & "',"
-        sql &= "'" & RomNumber.Read & "',"
-        sql &= GasBase.Interval & ","
-        sql &= GasBase.Sampling & ","
-        sql &= "'-----',"
-        sql &= GasBase.Dcount & ","
-        sql &= GasBase.LunchBreak & ","
-        sql &= GasBase.LEL_lo & "," & GasBase.LEL_hi & ","
-        sql &= GasBase.ppm_lo & "," & GasBase.ppm_hi & ","
-        sql &= GasBase.vol_lo & "," & GasBase.vol_hi & ","
-        sql &= GasBase.A1H & ","
-        For i As Integer = 0 To SensorCount - 1
-            sql &= "'" & IIf(Len(GasLists(i).Names) > 0, Replace(GasLists(i).Names, "'", "''"), " ") & "','"
-            sql &= GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
-            sql &= IIf(GasLists(i).Enabled, "True", "False") & ","
-            sql &= GasLists(i).Points & ",'" & IIf(Len(GasLists(i).Units) > 0, Replace(GasLists(i).Units, "'", "''"), " ") & "','"
-            sql &= GasLists(i).Max & "','" & GasLists(i).Avr & "','" & GasLists(i).Min & "',"
-            sql &= "#" & Format(GasLists(i).MaxDate, LocaleDateFormat) & "#,#" & Format(GasLists(i).MinDate, LocaleDateFormat) & "#,'"
-            sql &= GasLists(i).Warning & "','" & GasLists(i).Alarm & "','" & GasLists(i).Stel & "','" & GasLists(i).Twa & "',"
-            sql &= GasLists(i).Ratio & ",'" & GasLists(i).AlarmH & "',"
-            sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
-            sql &= IIf(i = SensorCount - 1, ");", ",")
-        Next i
-        logOleDB.ExecuteSql(sql)
+        relNo = NextSeqNo(logOleDB, "Log_Head")
+        Dim cols As New List(Of String)
+        Dim vals As New List(Of Object)
+        AddHeadColumns(cols, vals, relNo, names, typ, "-----")
+        AddHeadGasColumns(cols, vals, SensorCount)
+        InsertRow(logOleDB, "Log_Head", cols, vals)
         Return relNo
     End Function
 
     ''' <summary>
-    ''' WriteDates, Dates, LunchBreak, cradle, cal_Date_Pc/Date_Pc and process_err of history row
-    ''' j: only rows at or after calDatePc belong to the station's run and carry its cradle and err.
+    ''' The columns every history row starts with. Only rows at or after calDatePc belong to the
+    ''' station's own run and carry its cradle and err; the others get "", 12/31/1899 and 0.
     ''' </summary>
-    Private Function HistRowHead(ByVal j As Integer, ByVal cradle As String, ByVal calDatePc As Date) As String
-        Dim s As String = "#" & Format(Now, LocaleDateFormat) & "#,#" & Format(mDates(j), LocaleDateFormat) & "#," & GasBase.LunchBreak & ","
-        If calDatePc <> #12/31/1899# AndAlso mDates(j) >= calDatePc Then
-            Return s & "'" & Replace(cradle, "'", "''") & "',#" & Format(calDatePc, LocaleDateFormat) & "#," & err & ","
-        End If
-        Return s & "'',#12/31/1899#, 0,"
+    Private Sub AddHistColumns(ByVal cols As List(Of String), ByVal vals As List(Of Object), ByVal seqNo As Long, ByVal relNo As Long, ByVal j As Integer, ByVal cradle As String, ByVal calDatePc As Date, ByVal pcDateColumn As String)
+        Dim own As Boolean = calDatePc <> #12/31/1899# AndAlso mDates(j) >= calDatePc
+        cols.AddRange(New String() {"SeqNo", "RelNo", "UserID", "StationID", "SerialNo", "WriteDates", "Dates", "LunchBreak", "cradle", pcDateColumn, "process_err"})
+        vals.AddRange(New Object() {seqNo, relNo, g_ClsOther.ChkNulls(GasBase.UserID, 16), g_ClsOther.ChkNulls(GasBase.StationID, 16), g_ClsOther.ChkNulls(GasBase.SerialNo, 20), Now, mDates(j), GasBase.LunchBreak, IIf(own, cradle, ""), IIf(own, calDatePc, #12/31/1899#), IIf(own, err, 0)})
+    End Sub
+
+    ''' <summary>
+    ''' The settings columns of gas i in a history row (from GasLists) and its two readings.
+    ''' </summary>
+    Private Sub AddHistGasColumns(ByVal cols As List(Of String), ByVal vals As List(Of Object), ByVal i As Integer, ByVal j As Integer)
+        Dim g As String = "Gas" & (i + 1)
+        With GasLists(i)
+            cols.AddRange(New String() {g & "Name", g & "Full", g & "Desit", g & "Point", g & "Unit", g & "Ratio", g & "Enable", g & "Before", g & "After", g & "_IRHiFs", g & "_IRHiChg", g & "_IRHiPnt", g & "_IRHiUnit"})
+            vals.AddRange(New Object() {.Names, .FullScale, .Digit, .Points, .Units, .Ratio, .Enabled, GasDataHist(i, j).Before, GasDataHist(i, j).After, .IR_Hi_FullScale, .IR_Hi_Chg, .IR_Hi_Point, .IR_Hi_Unit})
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' True when table already holds a row of this date under relNo.
+    ''' </summary>
+    Private Shared Function HistRowExists(ByVal logOleDB As OleDbCon, ByVal table As String, ByVal relNo As Long, ByVal dates As Date) As Boolean
+        Dim dr As System.Data.Common.DbDataReader = logOleDB.SelectSql("SELECT count(*) FROM " & table & " Where RelNo=@p0 And Dates=@p1", relNo, dates)
+        Dim found As Boolean = dr.Read() AndAlso CLng(dr.GetValue(0)) > 0
+        dr.Close()
+        Return found
     End Function
 
     ''' <summary>
@@ -371,38 +334,20 @@ Partial Public Class GX3R
     ''' </summary>
     Friend Overrides Sub InsertCalHist(ByVal logOleDB As OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
         Dim relNo As Long = HistHeader(logOleDB, HeaderTypeEnums.enumHeadHistory, "Calibration Histories")
-        Dim sql As String
-        Dim ret As Object
-        Dim seqNo As Long
         For j As Integer = 0 To mCount - 1
-            ret = logOleDB.SelectSqlScalar("SELECT count(*) FROM cHistory Where RelNo=" & relNo & " And Dates=#" & Format(mDates(j), LocaleDateFormat) & "#")
-            If ret = 0 Then
-                ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM cHistory")
-                If ret Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(ret)
-                sql = "Insert Into cHistory (SeqNo,RelNo,UserID,StationID,SerialNo,WriteDates,Dates,LunchBreak,cradle,cal_Date_Pc,process_err"
-                For i As Integer = 1 To SensorCount
-                    sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "Ratio,Gas" & i & "Enable,Gas" & i & "Before,Gas" & i & "After,"
-                    sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit,"
-                    sql &= "Gas" & i & "Warning,Gas" & i & "Alarm,Gas" & i & "Third,Gas" & i & "Applied,Gas" & i & "Judge,"
-                    sql &= "Gas" & i & "Applied_Zero,Gas" & i & "Zero_Judge,Gas" & i & "Before_Zero,Gas" & i & "After_Zero"
-                Next i
-                sql &= ") Values (" & seqNo & "," & relNo & ",'"
-                sql &= g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
-                sql &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
-                sql &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
-                sql &= HistRowHead(j, cradle, calDatePc)
+            If Not HistRowExists(logOleDB, "cHistory", relNo, mDates(j)) Then
+                Dim cols As New List(Of String)
+                Dim vals As New List(Of Object)
+                AddHistColumns(cols, vals, NextSeqNo(logOleDB, "cHistory"), relNo, j, cradle, calDatePc, "cal_Date_Pc")
                 For i As Integer = 0 To SensorCount - 1
+                    AddHistGasColumns(cols, vals, i, j)
+                    Dim g As String = "Gas" & (i + 1)
                     With GasDataHist(i, j)
-                        sql &= "'" & Replace(GasLists(i).Names, "'", "''") & "','" & GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
-                        sql &= GasLists(i).Points & ",'" & Replace(GasLists(i).Units, "'", "''") & "'," & GasLists(i).Ratio & "," & GasLists(i).Enabled & ",'"
-                        sql &= .Before & "','" & .After & "',"
-                        sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "',"
-                        sql &= .Warn & "," & .Alarm & ",'" & .AlarmH & "','" & .Applied & "'," & .BumpJudge & ",'"
-                        sql &= .AppliedZero & "','" & .JudgeZero & "','" & .BeforeZero & "','" & .AfterZero & "'"
+                        cols.AddRange(New String() {g & "Warning", g & "Alarm", g & "Third", g & "Applied", g & "Judge", g & "Applied_Zero", g & "Zero_Judge", g & "Before_Zero", g & "After_Zero"})
+                        vals.AddRange(New Object() {.Warn, .Alarm, .AlarmH, .Applied, .BumpJudge, .AppliedZero, .JudgeZero, .BeforeZero, .AfterZero})
                     End With
-                    sql &= IIf(i = SensorCount - 1, ");", ",")
                 Next i
-                logOleDB.ExecuteSql(sql)
+                InsertRow(logOleDB, "cHistory", cols, vals)
             End If
         Next j
     End Sub
@@ -413,32 +358,17 @@ Partial Public Class GX3R
     ''' </summary>
     Friend Overrides Sub InsertBumpHist(ByVal logOleDB As OleDbCon, ByVal cradle As String, ByVal calDatePc As Date)
         Dim relNo As Long = HistHeader(logOleDB, HeaderTypeEnums.enumHeadBumpTest, "Bump Test")
-        Dim sql As String
-        Dim ret As Object
-        Dim seqNo As Long
         For j As Integer = 0 To mCount - 1
-            ret = logOleDB.SelectSqlScalar("SELECT count(*) FROM bump Where RelNo=" & relNo & " And Dates=#" & Format(mDates(j), LocaleDateFormat) & "#")
-            If ret = 0 Then
-                ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM bump")
-                If ret Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(ret)
-                sql = "Insert Into bump (SeqNo,RelNo,UserID,StationID,SerialNo,WriteDates,Dates,LunchBreak,cradle,Date_Pc,process_err"
-                For i As Integer = 1 To SensorCount
-                    sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "Ratio,Gas" & i & "Enable,Gas" & i & "Before,Gas" & i & "After,Gas" & i & "Judge,"
-                    sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
-                Next i
-                sql &= ") Values (" & seqNo & "," & relNo & ",'"
-                sql &= g_ClsOther.ChkNullsQuotes(GasBase.UserID, 16) & "','"
-                sql &= g_ClsOther.ChkNullsQuotes(GasBase.StationID, 16) & "','"
-                sql &= g_ClsOther.ChkNullsQuotes(GasBase.SerialNo, 20) & "',"
-                sql &= HistRowHead(j, cradle, calDatePc)
+            If Not HistRowExists(logOleDB, "bump", relNo, mDates(j)) Then
+                Dim cols As New List(Of String)
+                Dim vals As New List(Of Object)
+                AddHistColumns(cols, vals, NextSeqNo(logOleDB, "bump"), relNo, j, cradle, calDatePc, "Date_Pc")
                 For i As Integer = 0 To SensorCount - 1
-                    sql &= "'" & Replace(GasLists(i).Names, "'", "''") & "','" & GasLists(i).FullScale & "','" & GasLists(i).Digit & "',"
-                    sql &= GasLists(i).Points & ",'" & Replace(GasLists(i).Units, "'", "''") & "'," & GasLists(i).Ratio & "," & GasLists(i).Enabled & ",'"
-                    sql &= GasDataHist(i, j).Before & "','" & GasDataHist(i, j).After & "'," & GasDataHist(i, j).BumpJudge & ","
-                    sql &= GasLists(i).IR_Hi_FullScale & "," & GasLists(i).IR_Hi_Chg & "," & GasLists(i).IR_Hi_Point & ",'" & Replace(GasLists(i).IR_Hi_Unit, "'", "''") & "'"
-                    sql &= IIf(i = SensorCount - 1, ");", ",")
+                    AddHistGasColumns(cols, vals, i, j)
+                    cols.Add("Gas" & (i + 1) & "Judge")
+                    vals.Add(GasDataHist(i, j).BumpJudge)
                 Next i
-                logOleDB.ExecuteSql(sql)
+                InsertRow(logOleDB, "bump", cols, vals)
             End If
         Next j
     End Sub
@@ -448,44 +378,21 @@ Partial Public Class GX3R
     ''' again) from the detector's LastCalibration and gas settings.
     ''' </summary>
     Public Overrides Sub InsertLastCalHist(ByVal logOleDB As OleDbCon)
-        Dim sql As String
-        Dim seqNo As Long
-        Dim ret As Object
+        Dim serial As String = g_ClsOther.ChkNulls(SerialNo, 20)
+        Dim userID As String = g_ClsOther.ChkNulls(User, 16)
+        Dim stationID As String = g_ClsOther.ChkNulls(Station, 16)
+        logOleDB.ExecuteSql("Delete From cLatestHist Where SerialNo=@p0 And UserID=@p1 And StationID=@p2", serial, userID, stationID)
 
-        sql = "Delete From cLatestHist Where "
-        sql &= " SerialNo='" & Replace(g_ClsOther.ChkNulls(SerialNo, 20), "'", "''") & "'"
-        sql &= " And UserID='" & g_ClsOther.ChkNullsQuotes(User, 16) & "'"
-        sql &= " And StationID ='" & g_ClsOther.ChkNullsQuotes(Station, 16) & "'"
-        logOleDB.ExecuteSql(sql)
-
-        ret = logOleDB.SelectSqlScalar("SELECT MAX(SEQNO)+1 FROM cLatestHist")
-        If ret Is DBNull.Value Then seqNo = 1 Else seqNo = CLng(ret)
-
-        sql = "Insert Into cLatestHist (SeqNo,UserID,SerialNo,StationID,WriteDates,CalLimit"
-        For i As Integer = 1 To SensorCmdCount
-            sql &= ",Gas" & i & "Name,Gas" & i & "Full,Gas" & i & "Desit,Gas" & i & "Point,Gas" & i & "Unit,Gas" & i & "Ratio,Gas" & i & "Enable,Gas" & i & "AutoCal,Gas" & i & "CalDate,Gas" & i & "Before,Gas" & i & "After,"
-            sql &= "Gas" & i & "_IRHiFs,Gas" & i & "_IRHiChg,Gas" & i & "_IRHiPnt,Gas" & i & "_IRHiUnit"
-        Next i
-        sql &= ") Values (" & seqNo & ",'"
-        sql &= g_ClsOther.ChkNullsQuotes(User, 16) & "','"
-        sql &= Replace(g_ClsOther.ChkNulls(SerialNo, 20), "'", "''") & "','"
-        sql &= g_ClsOther.ChkNullsQuotes(Station, 16) & "',"
-        sql &= "#" & Format(Now(), LocaleDateFormat) & "#,"
-        sql &= CalibrationPeriodCheckMethod.Read & ","
+        Dim cols As New List(Of String)(New String() {"SeqNo", "UserID", "SerialNo", "StationID", "WriteDates", "CalLimit"})
+        Dim vals As New List(Of Object)(New Object() {NextSeqNo(logOleDB, "cLatestHist"), userID, serial, stationID, Now, CalibrationPeriodCheckMethod.Read})
         For idx As Integer = 0 To SensorCmdCount - 1
-            sql &= "'" & Replace(Name.Read.Data(idx), "'", "''") & "',"
-            sql &= FullScale.Read.Data(idx) & "," & Digit.Read.Data(idx) & "," & Point.Read.Point(idx) & ",'"
-            sql &= Replace(g_ClsOther.CodeUnitStr(Unit.Read.Data(idx)), "'", "''") & "',"
+            Dim g As String = "Gas" & (idx + 1)
+            cols.AddRange(New String() {g & "Name", g & "Full", g & "Desit", g & "Point", g & "Unit", g & "Ratio", g & "Enable", g & "AutoCal", g & "CalDate", g & "Before", g & "After", g & "_IRHiFs", g & "_IRHiChg", g & "_IRHiPnt", g & "_IRHiUnit"})
             ' The GX-3R has no relative sensitivity and no IR high range: -101.
-            sql &= -101 & ","
-            sql &= IIf(GasCombination.Read.Sensor(idx) > 0, "True", "False") & ","
-            sql &= AutoCALDensity.Read.SensorValue(idx) & ","
-            sql &= "#" & Format(LastCalibration.Read.CalDate(idx), LocaleDateFormat) & "#,"
-            sql &= LastCalibration.Read.Before(idx) & "," & LastCalibration.Read.After(idx) & ","
-            sql &= "-101,-101,-101,'-101'"
-            sql &= IIf(idx = SensorCmdCount - 1, ");", ",")
+            vals.AddRange(New Object() {Name.Read.Data(idx), FullScale.Read.Data(idx), Digit.Read.Data(idx), Point.Read.Point(idx), g_ClsOther.CodeUnitStr(Unit.Read.Data(idx)), -101, GasCombination.Read.Sensor(idx) > 0, _
+                AutoCALDensity.Read.SensorValue(idx), LastCalibration.Read.CalDate(idx), LastCalibration.Read.Before(idx), LastCalibration.Read.After(idx), -101, -101, -101, "-101"})
         Next idx
-        logOleDB.ExecuteSql(sql)
+        InsertRow(logOleDB, "cLatestHist", cols, vals)
     End Sub
 #End Region
 

@@ -572,7 +572,7 @@ Partial Public Class frmDevice3R
     End Function
 
     '文字列が有効か？
-    Private Function checkE2string(ByVal OrgStr As String, Optional OnlyDisplay As Boolean = False, Optional Quotes As Boolean = True) As Boolean
+    Private Function checkE2string(ByVal OrgStr As String, Optional OnlyDisplay As Boolean = False, Optional Quotes As Boolean = True, Optional Space1stOK As Boolean = False) As Boolean
         checkE2string = True
         Dim i As Integer          ' カウンタ
         Dim ptemp As Integer         ' 文字情報

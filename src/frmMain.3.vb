@@ -166,11 +166,11 @@ Partial Public Class frmMain
     ''' <returns>Return string equivalent to status code</returns>
     Private Function GetCradleStr(ByVal stsCode As BaseCradle.EnumErrString) As String
         Select Case stsCode
-            Case BaseCradle.EnumErrString.NoError
+            Case BaseCradle.EnumErrString.Standby
                 Return ""
-            Case BaseCradle.EnumErrString.CommError
+            Case BaseCradle.EnumErrString.DuplicateSerialNo
                 Return g_ClsAppMessage.GetMessage("String167")
-            ' Only CommError produces text. Every other cradle code leaves the status blank.
+            ' Only DuplicateSerialNo produces text. Every other cradle code leaves the status blank.
             Case Else
                 Return ""
         End Select

@@ -41,8 +41,6 @@ Partial Public Class frmTrend
             ' マウスを移動したらプロットしたデータの一部分拡大
             If e.Button = MouseButtons.Left Then
                 If m_IsPaint Then
-                    Dim iGrp As Graphics
-                    Dim iHdc As IntPtr
                     Dim P3 As Point
                     ' The moving corner is clamped to the plot area, so the box never reaches into
                     ' the margins.
@@ -60,24 +58,11 @@ Partial Public Class frmTrend
                     Else
                         P3.Y = e.Y
                     End If
-                    ' The box is drawn straight onto the window in the mix mode set below, where
-                    ' drawing the same rectangle twice removes it. That is why the old rectangle
-                    ' is drawn again first: it erases the previous box without repainting the
-                    ' graph.
-                    iGrp = sender.CreateGraphics
-                    iHdc = iGrp.GetHdc
-                    ' 描画モードの設定
-                    SetROP2(iHdc, 7)
-                    ' ブラシの選択
-                    SelectObject(iHdc, GetStockObject(3))
-                    '前の矩形を再描画
-                    Rectangle(iHdc, m_P1.X, m_P1.Y, m_P2.X, m_P2.Y)
-                    ' 矩形の描画
-                    Rectangle(iHdc, m_P1.X, m_P1.Y, P3.X, P3.Y)
-                    ' ブラシの選択解除
-                    SelectObject(iHdc, GetStockObject(4))
-                    ' デバイスコンテキストの解放
-                    iGrp.ReleaseHdc(iHdc)
+                    ' The box is drawn reversibly, where drawing the same rectangle twice
+                    ' removes it. That is why the old rectangle is drawn again first: it erases
+                    ' the previous box without repainting the graph.
+                    DrawZoomFrame(sender, m_P1, m_P2)
+                    DrawZoomFrame(sender, m_P1, P3)
                     ' Updated only after drawing, so the next move erases the box that is actually
                     ' on screen.
                     m_P2.X = P3.X

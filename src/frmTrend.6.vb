@@ -95,8 +95,8 @@ Partial Public Class frmTrend
                         Next
                         strSQL = strSQL & " FROM INTERVAL_EVENT"
                         strSQL = strSQL & " WHERE RELNO = " & m_LogID
-                        ' Rows whose event is Normal are dropped, so only alarm events are read.
-                        strSQL = strSQL & " AND GAS" & CType(m_Graph.PointDatas(i - 1).SensorNo, String) & "EVENT" + " <> " + CType([Enum].AlarmENum.Normal, String)
+                        ' Rows without an event for this gas (-101) are dropped, so only alarm events are read.
+                        strSQL = strSQL & " AND GAS" & CType(m_Graph.PointDatas(i - 1).SensorNo, String) & "EVENT" + " <> " + CStr(-101)
                         If i > 1 Then
                             strSQL = strSQL & ")"
                         End If
@@ -383,9 +383,9 @@ Partial Public Class frmTrend
                         End If
                         m_Graph.DataXLabel(GraphCnt) = Format(RecTime, "HH:mm:ss")
                         m_Graph.DataDate(GraphCnt) = (RecTime)
-                        ' File readings are typed as Zero00, while event entries keep the TYPE
+                        ' File readings are typed 0 (a reading), while event entries keep the TYPE
                         ' from the query.
-                        m_Graph.DataType(GraphCnt) = (mdlCalibrationStation.Constants.Enum.ZeroEnum00.Zero00)
+                        m_Graph.DataType(GraphCnt) = 0
 
                         For i = 0 To PointN - 1
                             If m_LogModel = "GX-2012" Or m_LogModel = "Gas Tracer" Then

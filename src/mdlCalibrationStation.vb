@@ -258,7 +258,8 @@ Public Module mdlCalibrationStation
 
     ''' <summary>
     ''' Whether channel index of a GX-2012 takes part in a run: its HC channel (gas name "HC")
-    ''' only while the instrument is in HC mode (flammable pattern not 0); every other channel.
+    ''' only while the instrument is in HC mode (FlammablePattern.Data1, stored as HC_MODE, not 0);
+    ''' every other channel.
     ''' </summary>
     Public Function isEnableHC(ByVal index As Integer, ByVal dev As BaseDevice) As Boolean
         If Trim(dev.Name.Read.Data(index)) <> "HC" Then Return True

@@ -6,7 +6,7 @@ Imports DockingE2.General
 ''' columns; "{n}" in a column name stands for the channels 1 to 7 (OXY_INERT_{n}: 1 and 2). A column
 ''' without a type keeps the value as written. Text compares without case, as in Jet.
 ''' </summary>
-Module mdlDatabase
+Public Module mdlDatabase
 
     Private ReadOnly ConfigTables As String() = { _
         "IDS", "BLE_ROMNO, CRADLE_ROMNO, CRADLE_SERIALNO TEXT, CRADLE_SUM, DATE_TIME DATETIME, " & _

@@ -243,39 +243,28 @@ Partial Public Class sereis03
 
     End Function
 
-    ''==============================================================================================
-    ''
-    ''       Name:   Download Trend File to MS Access
-    ''
-    ''       Work: Remove interval address on Flash ROM.
-    ''             Get interval data from each block on Flash ROM.
-    ''             See the details of header, main body and trailer to general.vb.
-    ''
-    ''               File Name
-    ''               Header Data
-    ''               Main Body Data
-    ''                   Current Gas Data
-    ''                   Reference Data
-    ''               Trailer Data
-    ''==============================================================================================
-    Private Function IntervalTrendFileRead(ByVal id As Integer, _
-                                           ByVal logOleDB As OleDbCon, _
-                                           ByVal fpath As String) As Integer
+    ''' <summary>
+    ''' Interval trend logs: a header (EE EE, type &amp;H00/&amp;H40) starts a log, 4-byte records of
+    ''' readings and events follow it (EE EE, other type), a trailer (type &amp;H20-&amp;H25 or
+    ''' &amp;H60-&amp;H65) closes it; each log goes to its .Dat trend file and to LOG_HEAD and
+    ''' INTERVAL_EVENT (InsertInterval). This model's sectors (IntervalSectorSz 64 bytes) are shorter
+    ''' than a header, so the written sectors are read, oldest first, into one buffer and parsed there.
+    ''' Returns 0, or -9 after an error (the sub-transaction is rolled back).
+    ''' </summary>
+    Private Function IntervalTrendFileRead(ByVal id As Integer, ByVal logOleDB As OleDbCon, ByVal fpath As String) As Integer
         Dim fileNo As Integer
-        Dim ret As Integer
-        Dim curPos As Long
-        Dim limitPos As Long
-        Dim maxRec As Integer
+        Dim curPos, limitPos As Long
         Dim sectorCount As Integer
-
-        Dim area() As Byte = Nothing
+        Dim area() As Byte
+        Dim sector() As Byte
+        Dim ringSize As Long = (IntervalSectorEp - IntervalSectorSp) \ IntervalSectorSz + 1
+        Dim Idx As Integer
+        Dim WFlg As Boolean = False
+        Dim isOnce As Boolean = True
 
         Try
-            ' Trend rows go into a sub-transaction inside the caller's transaction.
             logOleDB.Begin()
-
             getAdderss(fpath, curPos, limitPos, sectorCount)
-            ' An empty log counts as success: the sub-transaction is discarded and 0 is returned.
             If curPos = -1 Or sectorCount = 0 Then
                 logOleDB.RollbackSubTrans()
                 Return 0
@@ -283,142 +272,59 @@ Partial Public Class sereis03
 
             fileNo = FreeFile()
             FileOpen(fileNo, fpath, OpenMode.Binary, OpenAccess.Read)
+            ReDim area(CInt(sectorCount * IntervalSectorSz) - 1)
+            For k As Integer = 0 To sectorCount - 1
+                sector = getFlashDump(fileNo, IntervalSectorSp + (((curPos - IntervalSectorSp) \ IntervalSectorSz + k) Mod ringSize) * IntervalSectorSz, CInt(IntervalSectorSz))
+                Array.Copy(sector, 0, area, k * CInt(IntervalSectorSz), CInt(IntervalSectorSz))
+            Next
 
-            maxRec = IntervalSectorSz
-            Dim Pos, NPos As Long
-            Dim Idx As Integer
-            Dim WFlg As Boolean
-            Pos = curPos
-            NPos = limitPos + IntervalSectorSz - 1
-            Idx = 0
-
-            WFlg = False
-
-            area = getFlashDump(fileNo, Pos, maxRec)
-
-            Dim isOnce As Boolean
-            isOnce = True
-
-            While True
-
-                ' Each record starts with the two-byte marker EE EE. The byte at offset 4 selects
-                ' the record type.
+            ' &HFF is the unwritten rest of a sector; it is stepped over byte by byte.
+            While Idx < area.Length - 4
                 If area(Idx) = &HEE And area(Idx + 1) = &HEE Then
                     Select Case area(Idx + 4)
-                        ' &H00 and &H40 start a new interval. An interval still pending from an
-                        ' earlier header (isOnce False) is inserted first, so each header flushes
-                        ' the one before it.
-                        Case &H0 To &H0, &H40 To &H40
-                            'first time in
-                            If isOnce = False Then
-                                InsertInterval(logOleDB)
-                                isOnce = True
-                            End If
+                        Case &H0, &H40
+                            ' A new header stores the log before it.
+                            If Not isOnce Then InsertInterval(logOleDB)
                             ClearIntervalBuffer()
                             SetHeader(area, Idx, logOleDB, 0)
                             isOnce = False
                             WFlg = True
-                        ' Trailer types are accepted only directly after a header (WFlg). A
-                        ' trailer with no header skips ahead through NextOne.
-                        Case &H20 To &H22, &H23 To &H25 ' Current and Maintenance, Refference
-                            If WFlg Then
-                                SetTrailer(area, Idx, logOleDB)
-                            Else
-                                If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                                    Exit While
-                                End If
-                            End If
-                            WFlg = False
-                        Case &H60 To &H62, &H63 To &H65 ' Fault and Event, Calibration
-                            If WFlg Then
-                                SetTrailer(area, Idx, logOleDB)
-                            Else
-                                If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                                    Exit While
-                                End If
-                            End If
+                        Case &H20 To &H25, &H60 To &H65
+                            If WFlg Then SetTrailer(area, Idx, logOleDB) Else Idx += 1
                             WFlg = False
                         Case Else
-                            ' Any other type after a header is interval data. It is written to a
-                            ' .Dat file under the trend folder for this serial number and
-                            ' FolderID, until the next EE EE marker.
                             If WFlg Then
-                                Dim outputFile As String
-                                Dim pathDir As String
-                                pathDir = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation)
-                                outputFile = pathDir & "_Trend\" & ValideName(Trim(GasBase.SerialNo)) & "\" & g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & GasBase.Names & ".Dat"
-                                Dim File2 As Integer
-                                File2 = FreeFile()
-                                FileOpen(File2, outputFile, OpenMode.Binary, OpenAccess.Write)
-                                '----------------------------------------------------------------------
-                                Idx = Idx + 2
-                                Do While (True)
-                                    If area(Idx) = &HEE And area(Idx + 1) = &HEE Then
-                                        Exit Do
-                                    End If
-
-                                    ' SetData advances Idx. Running past the buffer or reaching
-                                    ' &HFF pulls the next block through NextOne, and a False
-                                    ' result ends the data.
-                                    SetData(area, Idx, logOleDB, File2)
-                                    If Idx > UBound(area) Then
-                                        If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                                            Exit Do
-                                        End If
-                                    ElseIf area(Idx) = &HFF Then
-                                        If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                                            Exit Do
-                                        End If
+                                Dim File2 As Integer = FreeFile()
+                                FileOpen(File2, g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & ValideName(Trim(GasBase.SerialNo)) & "\" & _
+                                         g_ClsOther.SwitchRL(GasBase.FolderID) & "\" & GasBase.Names & ".Dat", OpenMode.Binary, OpenAccess.Write)
+                                Idx += 2
+                                Do While Idx < area.Length - 4 AndAlso Not (area(Idx) = &HEE And area(Idx + 1) = &HEE)
+                                    If area(Idx) = &HFF Then
+                                        Idx += 1
+                                    Else
+                                        SetData(area, Idx, logOleDB, File2)
                                     End If
                                 Loop
                                 FileClose(File2)
-                                '----------------------------------------------------------------------
-
                             Else
-                                If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                                    Exit While
-                                End If
+                                Idx += 1
                             End If
                     End Select
                 Else
-                    If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                        Exit While
-                    End If
-                End If
-
-                ' The same boundary check as in the data loop. NextOne returning False is the only
-                ' way the outer loop ends.
-                If Idx > UBound(area) Then
-                    If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                        Exit While
-                    End If
-                ElseIf area(Idx) = &HFF Then
-                    If NextOne(sectorCount, fileNo, limitPos, Pos, Idx, maxRec, area) = False Then
-                        Exit While
-                    End If
+                    Idx += 1
                 End If
             End While
 
-            ' The last interval has no following header to flush it, so it is inserted here.
-            If isOnce = False Then
-                InsertInterval(logOleDB)
-                isOnce = True
-            End If
+            If Not isOnce Then InsertInterval(logOleDB)
             logOleDB.CommitSubTrans()
             Return 0
-
         Catch ex As Exception
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, ex.Message & vbCrLf & ex.StackTrace)
-
-            ' Only this sub-transaction is rolled back. The caller's transaction stays open and
-            ' the other logs can still be written.
             logOleDB.RollbackSubTrans()
             Return -9
         Finally
             FileClose(fileNo)
-
         End Try
-
     End Function
 
 End Class

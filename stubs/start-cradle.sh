@@ -35,7 +35,7 @@ if [ ! -f "$SIM" ] || [ -n "$(find "$HERE/CradleSim" -newer "$SIM" -type f ! -pa
 fi
 
 "$0" stop "$N"
-socat "pty,rawer,link=/dev/ttyUSB$N" "pty,rawer,link=$DIR/sim$N" 2>>"$DIR/socat$N.log" &
+socat "pty,rawer,link=/dev/ttyUSB$N" "pty,rawer,link=$DIR/sim$N" >/dev/null 2>>"$DIR/socat$N.log" </dev/null &
 SOCAT=$!
 for i in $(seq 50); do [ -e "/dev/ttyUSB$N" ] && [ -e "$DIR/sim$N" ] && break; sleep 0.1; done
 mono "$SIM" register "$MODEL" "/dev/ttyUSB$N" "$N"

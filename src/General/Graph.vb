@@ -966,6 +966,23 @@ Public Class Graph
     End Function
 
     ''' <summary>
+    ''' Marks an event at data X x (only when MinX &lt;= x &lt;= MaxX): a filled square of markSize
+    ''' pixels on the top edge of the plot, text gap pixels to its right, both in Brush's colour;
+    ''' line moves them down by that many text lines.
+    ''' </summary>
+    Sub DrawEvent(ByVal x As Integer, ByVal markSize As Integer, ByVal gap As Integer, ByVal text As String, ByVal line As Integer)
+        If m_Height <= m_MarginTop + m_MarginBottom _
+            Or m_Width <= m_MarginLeft + m_MarginRight Then Exit Sub
+        If x < m_MinX Or x > m_MaxX Then Exit Sub
+        Dim posX As Integer = m_MarginLeft + CInt((x - m_MinX) * (m_Width - (m_MarginLeft + m_MarginRight)) / (m_MaxX - m_MinX))
+        Dim posY As Integer = m_MarginTop + line * CInt(m_Font.GetHeight(m_Graphics))
+
+        m_Graphics.ResetTransform()
+        m_Graphics.FillRectangle(m_Brush, posX - markSize \ 2, posY, markSize, markSize)
+        m_Graphics.DrawString(text, m_Font, m_Brush, posX + gap, posY)
+    End Sub
+
+    ''' <summary>
     ''' Draws a vertical line over the full plot height at DataX(cnt), only when MinX &lt;=
     ''' DataX(cnt) &lt;= MaxX. cnt must be a valid DataX index.
     ''' </summary>

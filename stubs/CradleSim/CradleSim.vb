@@ -79,6 +79,8 @@ Module Registration
             End Using
             Console.WriteLine("HKLM\" & path & "\Device Parameters  PortName=" & port)
         Else
+            ' the device's key goes: for FTDI the VID_0403+PID_6001+<serial> key above the instance
+            If model = "SDM-3R" Then path = path.Substring(0, path.LastIndexOf("\"c))
             Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(path, False)
         End If
         Return 0
@@ -121,7 +123,7 @@ Partial Friend Class Station
     Public FlashSize As Integer, BlockSize As Integer, Flash() As Byte
     Public PumpOn As Boolean, Valve As Integer
     Public InstClockOffset As TimeSpan, CradleClockOffset As TimeSpan
-    Public Battery As Integer = 3000
+    Public Battery As Integer = 4000
     Public LedOn As Boolean, BuzzerOn As Boolean, FaultLed As Boolean, FaultBuzzer As Boolean
     Public ChargeStart As Date = Date.MinValue
     Public LogCount As Integer = 3
@@ -328,7 +330,7 @@ Partial Friend Class Station
                 End If
                 Dim r As String = Nothing
                 If Values.TryGetValue(key, r) Then Return r
-                Return "0"
+                Return Fallback()
             Case Else
                 If AckWrites.Contains(ch & " " & cmd & " " & subc) OrElse data = "" Then Return ACK
                 Return data

@@ -29,21 +29,25 @@ Partial Friend Class Station
         InstModel = "EAGLE2" : InstRc = "EAGLE2"
         CradleSerial = ("E2" & n & "C").PadRight(20) : InstSerial = ("E2" & n & "I").PadRight(20)
         StandardSensors()
-        FlashSize = &H100000 : BlockSize = &H400
+        FlashSize = 4194304 : BlockSize = 1024
+        ' station and user ID lists, 64 names of 16 characters per page
+        Values("02XS:00") = String.Join(",", Enumerable.Repeat("STATION-01".PadRight(16), 64))
+        Values("02XS:FF") = Values("02XS:00")
+        Values("02XZ:00") = String.Join(",", Enumerable.Repeat("USER-01".PadRight(16), 64))
     End Sub
 
     Private Sub SetupGX2012(ByVal n As String)
         InstModel = "GX-2012" : InstRc = "GX-2012"
         CradleSerial = ("12" & n & "C").PadRight(20) : InstSerial = ("12" & n & "I").PadRight(20)
         StandardSensors()
-        FlashSize = &H100000 : BlockSize = &H200
+        FlashSize = &H80000 : BlockSize = &H200
     End Sub
 
     Private Sub SetupGX2009(ByVal n As String)
         InstModel = "GX-2009" : InstRc = "GX-2009"
         CradleSerial = ("09" & n & "C").PadRight(20) : InstSerial = ("09" & n & "I").PadRight(20)
         StandardSensors()
-        FlashSize = &H100000 : BlockSize = &H200
+        FlashSize = 524288 : BlockSize = 512
     End Sub
 
     Private Sub SetupCX2(ByVal n As String)
@@ -58,8 +62,10 @@ Partial Friend Class Station
         InstModel = "GP-03" : InstRc = "GP-03"
         CradleSerial = ("03" & n & "C").PadRight(20) : InstSerial = ("03" & n & "I").PadRight(20)
         Sensors.Add(NewSensor("CH4", "CH4", "%LEL", 100, 1, 0, 50, 10, 50, 0, 0, 0))
-        FlashSize = &H20000 : BlockSize = &H40
+        FlashSize = 32768 : BlockSize = 64
     End Sub
+
+    Friend Leds As New Dictionary(Of String, String)
 
     ''' <summary>The cradle's answer to RC,R: what sits in its slot.</summary>
     Private Function CradleRc() As String
@@ -87,6 +93,14 @@ Partial Friend Class Station
                 Case "SVR", "BCR" : Return Valve.ToString
                 Case "SVW", "BCW" : Valve = CInt(Val(data)) : Return data
                 Case "DDR" : Return If(PumpOn, "0500", "0000")
+                Case "RKR" : Return If(Leds.ContainsKey(data), Leds(data), "0")
+                Case "RKW"
+                    ' LED at a position: "position,colour"; read back by position
+                    Dim p() As String = data.Split(","c)
+                    If p.Length > 1 Then Leds(p(0)) = p(1)
+                    Return data
+                Case "EXR" : Return If(Docked, InstModel & " " & InstSerial.Trim, "")
+                Case "EXW", "PCE", "PCS" : Return ACK
                 Case "JBS" : ChargeStart = Date.Now : Return If(data = "", ACK, data)
                 Case "JBE" : ChargeStart = Date.MinValue : Return If(data = "", ACK, data)
                 Case "JBR"
@@ -105,6 +119,8 @@ Partial Friend Class Station
         Else
             Select Case cmd & subc
                 Case "RCR" : Return InstRc
+                Case "BPR" : Return If(PumpOn, "1", "0")
+                Case "BPW" : PumpOn = (data = "1") : Return data
                 Case "INR" : Return InstSerial
                 Case "INW" : InstSerial = data.PadRight(20).Substring(0, 20) : Return InstSerial
                 Case "HCR" : Return Stamp(InstNow())
@@ -133,8 +149,9 @@ Partial Friend Class Station
     End Function
 
     Private Function ModelSpecial(ByVal ch As String, ByVal cmd As String, ByVal subc As String, ByVal data As String, ByVal term As Char) As String
-        If CradleModel = "SDM-3R" AndAlso ch = "02" Then Return GX3RSpecial(cmd, subc, data)
-        Return Nothing
+        If ch <> "02" Then Return Nothing
+        If CradleModel = "SDM-3R" Then Return GX3RSpecial(cmd, subc, data)
+        Return OldSpecial(cmd, subc, data, term)
     End Function
 
     ' ---------------------------------------------------------------- GX-3R
@@ -225,12 +242,12 @@ Partial Friend Class Station
     End Function
 
     ''' <summary>GX-3R bump test (D2,W serial(20),threshold(2),5 gas values): each tested sensor
-    ''' reads the gas; it passes ("0") when the reading is within threshold*10 % of the gas,
+    ''' reads the gas; it passes ("0") when the reading is within threshold % of the gas,
     ''' fails ("1") otherwise. Reply: judgements, then result and test gas per sensor, then the date.</summary>
     Private Function Bump(ByVal data As String) As String
         Dim sno As String = data.Substring(0, 20).Trim
         Dim p() As String = data.Substring(21).Split(","c)
-        Dim limit As Double = Val(p(0)) * 10 / 100
+        Dim limit As Double = Val(p(0)) / 100
         Dim judge As String = "", fields As New List(Of String)
         Dim now As String = Stamp(InstNow())
         For i As Integer = 0 To 4
@@ -251,13 +268,14 @@ Partial Friend Class Station
     End Function
 
     ' ---------------------------------------------------------------- flash memory
-    ''' <summary>Blank flash (0xFF) with LogCount power on/off records at the start of the power
-    ''' area: 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off.</summary>
+    ''' <summary>Blank flash (0xFF); the GX-3R's has LogCount power on/off records at the start of
+    ''' its power area: 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off.</summary>
     Friend Sub BuildFlash()
         If FlashSize = 0 Then Return
         ReDim Flash(FlashSize - 1)
         For i As Integer = 0 To Flash.Length - 1 : Flash(i) = &HFF : Next
-        Dim recSize As Integer = If(CradleModel = "SDM-03", &H40, &H100)
+        If CradleModel <> "SDM-3R" Then Return
+        Dim recSize As Integer = &H100
         Dim t As Date = Date.Now.Date.AddDays(-1).AddHours(8)
         For k As Integer = 0 To LogCount * 2 - 1
             Dim a As Integer = k * recSize
@@ -270,16 +288,34 @@ Partial Friend Class Station
         Next
     End Sub
 
-    ''' <summary>EP,R,&lt;4 hex block number&gt; answers the raw block, no frame, no checksum.</summary>
+    ''' <summary>Raw flash memory, no frame, no checksum: EP,R,&lt;4 hex block&gt; one block, EP,R
+    ''' with no data the whole memory (EAGLE2), DL,R,&lt;6 hex address&gt;,&lt;4 hex blocks&gt; and
+    ''' EF,R (EAGLE2's 8 KB FRAM, blank). CX-2 logs come in ETB-ended frames instead.</summary>
     Private Function Binary(ByVal ch As String, ByVal cmd As String, ByVal subc As String, ByVal data As String) As Byte()
-        If ch <> "02" OrElse cmd <> "EP" OrElse subc <> "R" OrElse Flash Is Nothing Then Return Nothing
-        Dim blk As Integer = Convert.ToInt32(data.Trim, 16)
-        Dim b(BlockSize - 1) As Byte
-        If blk * BlockSize + BlockSize <= Flash.Length Then
-            Array.Copy(Flash, blk * BlockSize, b, 0, BlockSize)
-        Else
-            For i As Integer = 0 To b.Length - 1 : b(i) = &HFF : Next
+        If ch <> "02" OrElse subc <> "R" Then Return Nothing
+        If CradleModel = "SDM-CX2" Then
+            If cmd = "DO" OrElse cmd = "IH" OrElse cmd = "DJ" OrElse cmd = "DR" Then Return CX2Block(cmd, data)
+            Return Nothing
         End If
+        If Flash Is Nothing Then Return Nothing
+        Select Case cmd
+            Case "EP"
+                If data.Trim = "" Then Return CType(Flash.Clone(), Byte())
+                Return Slice(Convert.ToInt32(data.Trim, 16) * BlockSize, BlockSize)
+            Case "DL"
+                Dim p() As String = data.Split(","c)
+                Return Slice(Convert.ToInt32(p(0), 16), Convert.ToInt32(p(1), 16) * BlockSize)
+            Case "EF"
+                Return Enumerable.Repeat(CByte(&HFF), 8192).ToArray()
+        End Select
+        Return Nothing
+    End Function
+
+    Private Function Slice(ByVal start As Integer, ByVal len As Integer) As Byte()
+        Dim b(len - 1) As Byte
+        For i As Integer = 0 To len - 1
+            b(i) = If(start + i >= 0 AndAlso start + i < Flash.Length, Flash(start + i), CByte(&HFF))
+        Next
         Return b
     End Function
 End Class

@@ -1,7 +1,8 @@
 ' Stands in for the Jet database engine (Access .mdb files over OLE DB), which Mono and Linux lack.
 ' A database file is an SQLite database opened through Mono.Data.Sqlite. The program's Jet SQL is
 ' run as it is, translated where SQLite has no form of its own for it: #date# literals, a SELECT
-' in parentheses after UNION, and Jet's FORMAT(). The database password has no place here.
+' in parentheses after UNION, the ORDER BY of a UNION, and Jet's FORMAT(). The database password
+' has no place here.
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.Text
@@ -53,7 +54,7 @@ Public NotInheritable Class JetEngine
                 i += 1
             End If
         End While
-        Return DropUnionParentheses(sb.ToString())
+        Return OrderCompound(DropUnionParentheses(sb.ToString()))
     End Function
 
     ''' <summary>The date of a Jet #...# literal, in the forms the program writes.</summary>
@@ -118,6 +119,44 @@ Public NotInheritable Class JetEngine
             End If
         Next
         Return If(found, New String(chars), sql)
+    End Function
+
+    ''' <summary>
+    ''' Jet sorts a UNION by the names of its output columns, also where a part selects "QD.SERIALNO"
+    ''' or where the ORDER BY names "CH.SERIALNO"; SQLite takes there only an alias or the very
+    ''' expression of the first part. A UNION with an ORDER BY becomes "SELECT * FROM (union) ORDER BY
+    ''' names", its terms without the table part.
+    ''' </summary>
+    Private Shared Function OrderCompound(ByVal sql As String) As String
+        Dim depth As Integer = 0
+        Dim union As Integer = -1
+        Dim order As Integer = -1
+        Dim i As Integer = 0
+        While i < sql.Length
+            Dim c As Char = sql(i)
+            If c = "'"c OrElse c = "["c Then
+                i = SkipQuoted(sql, i)
+                Continue While
+            ElseIf c = "("c Then
+                depth += 1
+            ElseIf c = ")"c Then
+                depth -= 1
+            ElseIf depth = 0 AndAlso Char.IsLetter(c) AndAlso (i = 0 OrElse Not (Char.IsLetterOrDigit(sql(i - 1)) OrElse sql(i - 1) = "_"c)) Then
+                Dim w As String = WordAfter(sql, i)
+                If w = "UNION" Then
+                    union = i
+                ElseIf w = "ORDER" AndAlso union >= 0 AndAlso WordAfter(sql, i + 5) = "BY" Then
+                    order = i
+                End If
+                i += w.Length
+                Continue While
+            End If
+            i += 1
+        End While
+        If order < 0 Then Return sql
+        Dim terms As String = sql.Substring(sql.IndexOf("BY", order + 5, StringComparison.OrdinalIgnoreCase) + 2).Trim().TrimEnd(";"c)
+        terms = Text.RegularExpressions.Regex.Replace(terms, "(?<![\w\]])[A-Za-z_]\w*\.(?=[A-Za-z_\[])", "")
+        Return "SELECT * FROM (" & sql.Substring(0, order) & ") ORDER BY " & terms
     End Function
 
     Private Shared Function WordAfter(ByVal sql As String, ByVal i As Integer) As String
