@@ -6,4 +6,10 @@ dotnet build tests/DockingE2.Tests/DockingE2.Tests.vbproj -nologo -v q
 export MONO_IOMAP=all
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
 out=tests/DockingE2.Tests/bin/Debug/net48
-xvfb-run -a mono "$runner" "$out/DockingE2.Tests.dll" --noresult --work="$out"
+set +e
+xvfb-run -a mono "$runner" "$out/DockingE2.Tests.dll" --noresult --work="$out" | tee "$out/console.txt"
+rc=${PIPESTATUS[0]}
+set -e
+# the plain closing line: "N passed, N failed"
+sed -n 's/.*Test Count: [0-9]*, Passed: \([0-9]*\), Failed: \([0-9]*\).*/\1 passed, \2 failed/p' "$out/console.txt" | tail -1
+exit $rc

@@ -9,7 +9,7 @@
 '   mono CradleSim.exe register MODEL PORTNAME N     registers PORTNAME as the model's USB device
 '   mono CradleSim.exe unregister MODEL PORTNAME N   removes it again (the device is "unplugged")
 '
-' Control (stdin lines or lines appended to CONTROLFILE): dock [SERIAL] | undock | drift S F |
+' Control (stdin lines or lines appended to CONTROLFILE): dock [SERIAL [MODEL]] | undock | drift S F |
 ' zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | status
 Imports System.IO
 Imports System.Net
@@ -414,7 +414,10 @@ Partial Friend Class Station
             Try
                 Select Case p(0).ToLower
                     Case "dock"
+                        ' dock [SERIAL [MODEL]]: MODEL is what the instrument answers RC with,
+                        ' e.g. GX-3RPro for a GX-3R Pro, EC-03 or OX-03 for the 03 series
                         If p.Length > 1 Then InstSerial = p(1).PadRight(20)
+                        If p.Length > 2 Then InstRc = If(CradleModel = "SDM-3R", p(2).PadRight(8), p(2)) : InstModel = p(2)
                         Docked = True
                     Case "undock" : Docked = False : PumpOn = False
                     Case "drift" : Sensors(CInt(p(1)) - 1).Span = Num(p(2))
@@ -426,7 +429,7 @@ Partial Friend Class Station
                     Case "logs" : LogCount = CInt(p(1)) : BuildFlash()
                     Case "status"
                     Case Else
-                        Console.WriteLine("? dock [SERIAL] | undock | drift S F | zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | status")
+                        Console.WriteLine("? dock [SERIAL [MODEL]] | undock | drift S F | zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | status")
                         Return
                 End Select
             Catch ex As Exception

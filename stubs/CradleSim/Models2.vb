@@ -152,6 +152,10 @@ Partial Friend Class Station
     ''' <summary>Replies of the older instruments that follow from state.</summary>
     Private Function OldSpecial(ByVal cmd As String, ByVal subc As String, ByVal data As String, ByVal term As Char) As String
         Dim sel As String = If(data <> "", data & ",", "")
+        If CradleModel = "SDM-E2" AndAlso subc = "R" Then
+            Dim e As String = E2Special(cmd)
+            If e IsNot Nothing Then Return e
+        End If
         Select Case cmd & subc
             Case "GJR" : Return String.Join(",", Enumerable.Range(0, Slots).Select(Function(i) GasRecord(i)))
             Case "DNR" : Return Values7(Function(s) FmtV(s, s.Reading(Concentration(s))))
@@ -180,8 +184,26 @@ Partial Friend Class Station
                 If CradleModel = "SDM-2012" Then Return String.Join(",", Enumerable.Repeat(ch, 7)) & ",00000000,0000,0000"
                 Return String.Join(",", Enumerable.Repeat(ch, 14))
             Case "XCE" : LogCount = 0 : m_calLog.Clear() : BuildFlash() : Return ACK
-            Case "DOR", "IHR", "DJR", "DRR"
-                Return Nothing
+        End Select
+        Return Nothing
+    End Function
+
+    ''' <summary>EAGLE2's per-sensor reads of gas name (8 names, the 8th in second place), full
+    ''' scale, resolution (2 hex digits), decimal point, unit, sensor type and combination.</summary>
+    Private Function E2Special(ByVal cmd As String) As String
+        Dim per = Function(f As Func(Of Sensor, String), empty As String) String.Join(",", Enumerable.Range(0, Slots).Select(Function(i) If(i < Sensors.Count, f(Sensors(i)), empty)))
+        Select Case cmd
+            Case "GN"
+                Dim n As New List(Of String)(Enumerable.Range(0, Slots).Select(Function(i) If(i < Sensors.Count, Sensors(i).Short3, "---")))
+                n.Insert(1, "---")
+                Return String.Join(",", n)
+            Case "GF" : Return per(Function(s) FmtV(s, s.FullScale), "0000")
+            Case "GD" : Return per(Function(s) Hex(CInt(Math.Round(s.Resolution * 10 ^ s.Decimals))).PadLeft(2, "0"c), "00")
+            Case "GP" : Return per(Function(s) s.Decimals.ToString, "0")
+            Case "GU" : Return per(Function(s) Hex(If(s.Unit = "ppm", 1, If(s.Unit = "vol%", 2, 0))), "0")
+            Case "IT" : Return per(Function(s) "1", "0")
+            Case "UG" : Return per(Function(s) "1", "0")
+            Case "US" : Return per(Function(s) "0", "0")
         End Select
         Return Nothing
     End Function
