@@ -1115,13 +1115,6 @@ Public MustInherit Class BaseDevice
         Return 0
     End Function
 
-    ''' <summary>
-    ''' A number of an instrument reply, read with "." or "," as decimal mark whatever the culture.
-    ''' </summary>
-    Protected Shared Function CSngComma(ByVal s As String) As Single
-        Return Single.Parse(s.Trim().Replace(","c, "."c), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
     Protected Function yyMMddHHmmss2DateTime(ByVal s As String) As Date
         Return CradleGX3R.yyMMddHHmmss2DateTime(s)
     End Function

@@ -26,7 +26,7 @@ Partial Public Class frmDevice3R
 
         Me.Font = g_Setting.Font
 
-        btnViewLogs.Image = New Bitmap(Application.StartupPath + "\bmp\MainLog.gif")
+        btnViewLogs.Image = New Bitmap(Application.StartupPath + "/bmp/MainLog.gif")
 
 
         ' Tabs are cleared and re-added to fix their order: parameters, sensors, station/user.

@@ -763,9 +763,9 @@ Public Class frmSnap
         ' The icon and button images are read from the bmp folder beside the executable.
         Me.Icon = New Icon(Application.StartupPath & "\bmp\Leak.ico")
         Me.Font = g_Setting.Font
-        btnPrint.Image = New Bitmap(Application.StartupPath & "\bmp\btnPrint.gif")
-        btnSave.Image = New Bitmap(Application.StartupPath & "\bmp\btnSave.gif")
-        btnClipBoard.Image = New Bitmap(Application.StartupPath & "\bmp\btnClipBoard.gif")
+        btnPrint.Image = New Bitmap(Application.StartupPath & "/bmp/btnPrint.gif")
+        btnSave.Image = New Bitmap(Application.StartupPath & "/bmp/btnSave.gif")
+        btnClipBoard.Image = New Bitmap(Application.StartupPath & "/bmp/btnClipBoard.gif")
         If m_LogType = 1 Then
             vCaption = g_ClsAppMessage.GetMessage("String133")  '"Leak Log"
         Else

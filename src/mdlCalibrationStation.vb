@@ -1,5 +1,4 @@
 Imports System.Globalization
-Imports System.IO
 
 ''' <summary>
 ''' Globals shared by the whole program: the objects the start creates, the state the main window's
@@ -7,7 +6,7 @@ Imports System.IO
 ''' </summary>
 Public Module mdlCalibrationStation
 
-    ' Objects created at the start (see My.MyApplication).
+    ' Objects the program shares; g_Setting and g_MainForm are set at the start (My.MyApplication).
     Public g_Setting As Setting
     Public g_AppLog As New General.AppLog
     Public g_ClsAppMessage As New General.AppMessage
@@ -44,7 +43,7 @@ Public Module mdlCalibrationStation
     Public dtbSolenoidAndGas As New DataTable
     Public g_EnableComCheck As Boolean = True
     Public g_InAutoProcess As Boolean = False
-    ''' <summary>1 automatic calibration, 0 automatic bump test.</summary>
+    ''' <summary>1 automatic bump test, 0 automatic calibration.</summary>
     Public g_AutoProcessType As Integer
     ''' <summary>Also copies the log list lines into the per-port command logs.</summary>
     Public g_check As Boolean = False
@@ -129,6 +128,8 @@ Public Module mdlCalibrationStation
         enumHeadHistory = 3
         enumHeadGas1List = 3
         CHISTORY = 3
+        ' EAGLE2's CheckDuplicate finds its histories (enumHeadHistory) under this name
+        enumHeadCalibration = 3
         enumHeadAlarmEvent = 5
         enumHeadFuncSetup = 5
         Alart = 5
@@ -141,9 +142,13 @@ Public Module mdlCalibrationStation
         enumHeadInterval = 9
         enumHeadGasData = 9
         INTEVENT2 = 9
+        ' EAGLE2's CheckDuplicate finds its intervals (enumHeadInterval) under this name
+        enumHeadActivity = 9
         enumHeadBumpTest = 10
         enumHeadFunctionMask = 10
         BUMP = 10
+        ' EAGLE2's CheckDuplicate finds its bump tests (enumHeadBumpTest) under this name
+        enumHeadResponse = 10
         enumHeadSnapShot = 11
         enumHeadTm13 = 11
         SnapShot = 11
@@ -158,12 +163,9 @@ Public Module mdlCalibrationStation
         enumHeadTickLimit = 21
         enumHeadEventLog = 22
         enumHeadIndex = 23
-        enumHeadActivity = 24
         enumHeadLightLog = 25
-        enumHeadResponse = 26
         enumHeadCalibGas = 27
         enumHeadCalibScale = 28
-        enumHeadCalibration = 29
         enumHeadAbnormal = 30
         enumHeadPeak = 31
         enumHeadCalib = 32
