@@ -4,6 +4,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build tests/DockingE2.Tests/DockingE2.Tests.vbproj -nologo -v q
 export MONO_IOMAP=all
+stubs/hosts.sh   # the printer and mail server stand-ins some tests use
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
 out=tests/DockingE2.Tests/bin/Debug/net48
 set +e

@@ -471,17 +471,17 @@ Partial Class frmSDMConfig
         '
         'rdoON
         '
-        Me.rdoON.AutoSize = True
-        Me.rdoON.Location = New System.Drawing.Point(190, 28)
+        Me.rdoON.Location = New System.Drawing.Point(190, 26)
         Me.rdoON.Name = "rdoON"
+        Me.rdoON.Size = New System.Drawing.Size(70, 24)
         Me.rdoON.TabIndex = 0
         Me.rdoON.Text = "ON"
         '
         'rdoOff
         '
-        Me.rdoOff.AutoSize = True
-        Me.rdoOff.Location = New System.Drawing.Point(270, 28)
+        Me.rdoOff.Location = New System.Drawing.Point(270, 26)
         Me.rdoOff.Name = "rdoOff"
+        Me.rdoOff.Size = New System.Drawing.Size(70, 24)
         Me.rdoOff.TabIndex = 1
         Me.rdoOff.Text = "OFF"
         '
