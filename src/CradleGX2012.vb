@@ -10,9 +10,9 @@ Public Class CradleGX2012
 
     ' Frame characters, slot states of the RC reply, and the result codes of
     ' MakeCmdStrAndSendCmdStr (the codes the other cradle classes return).
-    Private Const cSTX As Char = STX
+    Private Const cSTX As String = STX
     Private Const cETX As Char = ETX
-    Private Const cSeparater As Char = COMMA
+    Private Const cSeparater As String = COMMA
     Private Const cNAK As Char = NAK
     Private Const cAck As Char = ACK
     Private Const cNOTUSED As String = "NOTUSED"

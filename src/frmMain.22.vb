@@ -265,7 +265,7 @@ Partial Public Class frmMain
                     If dev Is Nothing = False Then
                         If dev.Model = "EAGLE2" Then EnableCat(True, dev, 1)
                         If dev.Status = BaseDevice.EnumStatus.Bump Then
-                            retc = dev.BalvePompWrite(True)
+                            retc = dev.BalvePompWrite([ON])
                             If retc <> 0 Then
                                 WriteLogList(1, g_ClsAppMessage.GetMessage("Message061"))
                                 dev.err = ERR_COMMAND
@@ -376,7 +376,7 @@ Partial Public Class frmMain
                     dev = cradle.Device
                     If dev Is Nothing = False Then
                         Try
-                            If dev.IsSelected Then retc = dev.BalvePompWrite(False)
+                            If dev.IsSelected Then retc = dev.BalvePompWrite(OFF)
                             If isCatOff AndAlso dev.Model = "EAGLE2" Then CatOnOff(True, dev, 1)
                             ' Devices that dropped out with an error get their history row here.
                             If dev.IsSelected AndAlso dev.Status = BaseDevice.EnumStatus.BumpError AndAlso dev.err <> 0 AndAlso connect IsNot Nothing Then
@@ -443,7 +443,7 @@ Partial Public Class frmMain
                     CatOnOff(False, dev, cylinderCnt)
                     isCatOff = True
                 End If
-                If dev.BalvePompWrite(True) <> 0 OrElse dev.Cradle.ElectromagneticValveControlWrite(Solenoid - 1) <> 0 Then
+                If dev.BalvePompWrite([ON]) <> 0 OrElse dev.Cradle.ElectromagneticValveControlWrite(Solenoid - 1) <> 0 Then
                     WriteLogList(1, g_ClsAppMessage.GetMessage("Message061"))
                     dev.err = ERR_COMMAND
                 End If

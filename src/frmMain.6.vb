@@ -245,7 +245,7 @@ Partial Public Class frmMain
                                 End If
 
                                 'Exha OFF
-                                retc = dev.BalvePompWrite(True)
+                                retc = dev.BalvePompWrite([ON])
                                 ' A pump failure is logged and marked on the device but does not
                                 ' stop the run.
                                 If retc <> 0 Then
@@ -385,7 +385,7 @@ Partial Public Class frmMain
                                                 ' gas but uses this one has its pump switched on.
                                                 If dev.Status = BaseDevice.EnumStatus.Calibration _
                                                     AndAlso InStr(dev(autoSolenoidNo - 1), "1") <> 0 Then
-                                                    retc = dev.BalvePompWrite(True)
+                                                    retc = dev.BalvePompWrite([ON])
                                                     If retc <> 0 Then
                                                         Message = g_ClsAppMessage.GetMessage("Message061")
                                                         WriteLogList(1, Message)
@@ -525,7 +525,7 @@ Partial Public Class frmMain
                                                     End If
                                                 End If
 
-                                                retc = dev.BalvePompWrite(True)
+                                                retc = dev.BalvePompWrite([ON])
                                                 If retc <> 0 Then
                                                     'アラートメッセージ
                                                     Message = g_ClsAppMessage.GetMessage("Message061")

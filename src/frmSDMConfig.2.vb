@@ -190,13 +190,13 @@ Partial Public Class frmSDMConfig
     End Sub
 
     '----------------------------------------------------------------------
-    'name:NetTime setting edit
+    'name:NetTime setting edit (the reverse of NetTimeDispSetting, which fills the hour and minute by Text)
     '----------------------------------------------------------------------
     Private Sub NetTimeEditSetting()
         With m_NetTimeForm
             m_NetTimeWrite.Enabled = .chkNetTime.Checked
             m_NetTimeWrite.ServerIP = .txtIP.Text
-            m_NetTimeWrite.TimeZone = IIf(.rdoPlus.Checked, "+", "-") & CInt(.nudHour.Value).ToString("00") & CInt(.nudMin.Value).ToString("00")
+            m_NetTimeWrite.TimeZone = IIf(.rdoPlus.Checked, "+", "-") & CInt(Val(.nudHour.Text)).ToString("00") & CInt(Val(.nudMin.Text)).ToString("00")
             m_NetTimeWrite.hour = .dtpExecTime.Value.Hour
             m_NetTimeWrite.min = .dtpExecTime.Value.Minute
         End With

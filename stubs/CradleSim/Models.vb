@@ -110,11 +110,13 @@ Partial Friend Class Station
                 Case "HAR"
                     ' 15 A/D channels and the cover lever: channel 3 sees the instrument's LED,
                     ' channel 4 hears its buzzer (the alarm check compares them with and without).
+                    ' Lever field: magnet, change, lever, cover flags (frmMain's EnumSubStrPos); with
+                    ' an instrument docked the magnet sees it, the lever is down and the cover shut.
                     Dim a(14) As String
                     For i As Integer = 0 To 14 : a(i) = "100" : Next
                     a(3) = If(Docked AndAlso LedOn AndAlso Not FaultLed, "1300", "200")
                     a(4) = If(Docked AndAlso BuzzerOn AndAlso Not FaultBuzzer, "1350", "150")
-                    Return String.Join(",", a) & ",CLOS"
+                    Return String.Join(",", a) & If(Docked, ",1011", ",0000")
             End Select
         Else
             Select Case cmd & subc
@@ -168,6 +170,18 @@ Partial Friend Class Station
                     End If
                 Next
                 Return String.Join(",", l)
+            Case "LIR"
+                ' gas table entry "gg,ii" (sensor slot, table index): entry 1 of a fitted slot is its
+                ' sensor's gas (names, full scale, resolution, unit, A1 A2 A3 STEL TWA, calibration gas,
+                ' then low/high limits of A1, STEL, TWA and calibration gas); the rest are undefined.
+                ' Every field ends with a comma, as the reader takes the last one as a number too.
+                Dim p() As String = data.Split(","c)
+                Dim g As Integer = Convert.ToInt32(p(0), 16), idx As Integer = Convert.ToInt32(p(1), 16)
+                If g >= Sensors.Count OrElse idx <> 1 Then Return data & ",***,**********," & String.Join(",", Enumerable.Repeat("********", 17)) & ","
+                Dim s = Sensors(g)
+                Return data & "," & s.Short3 & "," & s.Name.PadRight(10) & "," & s.Fmt(s.FullScale) & "," & s.Fmt(s.Resolution) & "," & s.Unit.PadRight(4) & "," &
+                    String.Join(",", s.Alarms.Select(Function(v) s.Fmt(v))) & "," & s.Fmt(s.CalGas) & "," &
+                    String.Join(",", {0, s.FullScale, 0, s.FullScale, 0, s.FullScale, s.Resolution, s.FullScale}.Select(Function(v) s.Fmt(v))) & ","
             Case "A1R", "A2R", "A3R", "ASR", "AWR"
                 Dim k As Integer = Array.IndexOf({"A1", "A2", "A3", "AS", "AW"}, cmd)
                 Return PerSensor(5, Function(s) s.Fmt(s.Alarms(k)))
@@ -175,6 +189,7 @@ Partial Friend Class Station
                 Dim k As Integer = Array.IndexOf({"A1", "A2", "A3", "AS", "AW"}, cmd)
                 SetPerSensor(data, Sub(s, v) s.Alarms(k) = v)
                 Return data
+            Case "SNS" : Return Values("02SN")   ' N2 calibration enabled (1) or not
             Case "SAR" : Return PerSensor(5, Function(s) s.Fmt(s.CalGas))
             Case "SAW" : SetPerSensor(data, Sub(s, v) s.CalGas = v) : Return data
             Case "SZW"
@@ -268,17 +283,17 @@ Partial Friend Class Station
     End Function
 
     ' ---------------------------------------------------------------- flash memory
-    ''' <summary>Blank flash (0xFF); the GX-3R's has LogCount power on/off records at the start of
-    ''' its power area: 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off.</summary>
+    ''' <summary>Blank flash (0xFF) with LogCount power on/off records at the start of the
+    ''' instrument's power area (GX-3R, or PowerArea of the other models): 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off.</summary>
     Friend Sub BuildFlash()
         If FlashSize = 0 Then Return
         ReDim Flash(FlashSize - 1)
         For i As Integer = 0 To Flash.Length - 1 : Flash(i) = &HFF : Next
-        If CradleModel <> "SDM-3R" Then Return
-        Dim recSize As Integer = &H100
+        Dim base As Integer = 0, recSize As Integer = &H100
+        If CradleModel <> "SDM-3R" AndAlso Not PowerArea(base, recSize) Then Return
         Dim t As Date = Date.Now.Date.AddDays(-1).AddHours(8)
         For k As Integer = 0 To LogCount * 2 - 1
-            Dim a As Integer = k * recSize
+            Dim a As Integer = base + k * recSize
             If a + 9 > Flash.Length Then Exit For
             Dim d As Date = t.AddHours(k * 4)
             Flash(a) = CByte((k + 1) >> 8) : Flash(a + 1) = CByte((k + 1) And &HFF)

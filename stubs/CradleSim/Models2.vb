@@ -188,6 +188,18 @@ Partial Friend Class Station
         Return Nothing
     End Function
 
+    ''' <summary>Where the instrument keeps its power on/off records (flash address, record size),
+    ''' as its instrument class reads them (PowerSectorSp, LG_POWER_SZ).</summary>
+    Friend Function PowerArea(ByRef base As Integer, ByRef recSize As Integer) As Boolean
+        Select Case CradleModel
+            Case "SDM-E2" : base = &H3F8000 : recSize = 16
+            Case "SDM-2012", "SDM-2009" : base = 0 : recSize = &H100
+            Case "SDM-03" : base = 0 : recSize = 16
+            Case Else : Return False
+        End Select
+        Return True
+    End Function
+
     ''' <summary>EAGLE2's per-sensor reads of gas name (8 names, the 8th in second place), full
     ''' scale, resolution (2 hex digits), decimal point, unit, sensor type and combination.</summary>
     Private Function E2Special(ByVal cmd As String) As String
@@ -204,6 +216,11 @@ Partial Friend Class Station
             Case "IT" : Return per(Function(s) "1", "0")
             Case "UG" : Return per(Function(s) "1", "0")
             Case "US" : Return per(Function(s) "0", "0")
+            Case "UA"
+                ' logger pointers: logger and power counts, interval sector and offset, alarm head
+                ' page, power records to read, calibration/alarm/trouble counts, wrap, sector flags
+                Dim pw As String = Hex(LogCount * 2).PadLeft(4, "0"c)
+                Return "0000," & pw & ",00,0000,00," & pw & ",00,00,00,00,00,00,00,00"
         End Select
         Return Nothing
     End Function
