@@ -1290,35 +1290,37 @@ Public Class Cradle03
         Dim subkey As String = ""
         Try
 
-            For Each queryObj As String In UsbDependents()
-                ' ToUpper makes the VID/PID match case-insensitive.
-                Dim dependent As String = queryObj.ToUpper
-                Dim i As Integer = InStr(dependent, "\VID_23B1&PID_0006\")
-                If Not i = 0 Then
-                    ' Dependent is a WMI object path, in which backslashes inside the key are
-                    ' doubled and the key value ends with a quote. The extra 1 skips the second
-                    ' backslash, and the line below drops that quote.
-                    Dim t As String = Mid(dependent, i + Len("\VID_23B1&PID_0006\") + 1)
-                    t = Mid(t, 1, Len(t) - 1)
-                    subkey = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0006\\" & t & "\Device Parameters"
-                    Dim sKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(subkey)
-                    If Not sKey Is Nothing Then
-                        Dim list() As String = sKey.GetValueNames
-                        Dim j As Integer
-                        For j = 0 To list.GetUpperBound(0)
-                            If list(j) = "PortName" Then
-                                Dim PortName As String = CStr(sKey.GetValue(list(j)))
-                                ' found is never reset, so one matching device anywhere in the
-                                ' list is enough.
-                                If m_CommPort = PortName Then
-                                    found = True
+            SyncLock UsbRegistryLock
+                For Each queryObj As String In UsbDependents()
+                    ' ToUpper makes the VID/PID match case-insensitive.
+                    Dim dependent As String = queryObj.ToUpper
+                    Dim i As Integer = InStr(dependent, "\VID_23B1&PID_0006\")
+                    If Not i = 0 Then
+                        ' Dependent is a WMI object path, in which backslashes inside the key are
+                        ' doubled and the key value ends with a quote. The extra 1 skips the second
+                        ' backslash, and the line below drops that quote.
+                        Dim t As String = Mid(dependent, i + Len("\VID_23B1&PID_0006\") + 1)
+                        t = Mid(t, 1, Len(t) - 1)
+                        subkey = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0006\\" & t & "\Device Parameters"
+                        Dim sKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(subkey)
+                        If Not sKey Is Nothing Then
+                            Dim list() As String = sKey.GetValueNames
+                            Dim j As Integer
+                            For j = 0 To list.GetUpperBound(0)
+                                If list(j) = "PortName" Then
+                                    Dim PortName As String = CStr(sKey.GetValue(list(j)))
+                                    ' found is never reset, so one matching device anywhere in the
+                                    ' list is enough.
+                                    If m_CommPort = PortName Then
+                                        found = True
+                                    End If
                                 End If
-                            End If
-                        Next
-                        sKey.Close()
+                            Next
+                            sKey.Close()
+                        End If
                     End If
-                End If
-            Next
+                Next
+            End SyncLock
 
         Catch ex1 As UnauthorizedAccessException
             ' A denied registry read is logged but does not show a message in the list. It leaves

@@ -1079,32 +1079,34 @@ Public Class CradleCX2
         Try
             ' Scans every USB controller dependency. The result is True if any device with this
             ' vendor and product ID has a PortName equal to m_CommPort.
-            For Each queryObj As String In UsbDependents()
-                ' Upper-cased so the match does not depend on case.
-                pnp_id = queryObj.ToUpper
-                idx = InStr(pnp_id, "\VID_23B1&PID_0005\")
-                If idx Then
-                    ' Dependent is a WMI object path with doubled backslashes and a quoted device
-                    ' ID. The extra +1 skips the second backslash and the next line drops the
-                    ' closing quote, which leaves the instance ID.
-                    pnp_id2 = Mid(pnp_id, idx + Len("\VID_23B1&PID_0005\") + 1)
-                    pnp_id2 = Mid(pnp_id2, 1, Len(pnp_id2) - 1)
-                    RegPath = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0005\\" & pnp_id2 & "\Device Parameters"
-                    hklm = Registry.LocalMachine.OpenSubKey(RegPath)
-                    If Not hklm Is Nothing Then
-                        rValueNames = hklm.GetValueNames()
-                        For i = 0 To rValueNames.GetUpperBound(0)
-                            If rValueNames(i) = "PortName" Then
-                                s = hklm.GetValue(rValueNames(i))
-                                If m_CommPort = s Then
-                                    ret = True
+            SyncLock UsbRegistryLock
+                For Each queryObj As String In UsbDependents()
+                    ' Upper-cased so the match does not depend on case.
+                    pnp_id = queryObj.ToUpper
+                    idx = InStr(pnp_id, "\VID_23B1&PID_0005\")
+                    If idx Then
+                        ' Dependent is a WMI object path with doubled backslashes and a quoted device
+                        ' ID. The extra +1 skips the second backslash and the next line drops the
+                        ' closing quote, which leaves the instance ID.
+                        pnp_id2 = Mid(pnp_id, idx + Len("\VID_23B1&PID_0005\") + 1)
+                        pnp_id2 = Mid(pnp_id2, 1, Len(pnp_id2) - 1)
+                        RegPath = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0005\\" & pnp_id2 & "\Device Parameters"
+                        hklm = Registry.LocalMachine.OpenSubKey(RegPath)
+                        If Not hklm Is Nothing Then
+                            rValueNames = hklm.GetValueNames()
+                            For i = 0 To rValueNames.GetUpperBound(0)
+                                If rValueNames(i) = "PortName" Then
+                                    s = hklm.GetValue(rValueNames(i))
+                                    If m_CommPort = s Then
+                                        ret = True
+                                    End If
                                 End If
-                            End If
-                        Next
-                        hklm.Close()
+                            Next
+                            hklm.Close()
+                        End If
                     End If
-                End If
-            Next
+                Next
+            End SyncLock
 
         Catch ex As UnauthorizedAccessException
             ' Only logged. ret stays False, so this cycle skips the check.

@@ -1286,36 +1286,38 @@ Public Class CradleEAGLE2
         Dim regKey As String = ""
 
         Try
-            For Each mo As String In UsbDependents()
-                ' Upper-cased so the marker search ignores case. Windows registry key names are
-                ' case-insensitive, so the upper-cased key still opens.
-                Dim dependent As String = mo.ToUpper
-                Dim strIndx As Integer = InStr(dependent, "\DUMMYE2\")
+            SyncLock UsbRegistryLock
+                For Each mo As String In UsbDependents()
+                    ' Upper-cased so the marker search ignores case. Windows registry key names are
+                    ' case-insensitive, so the upper-cased key still opens.
+                    Dim dependent As String = mo.ToUpper
+                    Dim strIndx As Integer = InStr(dependent, "\DUMMYE2\")
 
-                If strIndx Then
+                    If strIndx Then
 
-                    ' Skips the marker plus one more character, then drops the final character.
-                    ' What remains is the instance key used in the registry path.
-                    Dim serialNum As String = Mid(dependent, strIndx + Len("\dummyE2\") + 1)
-                    'Delete last char
-                    serialNum = Mid(serialNum, 1, Len(serialNum) - 1)
-                    regKey = "SYSTEM\CurrentControlSet\Enum\USB\\dummyE2\\" & serialNum & "\Device Parameters"
-                    Dim rk As Microsoft.Win32.RegistryKey = _
-                       Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKey)
-                    If Not rk Is Nothing Then
+                        ' Skips the marker plus one more character, then drops the final character.
+                        ' What remains is the instance key used in the registry path.
+                        Dim serialNum As String = Mid(dependent, strIndx + Len("\dummyE2\") + 1)
+                        'Delete last char
+                        serialNum = Mid(serialNum, 1, Len(serialNum) - 1)
+                        regKey = "SYSTEM\CurrentControlSet\Enum\USB\\dummyE2\\" & serialNum & "\Device Parameters"
+                        Dim rk As Microsoft.Win32.RegistryKey = _
+                           Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKey)
+                        If Not rk Is Nothing Then
 
-                        regValues = rk.GetValueNames
-                        For idx As Integer = 0 To regValues.GetUpperBound(0)
-                            If regValues(idx) = "PortName" Then
-                                Dim portName As String = rk.GetValue(regValues(idx))
-                                If m_CommPort = portName Then rtn = True
-                            End If
-                        Next
+                            regValues = rk.GetValueNames
+                            For idx As Integer = 0 To regValues.GetUpperBound(0)
+                                If regValues(idx) = "PortName" Then
+                                    Dim portName As String = rk.GetValue(regValues(idx))
+                                    If m_CommPort = portName Then rtn = True
+                                End If
+                            Next
 
-                        rk.Close()
+                            rk.Close()
+                        End If
                     End If
-                End If
-            Next
+                Next
+            End SyncLock
 
         Catch ex As UnauthorizedAccessException
             g_AppLog.WriteLine(AppLog.EnumLogMode.RELEASE, "Catch UnauthorizedAccessException")

@@ -1306,46 +1306,48 @@ Public Class CradleGX2009
 
 
             Try
-                For Each obj As String In UsbDependents()
+                SyncLock UsbRegistryLock
+                    For Each obj As String In UsbDependents()
 
-                    ' In the Dependent reference, backslashes inside the device id are doubled and
-                    ' the id ends with a closing quote. ToUpper makes the match ignore case.
-                    Dim antecedent As String = obj.ToUpper()
+                        ' In the Dependent reference, backslashes inside the device id are doubled and
+                        ' the id ends with a closing quote. ToUpper makes the match ignore case.
+                        Dim antecedent As String = obj.ToUpper()
 
-                    Dim index As Integer = InStr(antecedent, "\VID_23B1&PID_0004\")
+                        Dim index As Integer = InStr(antecedent, "\VID_23B1&PID_0004\")
 
-                    If index <> 0 Then
-                        Dim ss As String
-                        Dim strkey As String
-                        ' The +1 skips the second of the doubled backslashes. Dropping the last
-                        ' character next removes the closing quote, which leaves the instance id
-                        ' used as the registry subkey.
-                        ss = Mid(antecedent, index + Len("\VID_23B1&PID_0004\") + 1)
-                        strkey = Mid(ss, 1, Len(ss) - 1)
+                        If index <> 0 Then
+                            Dim ss As String
+                            Dim strkey As String
+                            ' The +1 skips the second of the doubled backslashes. Dropping the last
+                            ' character next removes the closing quote, which leaves the instance id
+                            ' used as the registry subkey.
+                            ss = Mid(antecedent, index + Len("\VID_23B1&PID_0004\") + 1)
+                            strkey = Mid(ss, 1, Len(ss) - 1)
 
-                        regKeyPath = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0004\\" & strkey & "\Device Parameters"
+                            regKeyPath = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0004\\" & strkey & "\Device Parameters"
 
-                        ' OpenSubKey returns Nothing when the key does not exist, and that device
-                        ' is then skipped.
-                        Dim Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKeyPath)
+                            ' OpenSubKey returns Nothing when the key does not exist, and that device
+                            ' is then skipped.
+                            Dim Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(regKeyPath)
 
-                        If Key IsNot Nothing Then
-                            Dim arrValues() As String = Key.GetValueNames()
+                            If Key IsNot Nothing Then
+                                Dim arrValues() As String = Key.GetValueNames()
 
-                            For n As Integer = 0 To arrValues.GetUpperBound(0)
-                                If arrValues(n) = "PortName" Then
-                                    Dim com As String = CStr(Key.GetValue(arrValues(n)))
-                                    If m_CommPort = com Then
-                                        ' Scanning goes on after a match; one matching entry is
-                                        ' enough.
-                                        Answer = True
+                                For n As Integer = 0 To arrValues.GetUpperBound(0)
+                                    If arrValues(n) = "PortName" Then
+                                        Dim com As String = CStr(Key.GetValue(arrValues(n)))
+                                        If m_CommPort = com Then
+                                            ' Scanning goes on after a match; one matching entry is
+                                            ' enough.
+                                            Answer = True
+                                        End If
                                     End If
-                                End If
-                            Next
-                            Key.Close()
+                                Next
+                                Key.Close()
+                            End If
                         End If
-                    End If
-                Next
+                    Next
+                End SyncLock
             Catch ex As UnauthorizedAccessException
                 ' Without read access the search stops and the method returns False. The error is
                 ' only logged.

@@ -861,8 +861,8 @@ Retry:
 
             Try
                 ' only in RT device scan
-                If Device IsNot Nothing Then
-                    devMDL = Device
+                If Me.Device IsNot Nothing Then
+                    devMDL = Me.Device
                     oldCradleSN = devMDL.SerialNo
                     ' version 0.6.7
                     If devMDL.Status = BaseDevice.EnumStatus.Download Then
@@ -1131,32 +1131,34 @@ Retry:
                 '  ,,USB\VID_03EB&PID_2150\5&77604e6&0&6
                 '    Check a serial port "VID_23B1&PID_0003"
                 ' Retrieve a serial number for port to compare to the param
-                For Each dependent As String In UsbDependents()
-                    ' Dependent is a WMI object path whose DeviceID is quoted with doubled
-                    ' backslashes, for example DeviceID="USB\\VID_23B1&PID_0003\\XYZ1". It is
-                    ' upper-cased before matching.
-                    prm = dependent.ToUpper
-                    id = InStr(prm, "\VID_23B1&PID_0003\")
-                    If id <> 0 Then
-                        'get serial number
-                        serialId = Mid(prm, id + Len("\VID_23B1&PID_0003\") + 1)
-                        serialId = Mid(serialId, 1, Len(serialId) - 1)
-                        registryKey = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0003\\" & serialId & "\Device Parameters"
-                        Dim regKey As RegistryKey = Registry.LocalMachine.OpenSubKey(registryKey)
-                        If regKey IsNot Nothing Then
-                            Dim valueList() As String = regKey.GetValueNames()
-                            For id = 0 To valueList.GetUpperBound(0)
-                                If valueList(id) = "PortName" Then
-                                    prmPort = CStr(regKey.GetValue(valueList(id)))
-                                    ' The comparison is case-sensitive. Every matching device is
-                                    ' checked, and one match is enough.
-                                    If m_CommPort = prmPort Then result = True
-                                End If
-                            Next
-                            regKey.Close()
+                SyncLock UsbRegistryLock
+                    For Each dependent As String In UsbDependents()
+                        ' Dependent is a WMI object path whose DeviceID is quoted with doubled
+                        ' backslashes, for example DeviceID="USB\\VID_23B1&PID_0003\\XYZ1". It is
+                        ' upper-cased before matching.
+                        prm = dependent.ToUpper
+                        id = InStr(prm, "\VID_23B1&PID_0003\")
+                        If id <> 0 Then
+                            'get serial number
+                            serialId = Mid(prm, id + Len("\VID_23B1&PID_0003\") + 1)
+                            serialId = Mid(serialId, 1, Len(serialId) - 1)
+                            registryKey = "SYSTEM\CurrentControlSet\Enum\USB\\VID_23B1&PID_0003\\" & serialId & "\Device Parameters"
+                            Dim regKey As RegistryKey = Registry.LocalMachine.OpenSubKey(registryKey)
+                            If regKey IsNot Nothing Then
+                                Dim valueList() As String = regKey.GetValueNames()
+                                For id = 0 To valueList.GetUpperBound(0)
+                                    If valueList(id) = "PortName" Then
+                                        prmPort = CStr(regKey.GetValue(valueList(id)))
+                                        ' The comparison is case-sensitive. Every matching device is
+                                        ' checked, and one match is enough.
+                                        If m_CommPort = prmPort Then result = True
+                                    End If
+                                Next
+                                regKey.Close()
+                            End If
                         End If
-                    End If
-                Next
+                    Next
+                End SyncLock
 
             Catch ex As UnauthorizedAccessException
                 'Resolved "UnauthorizedAccessException" error in WMI

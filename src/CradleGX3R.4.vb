@@ -295,38 +295,40 @@ Partial Public Class CradleGX3R
 
         Try
             Dim strPortName As String
-            For Each dependent As String In UsbDependents()
-                ' The Dependent value is a WMI object path. It is upper-cased so that the binary
-                ' InStr match ignores case.
-                work = dependent.ToUpper
-                ' InStr is 1-based and returns 0 when there is no match, so the nonzero result is
-                ' used as True.
-                AA = InStr(work, "\VID_0403+PID_6001+", vbBinaryCompare)
-                If AA Then
-                    ' The path is cut from the match onward, and its last character, the closing
-                    ' quote of the WMI key, is removed.
-                    work = Mid(work, AA)
-                    work = Mid(work, 1, Len(work) - 1)
-                    PortKey = "SYSTEM\CurrentControlSet\Enum\FTDIBUS" & "\" & work & "\Device Parameters"
-                    ' OpenSubKey returns Nothing when the key is absent, and that device is
-                    ' skipped.
-                    keyRegistry = Registry.LocalMachine.OpenSubKey(PortKey)
-                    If keyRegistry IsNot Nothing Then
-                        strArray = keyRegistry.GetValueNames()
-                        ' There is no early exit. Once hit is True it stays True while the
-                        ' remaining value names are scanned.
-                        For i = 0 To strArray.GetUpperBound(0)
-                            If strArray(i) = "PortName" Then
-                                strPortName = keyRegistry.GetValue(strArray(i))
-                                If m_CommPort = strPortName Then
-                                    hit = True
+            SyncLock UsbRegistryLock
+                For Each dependent As String In UsbDependents()
+                    ' The Dependent value is a WMI object path. It is upper-cased so that the binary
+                    ' InStr match ignores case.
+                    work = dependent.ToUpper
+                    ' InStr is 1-based and returns 0 when there is no match, so the nonzero result is
+                    ' used as True.
+                    AA = InStr(work, "\VID_0403+PID_6001+", vbBinaryCompare)
+                    If AA Then
+                        ' The path is cut from the match onward, and its last character, the closing
+                        ' quote of the WMI key, is removed.
+                        work = Mid(work, AA)
+                        work = Mid(work, 1, Len(work) - 1)
+                        PortKey = "SYSTEM\CurrentControlSet\Enum\FTDIBUS" & "\" & work & "\Device Parameters"
+                        ' OpenSubKey returns Nothing when the key is absent, and that device is
+                        ' skipped.
+                        keyRegistry = Registry.LocalMachine.OpenSubKey(PortKey)
+                        If keyRegistry IsNot Nothing Then
+                            strArray = keyRegistry.GetValueNames()
+                            ' There is no early exit. Once hit is True it stays True while the
+                            ' remaining value names are scanned.
+                            For i = 0 To strArray.GetUpperBound(0)
+                                If strArray(i) = "PortName" Then
+                                    strPortName = keyRegistry.GetValue(strArray(i))
+                                    If m_CommPort = strPortName Then
+                                        hit = True
+                                    End If
                                 End If
-                            End If
-                        Next
-                        keyRegistry.Close()
+                            Next
+                            keyRegistry.Close()
+                        End If
                     End If
-                End If
-            Next
+                Next
+            End SyncLock
 
         Catch exp As System.UnauthorizedAccessException
             'アクセス許可が拒否されました。

@@ -69,9 +69,9 @@ Partial Public Class GX2012
         If ret Then sErr = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
         ret = Cradle.CradleLEDWrite(BaseCradle.EnumLED.BLINK_ORANGE, BaseCradle.EnumLEDPosition.BUMP)
         If ret Then sErr = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
-        ret = StationIDRead()
+        ret = StationIDRead(True)
         If ret Then sErr = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
-        ret = UserIDRead()
+        ret = UserIDRead(True)
         If ret Then sErr = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message573"), Cradle.Address, "", "")
         ret = ManufactureNumberRead()
         If ret Then

@@ -108,7 +108,7 @@ Partial Public Class LogHeader
         lineSpace = 34.0! * ZoomYPercent
         ' Image.FromFile throws if the logo under the startup folder is missing or unreadable,
         ' which ends this page with an exception before anything is drawn.
-        Dim myImage As Image = Image.FromFile(Application.StartupPath + "\bmp\TELRIDEX.png")
+        Dim myImage As Image = Image.FromFile(Application.StartupPath + "/bmp/TELRIDEX.png")
         Dim ImageWidth = myImage.Width
         Dim ImageHeight = myImage.Height
         ' The maker's logo is scaled to a fixed 60 units high with its aspect ratio kept, so

@@ -212,6 +212,7 @@ Partial Class frmConfig
         'tabOption
         '
         resources.ApplyResources(Me.tabOption, "tabOption")
+        Me.tabOption.ImageList = New System.Windows.Forms.ImageList()
         Me.tabOption.Controls.Add(Me.tpgProperty)
         Me.tabOption.Controls.Add(Me.tpgParameter)
         Me.tabOption.Controls.Add(Me.tpgDatabase)

@@ -550,7 +550,6 @@ Public Class frmGasGroup
                     ' With no mix rows, the standard column is hidden and unchecked, so btnOK
                     ' blanks its caption and leaves it out.
                     If g_MixCnt = 0 Then
-                        dgvGasGroup.Columns.Item(i).Width = 0
                         dgvGasGroup.Columns(i).Visible = False
                         comA.Visible = False
                         chkA.Checked = False

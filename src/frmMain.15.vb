@@ -36,72 +36,74 @@ Partial Public Class frmMain
                 objCradle.Confirm = False
             Next
 
-            For Each dependent As String In UsbDependents()
-                pnpID = dependent.ToUpper
-                ' InStr gives a 1-based position, or 0 when the text is absent. "If i" treats any
-                ' nonzero value as True.
-                i = InStr(pnpID, "\VID_0403+PID_6001+")
-                If i Then
-                    DeviceID = Mid(pnpID, i)
-                    ' Drops the final character of the WMI reference so the rest can be used in
-                    ' the FTDIBUS key path.
-                    DeviceID = Mid(DeviceID, 1, Len(DeviceID) - 1)
-                    key = "SYSTEM\CurrentControlSet\Enum\FTDIBUS\" + DeviceID + "\Device Parameters"
-                End If
-                ' The other five models are USB devices under the ids their ConfirmCommPort looks for.
-                For Each usbID As String In New String() {"\VID_23B1&PID_0003\", "\VID_23B1&PID_0004\", "\VID_23B1&PID_0005\", "\VID_23B1&PID_0006\", "\DUMMYE2\"}
-                    If i = 0 Then
-                        i = InStr(pnpID, usbID)
-                        If i Then
-                            DeviceID = Mid(pnpID, i, Len(pnpID) - i)
-                            key = "SYSTEM\CurrentControlSet\Enum\USB\" + DeviceID + "\Device Parameters"
+            SyncLock UsbRegistryLock
+                For Each dependent As String In UsbDependents()
+                    pnpID = dependent.ToUpper
+                    ' InStr gives a 1-based position, or 0 when the text is absent. "If i" treats any
+                    ' nonzero value as True.
+                    i = InStr(pnpID, "\VID_0403+PID_6001+")
+                    If i Then
+                        DeviceID = Mid(pnpID, i)
+                        ' Drops the final character of the WMI reference so the rest can be used in
+                        ' the FTDIBUS key path.
+                        DeviceID = Mid(DeviceID, 1, Len(DeviceID) - 1)
+                        key = "SYSTEM\CurrentControlSet\Enum\FTDIBUS\" + DeviceID + "\Device Parameters"
+                    End If
+                    ' The other five models are USB devices under the ids their ConfirmCommPort looks for.
+                    For Each usbID As String In New String() {"\VID_23B1&PID_0003\", "\VID_23B1&PID_0004\", "\VID_23B1&PID_0005\", "\VID_23B1&PID_0006\", "\DUMMYE2\"}
+                        If i = 0 Then
+                            i = InStr(pnpID, usbID)
+                            If i Then
+                                DeviceID = Mid(pnpID, i, Len(pnpID) - i)
+                                key = "SYSTEM\CurrentControlSet\Enum\USB\" + DeviceID + "\Device Parameters"
+                            End If
+                        End If
+                    Next
+                    If i Then
+                        rkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key)
+                        If Not rkey Is Nothing Then
+                            valueNameArray = rkey.GetValueNames
+                            For y As Integer = 0 To valueNameArray.GetUpperBound(0)
+                                If valueNameArray(y) = "PortName" Then
+                                    ' Holds the port name, which is the key used to look up cradles.
+                                    serialno = CType(rkey.GetValue(valueNameArray(y)), String)
+
+                                    objCradle = g_Cradles.CradleByPort(serialno)
+                                    If objCradle Is Nothing Then
+                                        If InStr(pnpID, "\VID_0403+PID_6001+") Then
+                                            ' Continue For skips to the next registry value name, so a
+                                            ' port that FTDIisSDM rejects never becomes a cradle.
+                                            If Not FTDIisSDM(serialno) Then
+                                                Continue For
+                                            End If
+                                            objCradle = New CradleGX3R(serialno)
+                                        ElseIf InStr(pnpID, "\VID_23B1&PID_0003\") Then
+                                            objCradle = New CradleGX2012(serialno)
+                                        ElseIf InStr(pnpID, "\VID_23B1&PID_0004\") Then
+                                            objCradle = New CradleGX2009(serialno)
+                                        ElseIf InStr(pnpID, "\VID_23B1&PID_0005\") Then
+                                            objCradle = New CradleCX2(serialno)
+                                        ElseIf InStr(pnpID, "\VID_23B1&PID_0006\") Then
+                                            objCradle = New Cradle03(serialno)
+                                        Else
+                                            objCradle = New CradleEAGLE2(serialno)
+                                        End If
+                                        objCradle.DeviceID = DeviceID
+                                        objCradle.Confirm = True
+                                        g_Cradles.Add(objCradle)
+
+                                        message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message625"), objCradle.CommPort, "", "")
+                                        WriteLogList(1, message)
+                                    Else
+                                        objCradle.Confirm = True
+                                    End If
+                                End If
+                            Next
+                            rkey.Close()
                         End If
                     End If
                 Next
-                If i Then
-                    rkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key)
-                    If Not rkey Is Nothing Then
-                        valueNameArray = rkey.GetValueNames
-                        For y As Integer = 0 To valueNameArray.GetUpperBound(0)
-                            If valueNameArray(y) = "PortName" Then
-                                ' Holds the port name, which is the key used to look up cradles.
-                                serialno = CType(rkey.GetValue(valueNameArray(y)), String)
-
-                                objCradle = g_Cradles.CradleByPort(serialno)
-                                If objCradle Is Nothing Then
-                                    If InStr(pnpID, "\VID_0403+PID_6001+") Then
-                                        ' Continue For skips to the next registry value name, so a
-                                        ' port that FTDIisSDM rejects never becomes a cradle.
-                                        If Not FTDIisSDM(serialno) Then
-                                            Continue For
-                                        End If
-                                        objCradle = New CradleGX3R(serialno)
-                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0003\") Then
-                                        objCradle = New CradleGX2012(serialno)
-                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0004\") Then
-                                        objCradle = New CradleGX2009(serialno)
-                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0005\") Then
-                                        objCradle = New CradleCX2(serialno)
-                                    ElseIf InStr(pnpID, "\VID_23B1&PID_0006\") Then
-                                        objCradle = New Cradle03(serialno)
-                                    Else
-                                        objCradle = New CradleEAGLE2(serialno)
-                                    End If
-                                    objCradle.DeviceID = DeviceID
-                                    objCradle.Confirm = True
-                                    g_Cradles.Add(objCradle)
-
-                                    message = g_ClsStringHandler.FormatMessage(g_ClsAppMessage.GetMessage("Message625"), objCradle.CommPort, "", "")
-                                    WriteLogList(1, message)
-                                Else
-                                    objCradle.Confirm = True
-                                End If
-                            End If
-                        Next
-                        rkey.Close()
-                    End If
-                End If
-            Next
+            End SyncLock
 
             ' Walks backwards so that removing a cradle does not shift the entries not yet
             ' visited.

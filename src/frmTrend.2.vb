@@ -44,16 +44,16 @@ Partial Public Class frmTrend
         Me.Font = g_Setting.Font
         Me.lhdHeader.Font = g_Setting.Font
 
-        Me.btnPrint.Image = New Bitmap(Application.StartupPath & "\bmp\btnPrint.gif")
-        Me.btnSave.Image = New Bitmap(Application.StartupPath & "\bmp\btnSave.gif")
-        Me.btnClipBoard.Image = New Bitmap(Application.StartupPath & "\bmp\btnClipBoard.gif")
-        Me.btnHeader.Image = New Bitmap(Application.StartupPath & "\bmp\LogHeader.gif")
-        Me.btnLeftRight.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement1.gif")
-        Me.btnRightLeft.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement2.gif")
-        Me.btnUpDown.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement3.gif")
-        Me.btnDownUp.Image = New Bitmap(Application.StartupPath & "\bmp\LogPlacement4.gif")
-        Me.btnRestore.Image = New Bitmap(Application.StartupPath & "\bmp\LogGraphRestore.gif")
-        Me.btnPrevious.Image = New Bitmap(Application.StartupPath & "\bmp\LogGraphPrevious.gif")
+        Me.btnPrint.Image = New Bitmap(Application.StartupPath & "/bmp/btnPrint.gif")
+        Me.btnSave.Image = New Bitmap(Application.StartupPath & "/bmp/btnSave.gif")
+        Me.btnClipBoard.Image = New Bitmap(Application.StartupPath & "/bmp/btnClipBoard.gif")
+        Me.btnHeader.Image = New Bitmap(Application.StartupPath & "/bmp/LogHeader.gif")
+        Me.btnLeftRight.Image = New Bitmap(Application.StartupPath & "/bmp/LogPlacement1.gif")
+        Me.btnRightLeft.Image = New Bitmap(Application.StartupPath & "/bmp/LogPlacement2.gif")
+        Me.btnUpDown.Image = New Bitmap(Application.StartupPath & "/bmp/LogPlacement3.gif")
+        Me.btnDownUp.Image = New Bitmap(Application.StartupPath & "/bmp/LogPlacement4.gif")
+        Me.btnRestore.Image = New Bitmap(Application.StartupPath & "/bmp/LogGraphRestore.gif")
+        Me.btnPrevious.Image = New Bitmap(Application.StartupPath & "/bmp/LogGraphPrevious.gif")
 
         '一覧の幅を決める
         pnlList.Width = CInt(pnlListAndGraph.Width / 2)

@@ -771,9 +771,16 @@ Public Module mdlSMUSBVIEW
     End Function
 
     ''' <summary>
+    ''' Held while the device list and its registry keys are read: Mono's registry fails a key that
+    ''' another thread opens while one thread closes it, and every cradle's polling reads them.
+    ''' </summary>
+    Friend ReadOnly UsbRegistryLock As New Object
+
+    ''' <summary>
     ''' The Dependent paths WMI's Win32_USBControllerDevice gives for the USB devices present, e.g.
     ''' \\PC\root\cimv2:Win32_PnPEntity.DeviceID="USB\\VID_23B1&amp;PID_0003\\XYZ1". Where WMI can't be
     ''' had (Mono), the same paths are made from the device keys under HKLM\SYSTEM\CurrentControlSet\Enum.
+    ''' Callers read the keys under UsbRegistryLock.
     ''' </summary>
     Friend Function UsbDependents() As List(Of String)
         Dim list As New List(Of String)

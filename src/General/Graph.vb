@@ -775,7 +775,7 @@ Public Class Graph
         ' 0 and Mod below throws DivideByZeroException.
         For i = j + 1 To m_DataUBound
             If m_DataType(i) = 0 Then
-                grad = -Int(-((lbl.Width) / ((m_DataX(i) * xScale) - (m_DataX(j) * xScale))))
+                grad = -Int(-((lbl.PreferredWidth) / ((m_DataX(i) * xScale) - (m_DataX(j) * xScale))))
                 Exit For
             End If
         Next i
@@ -800,7 +800,7 @@ Public Class Graph
                         m_Graphics.DrawLine(m_Pen, posX, yMin * yScale, posX, yMax * yScale)
                         ' Centres the label on the tick. posX is in shifted coordinates, so labels
                         ' whose left edge falls left of X value 0 are dropped.
-                        posX = posX - lbl.Width / 2
+                        posX = posX - lbl.PreferredWidth / 2
                         If posX > 0 Then m_Graphics.DrawString(m_DataXLabel(i), m_Font, m_Brush, posX, yMin * yScale + 5)
                     End If
                 End If
