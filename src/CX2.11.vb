@@ -117,6 +117,9 @@ Partial Public Class CX2
         Dim ret As Object
 
         If GasBase.Sampling = 1 And GasBase.BarHole = False Then Exit Sub
+        ' IntervalTrendDataRead calls this on its last frame also when the instrument had no
+        ' interval (no AB row gave a serial): then there is nothing to store.
+        If Trim(GasBase.SerialNo) = "" Then Exit Sub
         If CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadInterval) >= 0 Then Exit Sub
 
         logNo = InsertLogHead(logOleDB, GasBase.Names, IIf(GasBase.Sampling = 0, 1, 9), GasBase.FolderID)

@@ -60,6 +60,14 @@ Partial Public Class GX2012
 
             Case HeaderTypeEnums.enumHeadLicense
             Case HeaderTypeEnums.enumHeadPeak
+            Case HeaderTypeEnums.enumHeadInterval
+                ' One header per interval log, written with Types 1 (Sampling 0) or 9 (GX2012.9.vb).
+                SQL = SQL & " And Dates=#" & Format(GasBase.Dates, LocaleDateFormat) & "#"
+                SQL = SQL & " And Types=" & IIf(GasBase.Sampling = 0, 1, 9) & ";"
+            Case HeaderTypeEnums.enumHeadHistory, HeaderTypeEnums.enumHeadBumpTest, HeaderTypeEnums.enumHeadTrouble, _
+                 HeaderTypeEnums.enumHeadPower, HeaderTypeEnums.enumHeadSnapShot, HeaderTypeEnums.enumHeadLeakSnapShot
+                ' One header per detector, under the Types its insert writes (3, 10, 6, 7, 11, 13).
+                SQL = SQL & " And Types=" & CInt(typ) & ";"
         End Select
 
         dReader = logOleDB.SelectSql(SQL)

@@ -190,7 +190,7 @@ Partial Public Class frmMain
         ' An aborted thread shows no error message, and the runtime rethrows the abort when the
         ' catch block ends.
         Try
-            StartAlarmCheckProcess(#12/31/1899#)
+            StartAlarmCheckProcess(#1/1/1900#)
 
             RefreshDeviceListStatus()
 

@@ -18,10 +18,10 @@ Partial Public Class frmMain
         Pass = 2
     End Enum
 
-    ' Modes of AirCal: Begin runs the flow check and the zero calibration, Start the flow check only.
+    ' Modes of AirCal: Begin runs the flow check and the zero calibration, Start the purge that reads the logs.
     Private Enum EnumAirCal
         Begin = 0
-        Start = 1
+        Start = 2
     End Enum
 
     ' Results of getSolenoid: a sensor no valve serves, or a gas row no device takes.
@@ -73,10 +73,11 @@ Partial Public Class frmMain
         SENSOR5 = 4
     End Enum
 
-    ' Bump judgement: the device reports 0 for a passed sensor; history keeps 1 passed, 2 failed.
+    ' Bump judgement: the device reports 0 for a passed sensor; history keeps 2 passed, 1 failed
+    ' (as frmStatus and the GX-3R result mail read it).
     Private Const PASS As Integer = 0
-    Private Const SUCCESS As Integer = 1
-    Private Const FAIL As Integer = 2
+    Private Const SUCCESS As Integer = 2
+    Private Const FAIL As Integer = 1
     ' Sensor type of the oxygen channel, judged against 20.9 in Bump.
     Private Const PPM As Integer = 1
     Private Const [ON] As Integer = 1
@@ -376,7 +377,11 @@ Partial Public Class frmMain
                     dev = cradle.Device
                     If dev Is Nothing = False Then
                         Try
-                            If dev.IsSelected Then retc = dev.BalvePompWrite(OFF)
+                            ' Pump off and back to air, also after a cancel or an error.
+                            If dev.IsSelected Then
+                                retc = dev.BalvePompWrite(OFF)
+                                retc = dev.Cradle.ElectromagneticValveControlWrite(0)
+                            End If
                             If isCatOff AndAlso dev.Model = "EAGLE2" Then CatOnOff(True, dev, 1)
                             ' Devices that dropped out with an error get their history row here.
                             If dev.IsSelected AndAlso dev.Status = BaseDevice.EnumStatus.BumpError AndAlso dev.err <> 0 AndAlso connect IsNot Nothing Then
@@ -388,6 +393,7 @@ Partial Public Class frmMain
                         End Try
                     End If
                 Next
+                ExclusiveSolenoid("sigSolenoid1")
                 If connect Is Nothing = False Then
                     connect.Disconnect()
                     connect = Nothing

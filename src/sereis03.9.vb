@@ -7,8 +7,8 @@ Partial Public Class sereis03
             Exit Sub
         End If
 
-        ' For interval headers the lookup matches on serial number, user and station only, with no
-        ' date or type filter. Any existing header for that combination stops the import.
+        ' enumHeadInterval has enumHeadGasData's value (9), so the lookup matches serial, user,
+        ' station, Dates and Types 1 or 9: an interval already stored stops the import.
         If CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadInterval) >= 0 Then
             Exit Sub
         End If

@@ -80,7 +80,9 @@ Namespace General
         End Function
 
         Public Sub BeginTrans()
-            m_Trans = m_Con.BeginTransaction()
+            ' Deferred, as Jet's BeginTrans: SQLite's default (BEGIN IMMEDIATE) takes the write lock at
+            ' once, and a caller then waiting at a SyncLock holds it against the writer inside.
+            m_Trans = m_Con.BeginTransaction(IsolationLevel.ReadCommitted)
             m_SubCount = 0
             m_SubOwnsTrans = False
         End Sub

@@ -393,7 +393,7 @@ Namespace General
 
         ''' <summary>
         ''' The list as text: deviceName and the number of rows, the column headers, then one line
-        ''' per row, the cells joined by sep.
+        ''' per row, its cells under the columns joined by sep (hidden subitems past the last column stay out).
         ''' </summary>
         Public Function ListView2Stream(ByVal lv As ListView, ByVal deviceName As String, ByVal sep As String) As MemoryStream
             Dim sb As New System.Text.StringBuilder
@@ -405,8 +405,8 @@ Namespace General
             sb.AppendLine(String.Join(sep, cells.ToArray()))
             For Each item As ListViewItem In lv.Items
                 cells.Clear()
-                For Each s As ListViewItem.ListViewSubItem In item.SubItems
-                    cells.Add(s.Text)
+                For i As Integer = 0 To Math.Min(lv.Columns.Count, item.SubItems.Count) - 1
+                    cells.Add(item.SubItems(i).Text)
                 Next
                 sb.AppendLine(String.Join(sep, cells.ToArray()))
             Next

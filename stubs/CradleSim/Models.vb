@@ -194,15 +194,15 @@ Partial Friend Class Station
             Case "SAW" : SetPerSensor(data, Sub(s, v) s.CalGas = v) : Return data
             Case "SZW"
                 ' zero calibration in clean air: a sensor whose zero drifted by more than 10 % of
-                ' full scale (or oxygen off 20.9 by more than 2) fails and keeps its drift.
+                ' full scale (or oxygen off 20.9 by more than 2) fails ("1") and keeps its drift; a passed one answers "0" (SZ,C).
                 m_zeroResult = ""
                 For Each s In Sensors
                     Dim ok As Boolean = Math.Abs(s.Reading(s.Air) - s.Air) <= If(s.Air > 0, 2.0, s.FullScale * 0.1)
                     If ok Then s.Offset = 0 : If s.Air > 0 Then s.Span = 1
-                    m_zeroResult &= If(ok, "1", "0")
+                    m_zeroResult &= If(ok, "0", "1")
                 Next
                 Return ACK
-            Case "SZC" : Return m_zeroResult.PadRight(5, "-"c)
+            Case "SZC" : Return m_zeroResult.PadRight(5, "0"c)   ' an empty slot has nothing to fail
             Case "SZR" : Return String.Join(",", Enumerable.Range(0, 6).Select(Function(i) If(i < Sensors.Count, Hex(CInt(8000 + Sensors(i).Offset * 10)).PadLeft(8, "0"c), "00000000"))) & ",+    0.0,+    0.0"
             Case "S2W" : Return SpanCalibration(data, 20)
             Case "S2C" : Return m_spanResult.PadRight(5, "-"c)
@@ -237,11 +237,12 @@ Partial Friend Class Station
     End Sub
 
     ''' <summary>Span calibration with the gas values sent after the first skip characters (the
-    ''' cradle serial): a sensor reading within 50 % of the gas passes and is set to read it.</summary>
+    ''' cradle serial): a sensor reading within 50 % of the gas passes ("0" in S2,C, "1" failed) and is set to read it.</summary>
     Private Function SpanCalibration(ByVal data As String, ByVal skip As Integer) As String
         Dim sno As String = data.Substring(0, Math.Min(skip, data.Length)).Trim
         Dim p() As String = data.Substring(Math.Min(skip + 1, data.Length)).Split(","c)
         m_spanResult = ""
+        Dim hist As New List(Of Tuple(Of Integer, Double, Double, Boolean))
         For i As Integer = 0 To Sensors.Count - 1
             If i >= p.Length OrElse p(i).Contains("*") OrElse p(i).Trim = "" Then m_spanResult &= "-" : Continue For
             Dim s = Sensors(i), gas As Double = Num(p(i))
@@ -249,10 +250,12 @@ Partial Friend Class Station
             Dim ok As Boolean = gas > 0 AndAlso Math.Abs(before - gas) <= gas * 0.5
             ' adjusted so the gas reads as its value
             If ok Then s.Span = (gas - s.Offset) / gas
-            m_spanResult &= If(ok, "1", "0")
+            m_spanResult &= If(ok, "0", "1")
             m_lastCal(i) = Stamp(InstNow()) & "," & s.Fmt(before) & "," & s.Fmt(s.Reading(gas))
             m_calSdm(i) = sno
+            hist.Add(Tuple.Create(i, before, s.Reading(gas), Not ok))
         Next
+        AddHistory(False, sno, hist)
         Return ACK
     End Function
 
@@ -265,6 +268,7 @@ Partial Friend Class Station
         Dim limit As Double = Val(p(0)) / 100
         Dim judge As String = "", fields As New List(Of String)
         Dim now As String = Stamp(InstNow())
+        Dim hist As New List(Of Tuple(Of Integer, Double, Double, Boolean))
         For i As Integer = 0 To 4
             Dim g As String = If(i + 1 < p.Length, p(i + 1), "********")
             If i >= Sensors.Count OrElse g.Contains("*") OrElse g.Trim = "" Then
@@ -278,7 +282,9 @@ Partial Friend Class Station
             fields.Add(s.Fmt(r)) : fields.Add(s.Fmt(gas))
             m_lastBump(i) = now & "," & s.Fmt(gas) & "," & s.Fmt(r)
             m_bumpSdm(i) = sno
+            hist.Add(Tuple.Create(i, r, gas, Not ok))
         Next
+        AddHistory(True, sno, hist)
         Return judge & "," & String.Join(",", fields) & "," & now
     End Function
 
@@ -301,6 +307,57 @@ Partial Friend Class Station
             Flash(a + 5) = CByte(d.Hour) : Flash(a + 6) = CByte(d.Minute) : Flash(a + 7) = CByte(d.Second)
             Flash(a + 8) = CByte(If(k Mod 2 = 0, 1, 0))
         Next
+    End Sub
+
+    ''' <summary>GX-3R calibration/bump history: one 256-byte record per gas application in the next
+    ''' free slot of 0x70000-0x9FFFF, as GX3R.CalibrationHistoryFileRead reads it: EE EE, number,
+    ''' user (5), station (21), serial (38), interval (58); per sensor a 28-byte block 0x42+slot with
+    ''' name, full scale, resolution, decimals | unit &lt;&lt; 4, A1 A2 STEL TWA, LEL factor, A3; an end
+    ''' byte, the date (binary yy MM dd HH mm ss), lunch break, A1 hold, the cradle serial, two bytes,
+    ''' then 7-byte entries (0x60+slot calibration / 0x70+slot bump, two readings, judge 0 ok / 1 fail,
+    ''' sign) and 0xFF. entries: slot, first reading, second reading, failed.</summary>
+    Private Sub AddHistory(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
+        Dim a As Integer = &H70000
+        While a < &HA0000 AndAlso Flash(a) <> &HFF : a += &H100 : End While
+        If a >= &HA0000 OrElse entries.Count = 0 Then Return
+        Dim r(255) As Byte
+        For i As Integer = 0 To 255 : r(i) = &HFF : Next
+        Dim put = Sub(st As Integer, text As String, len As Integer)
+                      Dim b() As Byte = Latin1.GetBytes(text.PadRight(len).Substring(0, len))
+                      Array.Copy(b, 0, r, st, len)
+                  End Sub
+        Dim code = Function(v As Double, pt As Integer) CInt(Math.Round(Math.Abs(v) * 10 ^ pt)) And &HFFFF
+        Dim put2 = Sub(st As Integer, v As Integer)
+                       r(st) = CByte(v >> 8) : r(st + 1) = CByte(v And &HFF)
+                   End Sub
+        r(0) = &HEE : r(1) = &HEE : put2(2, (a - &H70000) \ &H100 + 1) : r(4) = 0
+        put(5, Values("02XZ:**"), 16) : put(21, Values("02XS:**"), 16) : r(37) = 0
+        put(38, InstSerial, 20) : put2(58, 60)
+        Dim o As Integer = 60
+        For i As Integer = 0 To Sensors.Count - 1
+            Dim s = Sensors(i)
+            r(o) = CByte(&H42 + i) : put(o + 1, s.Name, 10)
+            put2(o + 11, code(s.FullScale, s.Decimals)) : put2(o + 13, code(s.Resolution, s.Decimals))
+            r(o + 15) = CByte(s.Decimals Or (Array.IndexOf({"vol%", "%LEL", "ppm"}, s.Unit) << 4))
+            put2(o + 16, code(s.Alarms(0), s.Decimals)) : put2(o + 18, code(s.Alarms(1), s.Decimals))
+            put2(o + 20, code(s.Alarms(3), s.Decimals)) : put2(o + 22, code(s.Alarms(4), s.Decimals))
+            r(o + 24) = &HDD : r(o + 25) = &HDD : put2(o + 26, code(s.Alarms(2), s.Decimals))
+            o += 28
+        Next
+        Dim d As Date = InstNow()
+        r(o) = 0
+        r(o + 1) = CByte(d.Year Mod 100) : r(o + 2) = CByte(d.Month) : r(o + 3) = CByte(d.Day)
+        r(o + 4) = CByte(d.Hour) : r(o + 5) = CByte(d.Minute) : r(o + 6) = CByte(d.Second)
+        r(o + 7) = 0 : r(o + 8) = 0 : put(o + 9, sdm, 20) : r(o + 29) = 0 : r(o + 30) = 0
+        o += 31
+        For Each e In entries
+            Dim pt As Integer = Sensors(e.Item1).Decimals
+            r(o) = CByte(If(bump, &H70, &H60) + e.Item1)
+            put2(o + 1, code(e.Item2, pt)) : put2(o + 3, code(e.Item3, pt))
+            r(o + 5) = CByte(If(e.Item4, 1, 0)) : r(o + 6) = CByte(If(e.Item2 < 0, 1, 0))
+            o += 7
+        Next
+        Array.Copy(r, 0, Flash, a, 256)
     End Sub
 
     ''' <summary>Raw flash memory, no frame, no checksum: EP,R,&lt;4 hex block&gt; one block, EP,R
