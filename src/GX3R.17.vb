@@ -446,9 +446,9 @@ Partial Public Class GX3R
                     End If
                 End If
 
-                ' The stored value is one higher than the raw byte, so OK is stored as 1 and fail
-                ' as 2.
-                GasDataHist(Sensor, mCount).BumpJudge = vData(st + 5) + 1 'BumpOk = &H0, BumpFail = &H1
+                ' The stored value is one higher than the raw byte: a failed entry (0) is stored as
+                ' 1 and a passed one (1) as 2, as frmStatus and the result mail read the judge.
+                GasDataHist(Sensor, mCount).BumpJudge = vData(st + 5) + 1
 
                 '''''''For Calibration History View
                 mCount = mCount + 1

@@ -78,16 +78,18 @@ Partial Public Class GX3R
             iRtn = MakeCmdStrAndSendCmdStr(CmdID, Flg, SndStr, ChrW(4), RcvStr, 10, "02")
             If iRtn <> mdlCalibrationStation.EnumErrorCode.RCV_OK Then Return iRtn
             For i As Integer = 1 To SensorCmdCount
+                ' "1" is a failed sensor (SensorIsOK 0, as the zero check and frmMain read it), "0" a
+                ' passed one.
                 If RcvStr.Substring(10 + (i - 1), 1) = "1" Then
                     m_GasCalibration.Write.SensorIsOK(i - 1) = 0
-                    m_SDMMailCal(i - 1).PassFail = EnumPassFail.PASS
+                    m_SDMMailCal(i - 1).PassFail = EnumPassFail.UNFITTED
                 ElseIf RcvStr.Substring(10 + (i - 1), 1) = "0" Then
                     m_GasCalibration.Write.SensorIsOK(i - 1) = 1
-                    ' Only sensors that GasCalibrationWrite2 flagged are marked UNFITTED, so
-                    ' Write2 must run before this check in the same calibration. Otherwise a
-                    ' failed sensor keeps its earlier PassFail.
+                    ' Only sensors that GasCalibrationWrite2 flagged are marked PASS, so Write2 must
+                    ' run before this check in the same calibration. Otherwise a passed sensor keeps
+                    ' its earlier PassFail.
                     If m_SDMMailCal(i - 1).Yes = True Then
-                        m_SDMMailCal(i - 1).PassFail = EnumPassFail.UNFITTED
+                        m_SDMMailCal(i - 1).PassFail = EnumPassFail.PASS
                     End If
                 End If
             Next

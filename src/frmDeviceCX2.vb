@@ -15,7 +15,7 @@ Public Class frmDeviceCX2
         AddNum("BACKLIGHT_TIME", "Backlight time", 0, 255)
         AddList("COLD_DISTRICTS", "Cold districts", "Off", "On")
         AddList("DISP_WARMUP_TIME", "Warm-up time display", "Off", "On")
-        AddNum("WARMUP_TIME", "Warm-up time", 0, 9999)
+        AddNum("WARMUP_TIME", "Warm-up time (s)", 0, 255)
         AddList("VIBRATION", "Vibration", "Off", "On")
     End Sub
 

@@ -314,7 +314,7 @@ Partial Friend Class Station
     ''' user (5), station (21), serial (38), interval (58); per sensor a 28-byte block 0x42+slot with
     ''' name, full scale, resolution, decimals | unit &lt;&lt; 4, A1 A2 STEL TWA, LEL factor, A3; an end
     ''' byte, the date (binary yy MM dd HH mm ss), lunch break, A1 hold, the cradle serial, two bytes,
-    ''' then 7-byte entries (0x60+slot calibration / 0x70+slot bump, two readings, judge 0 ok / 1 fail,
+    ''' then 7-byte entries (0x60+slot calibration / 0x70+slot bump, two readings, judge 1 passed / 0 failed,
     ''' sign) and 0xFF. entries: slot, first reading, second reading, failed.</summary>
     Private Sub AddHistory(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
         Dim a As Integer = &H70000
@@ -354,7 +354,7 @@ Partial Friend Class Station
             Dim pt As Integer = Sensors(e.Item1).Decimals
             r(o) = CByte(If(bump, &H70, &H60) + e.Item1)
             put2(o + 1, code(e.Item2, pt)) : put2(o + 3, code(e.Item3, pt))
-            r(o + 5) = CByte(If(e.Item4, 1, 0)) : r(o + 6) = CByte(If(e.Item2 < 0, 1, 0))
+            r(o + 5) = CByte(If(e.Item4, 0, 1)) : r(o + 6) = CByte(If(e.Item2 < 0, 1, 0))
             o += 7
         Next
         Array.Copy(r, 0, Flash, a, 256)
