@@ -10,7 +10,7 @@ export MONO_REGISTRY_PATH=/tmp/dockinge2-test-registry CRADLESIM_DIR=/tmp/dockin
 rm -rf "$MONO_REGISTRY_PATH"; mkdir -p "$MONO_REGISTRY_PATH"
 stubs/start-cradle.sh SDM-2012 90 >/dev/null
 trap 'stubs/start-cradle.sh stop 90' EXIT
-export LD_PRELOAD=$CRADLESIM_DIR/libptyshim.so
+export LD_PRELOAD="$CRADLESIM_DIR/libptyshim.so /tmp/libgdipshim.so"
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
 out=tests/DockingE2.Tests/bin/Debug/net48
 set +e

@@ -9,12 +9,12 @@
 Public Class frmDevice
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents txtHeaderModel As New TextBox With {.Location = New Point(100, 12), .Size = New Size(130, 20), .ReadOnly = True}
-    Friend WithEvents txtHeaderSerialNo As New TextBox With {.Location = New Point(330, 12), .Size = New Size(130, 20), .ReadOnly = True}
-    Friend WithEvents txtHeaderStationID As New TextBox With {.Location = New Point(100, 40), .Size = New Size(130, 20), .ReadOnly = True}
-    Friend WithEvents txtHeaderUserID As New TextBox With {.Location = New Point(330, 40), .Size = New Size(130, 20), .ReadOnly = True}
-    Friend WithEvents txtHeaderDateTime As New TextBox With {.Location = New Point(100, 68), .Size = New Size(130, 20), .ReadOnly = True}
-    Friend WithEvents txtHeaderLoadDate As New TextBox With {.Location = New Point(330, 68), .Size = New Size(130, 20), .ReadOnly = True}
+    Friend WithEvents txtHeaderModel As New TextBox With {.Location = New Point(90, 12), .Size = New Size(145, 20), .ReadOnly = True}
+    Friend WithEvents txtHeaderSerialNo As New TextBox With {.Location = New Point(323, 12), .Size = New Size(145, 20), .ReadOnly = True}
+    Friend WithEvents txtHeaderStationID As New TextBox With {.Location = New Point(90, 40), .Size = New Size(145, 20), .ReadOnly = True}
+    Friend WithEvents txtHeaderUserID As New TextBox With {.Location = New Point(323, 40), .Size = New Size(145, 20), .ReadOnly = True}
+    Friend WithEvents txtHeaderDateTime As New TextBox With {.Location = New Point(90, 68), .Size = New Size(145, 20), .ReadOnly = True}
+    Friend WithEvents txtHeaderLoadDate As New TextBox With {.Location = New Point(323, 68), .Size = New Size(145, 20), .ReadOnly = True}
     ''' <summary>Holds a label and a control per setting; enabled by ToEditMode.</summary>
     Friend WithEvents pnlSetting As New Panel With {.Location = New Point(12, 100), .Size = New Size(456, 430), .AutoScroll = True, .BorderStyle = BorderStyle.FixedSingle, .Enabled = False}
     Friend WithEvents btnOK As New Button With {.Location = New Point(302, 540), .Size = New Size(80, 26), .Text = "OK", .Enabled = False}
@@ -37,7 +37,7 @@ Public Class frmDevice
         Me.StartPosition = FormStartPosition.CenterScreen
         Dim captions() As String = {"Model", "Serial No.", "Station ID", "User ID", "Date/Time", "Load Date"}
         For i As Integer = 0 To 5
-            Me.Controls.Add(New Label With {.Text = captions(i), .Location = New Point(12 + (i Mod 2) * 230, 15 + (i \ 2) * 28), .AutoSize = True})
+            Me.Controls.Add(New Label With {.Text = captions(i), .Location = New Point(12 + (i Mod 2) * 233, 15 + (i \ 2) * 28), .AutoSize = True})
         Next
         Me.Controls.AddRange(New Control() {txtHeaderModel, txtHeaderSerialNo, txtHeaderStationID, txtHeaderUserID, _
                                             txtHeaderDateTime, txtHeaderLoadDate, pnlSetting, btnOK, btnCancel})
@@ -233,6 +233,8 @@ Public Class frmDevice
         frmTimingDialog.ShowDialog(Me)
 
         m_IsModify = False
+        ' Mono ignores Close on a disabled form.
+        Me.Enabled = True
         Me.Close()
     End Sub
 #End Region

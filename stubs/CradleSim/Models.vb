@@ -14,7 +14,7 @@ Partial Friend Class Station
     Private Sub StandardSensors()
         Sensors.Add(NewSensor("CH4", "CH4", "%LEL", 100, 1, 0, 50, 10, 50, 50, 0, 0))
         Sensors.Add(NewSensor("O2", "OXYGEN", "vol%", 40, 0.1, 20.9, 12, 19.5, 18, 23.5, 0, 0))
-        Sensors.Add(NewSensor("H2S", "H2S", "ppm", 200, 0.1, 0, 25, 1, 10, 5, 5, 1))
+        Sensors.Add(NewSensor("H2S", "H2S", "ppm", 200, 0.1, 0, 25, 1, 10, 100, 5, 1))
         Sensors.Add(NewSensor("CO", "CO", "ppm", 2000, 1, 0, 50, 25, 50, 1200, 200, 25))
     End Sub
 
@@ -109,7 +109,7 @@ Partial Friend Class Station
                     Return "1," & Hex(CInt(Math.Min(&HFFFF, (Date.Now - ChargeStart).TotalSeconds))).PadLeft(4, "0"c)
                 Case "HAR"
                     ' 15 A/D channels and the cover lever: channel 3 sees the instrument's LED,
-                    ' channel 4 hears its buzzer (the alarm check compares them with and without).
+                    ' channel 4 hears its buzzer: the alarm check wants each to rise by its AL threshold (hex).
                     ' Lever field: magnet, change, lever, cover flags (frmMain's EnumSubStrPos); with
                     ' an instrument docked the magnet sees it, the lever is down and the cover shut.
                     Dim a(14) As String
@@ -138,7 +138,10 @@ Partial Friend Class Station
                 Case "XCW"
                     LogCount = 0 : BuildFlash()
                     Return ACK
-                Case "ROW" : Return ACK
+                Case "ROW"
+                    ' power off: the instrument goes silent as if taken out, until "dock" (switched on again)
+                    Docked = False : PumpOn = False
+                    Return ACK
                 Case "RMS"
                     ' alarm test: LED, buzzer, vibration on (1) or off (0); echoed as the state now
                     Dim p() As String = data.Split(","c)
