@@ -131,6 +131,10 @@ Partial Public Class GX3R
     ''' Interval_Event rows, unless it is already stored.
     ''' </summary>
     Private Sub InsertInterval(ByVal logOleDB As OleDbCon)
+        ' The identity of the last interval read heads the power and setting events (GX3R.17, .18).
+        m_lastinterval.UserID = GasBase.UserID
+        m_lastinterval.StationID = GasBase.StationID
+        m_lastinterval.SerialNo = GasBase.SerialNo
         ' With Sampling 1 and no bar hole, nothing is written.
         If GasBase.Sampling = 1 And GasBase.BarHole = False Then Exit Sub
         If CheckDuplicate(logOleDB, HeaderTypeEnums.enumHeadInterval) >= 0 Then Exit Sub
@@ -348,6 +352,16 @@ Partial Public Class GX3R
                     End With
                 Next i
                 InsertRow(logOleDB, "cHistory", cols, vals)
+            End If
+            ' A row of the station's own run gives the result mail its readings and time.
+            If calDatePc <> #12/31/1899# AndAlso mDates(j) >= calDatePc Then
+                For i As Integer = 0 To SensorCount - 1
+                    If GasDataHist(i, j).BumpJudge <> 0 Then
+                        m_SDMMailCal(i).Before_TestGas = GasDataHist(i, j).Before
+                        m_SDMMailCal(i).After_TestResult = GasDataHist(i, j).After
+                        m_SDMMailCal(i).ResultTime = mDates(j)
+                    End If
+                Next i
             End If
         Next j
     End Sub

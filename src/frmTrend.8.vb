@@ -14,8 +14,9 @@ Partial Public Class frmTrend
 
     ''' <summary>
     ''' Prints the report header that MakeLogStream wrote after the title: the lines up to the blank
-    ''' line before the log list (log information, then the sensor table), one row each from row
-    ''' cnt_r on, with a rule under the first line and a thick rule at the end. cnt_r ends past it.
+    ''' line before the log list (log information, then the sensor table, its cells spread evenly
+    ''' over the width), one row each from row cnt_r on, with a rule under the first line and a
+    ''' thick rule at the end. cnt_r ends past it.
     ''' </summary>
     Private Sub DrawReportHeader(ByRef cnt_r As Integer, ByVal e As PrintPageEventArgs, ByVal sep As String)
         Dim dtFont As New Font(SystemInformation.MenuFont.Name, 7)
@@ -34,7 +35,7 @@ Partial Public Class frmTrend
                 If cols.Length = 2 And c = 1 Then
                     e.Graphics.DrawString(cols(c), dtFont, brs, e.MarginBounds.Left + 300, yPos)
                 Else
-                    e.Graphics.DrawString(cols(c), dtFont, brs, e.MarginBounds.Left + c * 100, yPos)
+                    e.Graphics.DrawString(cols(c), dtFont, brs, e.MarginBounds.Left + c * e.MarginBounds.Width \ cols.Length, yPos)
                 End If
             Next
             cnt_r += 1

@@ -315,7 +315,7 @@ Partial Friend Class Station
         Select Case subc
             Case "W"
                 Dim sel As String = If(data.Contains(","), data.Substring(0, data.IndexOf(","c)), "")
-                If sel <> "" AndAlso Values.ContainsKey(key & ":" & sel) Then
+                If sel <> "" AndAlso (Values.ContainsKey(key & ":" & sel) OrElse Values.ContainsKey(key & ":*")) Then
                     Values(key & ":" & sel) = data.Substring(sel.Length + 1)
                 Else
                     Values(key) = data

@@ -293,7 +293,7 @@ Partial Friend Class Station
 
     ' ---------------------------------------------------------------- flash memory
     ''' <summary>Blank flash (0xFF) with LogCount power on/off records at the start of the
-    ''' instrument's power area (GX-3R, or PowerArea of the other models): 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off.</summary>
+    ''' instrument's power area (GX-3R, or PowerArea of the other models): 2-byte big-endian number, date as binary yy MM dd HH mm ss, then 1 = on / 0 = off; the GX-3R also has an interval trend from the first power on.</summary>
     Friend Sub BuildFlash()
         If FlashSize = 0 Then Return
         ReDim Flash(FlashSize - 1)
@@ -310,57 +310,86 @@ Partial Friend Class Station
             Flash(a + 5) = CByte(d.Hour) : Flash(a + 6) = CByte(d.Minute) : Flash(a + 7) = CByte(d.Second)
             Flash(a + 8) = CByte(If(k Mod 2 = 0, 1, 0))
         Next
+        If CradleModel = "SDM-3R" AndAlso LogCount > 0 Then AddInterval(t)
     End Sub
 
-    ''' <summary>GX-3R calibration/bump history: one 256-byte record per gas application in the next
-    ''' free slot of 0x70000-0x9FFFF, as GX3R.CalibrationHistoryFileRead reads it: EE EE, number,
-    ''' user (5), station (21), serial (38), interval (58); per sensor a 28-byte block 0x42+slot with
+    ''' <summary>A GX-3R log record header as GX3R.SetHeader reads it, into r: EE EE, number, type,
+    ''' user (5), station (21), serial (38), interval (58); per sensor a 28-byte block gas+slot with
     ''' name, full scale, resolution, decimals | unit &lt;&lt; 4, A1 A2 STEL TWA, LEL factor, A3; an end
-    ''' byte, the date (binary yy MM dd HH mm ss), lunch break, A1 hold, the cradle serial, two bytes,
-    ''' then 7-byte entries (0x60+slot calibration / 0x70+slot bump, two readings, judge 1 passed / 0 failed,
-    ''' sign) and 0xFF. entries: slot, first reading, second reading, failed.</summary>
+    ''' byte, the date (binary yy MM dd HH mm ss), lunch break, A1 hold. Returns the offset after it.</summary>
+    Private Function Header3R(ByVal r() As Byte, ByVal n As Integer, ByVal typ As Byte, ByVal gas As Integer, ByVal d As Date) As Integer
+        For i As Integer = 0 To 255 : r(i) = &HFF : Next
+        Dim id = Function(k As String) If(Values.ContainsKey(k & ":00"), Values(k & ":00"), If(Values.ContainsKey(k & ":**"), Values(k & ":**"), ""))
+        r(0) = &HEE : r(1) = &HEE : Put2(r, 2, n) : r(4) = typ
+        PutText(r, 5, id("02XZ"), 16) : PutText(r, 21, id("02XS"), 16) : r(37) = 0
+        PutText(r, 38, InstSerial, 20) : Put2(r, 58, 60)
+        Dim o As Integer = 60
+        For i As Integer = 0 To Sensors.Count - 1
+            Dim s = Sensors(i)
+            r(o) = CByte(gas + i) : PutText(r, o + 1, s.Name, 10)
+            Put2(r, o + 11, Code(s.FullScale, s)) : Put2(r, o + 13, Code(s.Resolution, s))
+            r(o + 15) = CByte(s.Decimals Or (Array.IndexOf({"vol%", "%LEL", "ppm"}, s.Unit) << 4))
+            Put2(r, o + 16, Code(s.Alarms(0), s)) : Put2(r, o + 18, Code(s.Alarms(1), s))
+            Put2(r, o + 20, Code(s.Alarms(3), s)) : Put2(r, o + 22, Code(s.Alarms(4), s))
+            r(o + 24) = &HDD : r(o + 25) = &HDD : Put2(r, o + 26, Code(s.Alarms(2), s))
+            o += 28
+        Next
+        r(o) = 0
+        r(o + 1) = CByte(d.Year Mod 100) : r(o + 2) = CByte(d.Month) : r(o + 3) = CByte(d.Day)
+        r(o + 4) = CByte(d.Hour) : r(o + 5) = CByte(d.Minute) : r(o + 6) = CByte(d.Second)
+        r(o + 7) = 0 : r(o + 8) = 0
+        Return o + 9
+    End Function
+
+    Private Sub PutText(ByVal r() As Byte, ByVal st As Integer, ByVal text As String, ByVal len As Integer)
+        Array.Copy(Latin1.GetBytes(text.PadRight(len).Substring(0, len)), 0, r, st, len)
+    End Sub
+
+    Private Shared Sub Put2(ByVal r() As Byte, ByVal st As Integer, ByVal v As Integer)
+        r(st) = CByte((v >> 8) And &HFF) : r(st + 1) = CByte(v And &HFF)
+    End Sub
+
+    Private Shared Function Code(ByVal v As Double, ByVal s As Sensor) As Integer
+        Return CInt(Math.Round(Math.Abs(v) * 10 ^ s.Decimals)) And &HFFFF
+    End Function
+
+    ''' <summary>GX-3R calibration/bump history: one 256-byte record per gas application in the next
+    ''' free slot of 0x70000-0x9FFFF, as GX3R.CalibrationHistoryFileRead reads it: a header with gas
+    ''' blocks 0x42+slot, the cradle serial, two bytes, then 7-byte entries (0x60+slot calibration /
+    ''' 0x70+slot bump, two readings, judge 1 passed / 0 failed, sign) and 0xFF.
+    ''' entries: slot, first reading, second reading, failed.</summary>
     Private Sub AddHistory(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
         Dim a As Integer = &H70000
         While a < &HA0000 AndAlso Flash(a) <> &HFF : a += &H100 : End While
         If a >= &HA0000 OrElse entries.Count = 0 Then Return
         Dim r(255) As Byte
-        For i As Integer = 0 To 255 : r(i) = &HFF : Next
-        Dim put = Sub(st As Integer, text As String, len As Integer)
-                      Dim b() As Byte = Latin1.GetBytes(text.PadRight(len).Substring(0, len))
-                      Array.Copy(b, 0, r, st, len)
-                  End Sub
-        Dim code = Function(v As Double, pt As Integer) CInt(Math.Round(Math.Abs(v) * 10 ^ pt)) And &HFFFF
-        Dim put2 = Sub(st As Integer, v As Integer)
-                       r(st) = CByte(v >> 8) : r(st + 1) = CByte(v And &HFF)
-                   End Sub
-        r(0) = &HEE : r(1) = &HEE : put2(2, (a - &H70000) \ &H100 + 1) : r(4) = 0
-        put(5, Values("02XZ:**"), 16) : put(21, Values("02XS:**"), 16) : r(37) = 0
-        put(38, InstSerial, 20) : put2(58, 60)
-        Dim o As Integer = 60
-        For i As Integer = 0 To Sensors.Count - 1
-            Dim s = Sensors(i)
-            r(o) = CByte(&H42 + i) : put(o + 1, s.Name, 10)
-            put2(o + 11, code(s.FullScale, s.Decimals)) : put2(o + 13, code(s.Resolution, s.Decimals))
-            r(o + 15) = CByte(s.Decimals Or (Array.IndexOf({"vol%", "%LEL", "ppm"}, s.Unit) << 4))
-            put2(o + 16, code(s.Alarms(0), s.Decimals)) : put2(o + 18, code(s.Alarms(1), s.Decimals))
-            put2(o + 20, code(s.Alarms(3), s.Decimals)) : put2(o + 22, code(s.Alarms(4), s.Decimals))
-            r(o + 24) = &HDD : r(o + 25) = &HDD : put2(o + 26, code(s.Alarms(2), s.Decimals))
-            o += 28
-        Next
-        Dim d As Date = InstNow()
-        r(o) = 0
-        r(o + 1) = CByte(d.Year Mod 100) : r(o + 2) = CByte(d.Month) : r(o + 3) = CByte(d.Day)
-        r(o + 4) = CByte(d.Hour) : r(o + 5) = CByte(d.Minute) : r(o + 6) = CByte(d.Second)
-        r(o + 7) = 0 : r(o + 8) = 0 : put(o + 9, sdm, 20) : r(o + 29) = 0 : r(o + 30) = 0
-        o += 31
+        Dim o As Integer = Header3R(r, (a - &H70000) \ &H100 + 1, 0, &H42, InstNow())
+        PutText(r, o, sdm, 20) : r(o + 20) = 0 : r(o + 21) = 0
+        o += 22
         For Each e In entries
-            Dim pt As Integer = Sensors(e.Item1).Decimals
+            Dim s As Sensor = Sensors(e.Item1)
             r(o) = CByte(If(bump, &H70, &H60) + e.Item1)
-            put2(o + 1, code(e.Item2, pt)) : put2(o + 3, code(e.Item3, pt))
+            Put2(r, o + 1, Code(e.Item2, s)) : Put2(r, o + 3, Code(e.Item3, s))
             r(o + 5) = CByte(If(e.Item4, 0, 1)) : r(o + 6) = CByte(If(e.Item2 < 0, 1, 0))
             o += 7
         Next
         Array.Copy(r, 0, Flash, a, 256)
+    End Sub
+
+    ''' <summary>GX-3R interval trend at 0x3E000 (GX3R.IntervalTrendFileRead): a header with gas
+    ''' blocks 0x22+slot, then EE EE and 4-byte samples (reading, 0x80+slot, repeat count): the
+    ''' clean-air reading of each sensor every 60 s for half an hour from d.</summary>
+    Private Sub AddInterval(ByVal d As Date)
+        Dim r(255) As Byte
+        Dim o As Integer = Header3R(r, 1, 0, &H22, d)
+        r(o) = &HEE : r(o + 1) = &HEE
+        o += 2
+        For i As Integer = 0 To Sensors.Count - 1
+            Put2(r, o, Code(Sensors(i).Reading(Sensors(i).Air), Sensors(i)))
+            r(o + 2) = CByte(&H80 + i) : r(o + 3) = 30
+            o += 4
+        Next
+        Array.Copy(r, 0, Flash, &H3E000, 256)
     End Sub
 
     ''' <summary>Raw flash memory, no frame, no checksum: EP,R,&lt;4 hex block&gt; one block, EP,R
