@@ -22,10 +22,11 @@ void *gdip_pango_setup_layout(void *ct, const void *str, int len, const void *fo
 	static int (*type)(void *);
 	if (!real) {
 		real = dlsym(RTLD_NEXT, "gdip_pango_setup_layout");
-		target = dlsym(RTLD_DEFAULT, "cairo_get_target");
-		type = dlsym(RTLD_DEFAULT, "cairo_surface_get_type");
+		void *cairo = dlopen("libcairo.so.2", RTLD_LAZY | RTLD_NOLOAD);
+		target = dlsym(cairo ? cairo : RTLD_DEFAULT, "cairo_get_target");
+		type = dlsym(cairo ? cairo : RTLD_DEFAULT, "cairo_surface_get_type");
 	}
-	if (!rc || type(target(ct)) != CAIRO_SURFACE_TYPE_PS)
+	if (!rc || !target || !type || type(target(ct)) != CAIRO_SURFACE_TYPE_PS)
 		return real(ct, str, len, font, rc, box, offset, format, removed);
 	RectF p = { rc->X * K, rc->Y * K, rc->Width * K, rc->Height * K };
 	void *layout = real(ct, str, len, font, &p, box, offset, format, removed);
