@@ -28,8 +28,10 @@ Public Class CradleTests
         CreateLogDbIfMissing(g_Setting.DataLocation)
         CreateSystemDbIfMissing(g_SysDataLocation)
         g_MainForm = New frmMain()
+        ' the cradles' threads refresh the device list through Invoke onto this thread, as onto the UI thread
+        Dim handle As IntPtr = g_MainForm.Handle
         File.AppendAllText(Path.Combine(Environment.GetEnvironmentVariable("CRADLESIM_DIR"), "cradle90.ctl"), "dock 12TEST01" & vbLf)
-        Thread.Sleep(1000)
+        Pump(1000)
 
         Dim getCommPort As MethodInfo = GetType(frmMain).GetMethod("GetCommPort", BindingFlags.NonPublic Or BindingFlags.Instance)
         m_Found = CBool(getCommPort.Invoke(g_MainForm, Nothing))
@@ -41,13 +43,21 @@ Public Class CradleTests
                 If g_Cradles(i).Device IsNot Nothing AndAlso g_Cradles(i).Device.Status = BaseDevice.EnumStatus.Standby Then ready += 1
             Next
             If ready = 5 Then Exit Do
-            Thread.Sleep(200)
+            Pump(200)
         Loop
         ' as the instrument windows do before they write: no poll runs between a write and its reply
         For i As Integer = 0 To g_Cradles.Count - 1
             g_Cradles(i).EnablePolling = False
         Next
-        Thread.Sleep(2000)
+        Pump(2000)
+    End Sub
+
+    Private Sub Pump(ByVal ms As Integer)
+        Dim until As Date = Now.AddMilliseconds(ms)
+        While Now < until
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
     End Sub
 
     Private Function CradleOn(ByVal port As Integer) As BaseCradle

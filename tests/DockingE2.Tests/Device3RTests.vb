@@ -38,6 +38,8 @@ Public Class Device3RTests
             CreateLogDbIfMissing(g_Setting.DataLocation)
             CreateSystemDbIfMissing(g_SysDataLocation)
             g_MainForm = New frmMain()
+            ' the cradle's thread refreshes the device list through Invoke onto this thread, as onto the UI thread
+            Dim handle As IntPtr = g_MainForm.Handle
             ' as frmMain.GetCommPort does on each scan: the FTDI port answers as an SDM-3R, then becomes its cradle
             Dim isSDM As MethodInfo = GetType(frmMain).GetMethod("FTDIisSDM", BindingFlags.NonPublic Or BindingFlags.Instance)
             Dim until As Date = Now.AddSeconds(10)
@@ -48,11 +50,15 @@ Public Class Device3RTests
             g_Cradles.Add(cradle)
             until = Now.AddSeconds(90)
             Do Until (cradle.Device IsNot Nothing AndAlso cradle.Device.Status = BaseDevice.EnumStatus.Standby) OrElse Now > until
+                Application.DoEvents()
                 Thread.Sleep(200)
             Loop
             Assert.IsNotNull(cradle.Device, "no instrument polled")
             cradle.EnablePolling = False
-            Thread.Sleep(2000)
+            For i As Integer = 1 To 100
+                Application.DoEvents()
+                Thread.Sleep(20)
+            Next
             Dim dev As GX3R = cradle.Device
             ' the instrument's settings as a download or reload reads them, stored as the window reads them
             Assert.AreEqual(0, GetType(GX3R).GetMethod("getAllParameter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dev, Nothing))
