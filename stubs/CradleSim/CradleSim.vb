@@ -10,7 +10,7 @@
 '   mono CradleSim.exe unregister MODEL PORTNAME N   removes it again (the device is "unplugged")
 '
 ' Control (stdin lines or lines appended to CONTROLFILE): dock [SERIAL [MODEL]] | undock | drift S F |
-' zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | status
+' zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | test cal|bump | status
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -427,9 +427,13 @@ Partial Friend Class Station
                         FaultLed = (p(1) = "led") : FaultBuzzer = (p(1) = "buzzer")
                     Case "set" : Values(p(1) & p(2)) = If(p.Length > 3, p(3), "")
                     Case "logs" : LogCount = CInt(p(1)) : BuildFlash()
+                    Case "test"
+                        ' test cal|bump: the station tests the docked instrument by itself with each sensor's calibration gas
+                        Dim gases As String = CradleSerial & "," & If(p(1) = "bump", "50,", "") & String.Join(",", Sensors.Select(Function(s) s.Fmt(s.CalGas)))
+                        If p(1) = "bump" Then Bump(gases) Else SpanCalibration(gases, 20)
                     Case "status"
                     Case Else
-                        Console.WriteLine("? dock [SERIAL [MODEL]] | undock | drift S F | zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | status")
+                        Console.WriteLine("? dock [SERIAL [MODEL]] | undock | drift S F | zero S V | battery N | fault led|buzzer|none | set CH CMD[:SEL] PAYLOAD | logs N | test cal|bump | status")
                         Return
                 End Select
             Catch ex As Exception

@@ -100,6 +100,10 @@ Partial Friend Class Station
                     If p.Length > 1 Then Leds(p(0)) = p(1)
                     Return data
                 Case "EXR" : Return If(Docked, InstModel & " " & InstSerial.Trim, "")
+                Case "SDR"
+                    ' station log, block n (4 hex digits): the n-th test record; past the last, CR LF CR LF
+                    Dim n As Integer = Convert.ToInt32(data, 16)
+                    Return data & "," & If(n < m_sdLog.Count, m_sdLog(n), vbCrLf & vbCrLf)
                 Case "EXW", "PCE", "PCS" : Return ACK
                 Case "JBS" : ChargeStart = Date.Now : Return If(data = "", ACK, data)
                 Case "JBE" : ChargeStart = Date.MinValue : Return If(data = "", ACK, data)
@@ -374,6 +378,24 @@ Partial Friend Class Station
             o += 7
         Next
         Array.Copy(r, 0, Flash, a, 256)
+        AddSdRecord(bump, sdm, entries)
+    End Sub
+
+    Private m_sdLog As New List(Of String)
+
+    ''' <summary>The SDM-3R station's own log of a test (read with SD,R), as text lines "LABEL:" TAB
+    ''' one value per sensor, ending with an empty line: a calibration gives CAL GAS (the sensor's
+    ''' calibration gas), BEFORE CAL and AFTER CAL; a bump TEST GAS and TEST RESULT.</summary>
+    Private Sub AddSdRecord(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
+        Dim row = Function(label As String, f As Func(Of Sensor, Tuple(Of Integer, Double, Double, Boolean), String)) label & vbTab & String.Join(vbTab, entries.Select(Function(e) f(Sensors(e.Item1), e).Trim)) & vbCrLf
+        Dim d As Date = InstNow()
+        m_sdLog.Add("MODEL        :" & vbTab & InstModel & vbCrLf & "SERIAL NO    :" & vbTab & InstSerial.Trim & vbCrLf &
+            "SDM SERIAL NO:" & vbTab & sdm & vbCrLf & "DATE TIME    :" & vbTab & d.ToString("yyyy/MM/dd") & vbTab & d.ToString("HH:mm:ss") & vbCrLf &
+            "ITEM         :" & vbTab & If(bump, "BUMP TEST", "CALIBRATION") & vbCrLf & row("GAS NAME     :", Function(s, e) s.Name) &
+            row("FULL SCALE   :", Function(s, e) s.Fmt(s.FullScale)) &
+            If(bump, row("TEST GAS     :", Function(s, e) s.Fmt(e.Item3)) & row("TEST RESULT  :", Function(s, e) s.Fmt(e.Item2)),
+                row("CAL GAS      :", Function(s, e) s.Fmt(s.CalGas)) & row("BEFORE CAL   :", Function(s, e) s.Fmt(e.Item2)) & row("AFTER CAL    :", Function(s, e) s.Fmt(e.Item3))) &
+            row("PASS/FAIL?   :", Function(s, e) If(e.Item4, "FAIL", "PASS")) & vbCrLf)
     End Sub
 
     ''' <summary>GX-3R interval trend at 0x3E000 (GX3R.IntervalTrendFileRead): a header with gas
