@@ -247,6 +247,7 @@ Partial Public Class frmConfig
             Me.chkMatchNo.Visible = True
         Else
             Me.tabOption.TabPages.RemoveAt(0)
+            Me.tabOption.SelectedTab.Show()
             Call PrepareParam()
 
             Me.chkMatchNo.Visible = False

@@ -1,0 +1,160 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports DockingE2
+
+''' <summary>
+''' The main window's jobs through frmMain's own code: the window is shown as the program shows it
+''' (its Load fills the device list from a log database that holds downloads of two GX-3R), with
+''' COM discovery held off so no port is opened.
+''' </summary>
+<TestFixture>
+Public Class MainWindowTests
+
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+    Private m_Dir As String
+    Private m_Main As frmMain
+    Private m_OldSetting As Setting, m_OldMain As frmMain, m_OldComCheck As Boolean, m_OldSys As String
+
+    <SetUp>
+    Public Sub ShowTheMainWindow()
+        m_Dir = Path.Combine(Path.GetTempPath(), "dockinge2-test-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(m_Dir)
+        m_OldSetting = g_Setting : m_OldMain = g_MainForm : m_OldComCheck = g_EnableComCheck : m_OldSys = g_SysDataLocation
+        g_Setting = New Setting(Path.Combine(m_Dir, "setting.ini"))
+        g_Setting.DataLocation = Path.Combine(m_Dir, "SDMLog.mdb")
+        g_SysDataLocation = Path.Combine(m_Dir, "SDMSystem.mdb")
+        CreateLogDbIfMissing(g_Setting.DataLocation)
+        CreateSystemDbIfMissing(g_SysDataLocation)
+        StoreDownload(1, "3R0002", "STATION-B", "USER-B", #5/3/2024 9:00:00 AM#)
+        StoreDownload(2, "3R0001", "STATION-A", "USER-A", #5/3/2024 8:00:00 AM#)
+        g_EnableComCheck = False
+        m_Main = New frmMain()
+        g_MainForm = m_Main
+        m_Main.Show()
+        Application.DoEvents()
+    End Sub
+
+    <TearDown>
+    Public Sub CloseTheMainWindow()
+        m_Main.Close()
+        m_Main.Dispose()
+        g_MainForm = m_OldMain : g_Setting = m_OldSetting : g_EnableComCheck = m_OldComCheck : g_SysDataLocation = m_OldSys
+        Try
+            Directory.Delete(m_Dir, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
+    ''' <summary>A GX-3R download as the list reads it: its IDS row and its settings rows under the same ID.</summary>
+    Private Sub StoreDownload(ByVal id As Integer, ByVal serial As String, ByVal station As String, ByVal user As String, ByVal loaded As Date)
+        Dim db As New General.OleDbCon(g_Setting.DataLocation)
+        Try
+            db.ExecuteSql("INSERT INTO IDS (ID, TYPE, MODEL, SERIALNO, STATION, [USER], DATE_TIME, LOAD_DATE, TREND_CYCLE, CRADLE_SERIALNO)" &
+                          " VALUES (@p0, 1, 'GX-3R', @p1, @p2, @p3, @p4, @p4, 60, 'C0001')", id, serial, station, user, loaded)
+            db.ExecuteSql("INSERT INTO SETUP2012 (ID, AUTO_ZERO, PASSWORD_ONOFF, CAL_REMINDER, CAL_LIMIT, BUMP_LIMIT, CAL_PAST_DUE_ACT, OVERWRITE," &
+                          " BACKLIGHT_TIME, ID_DISP, CONFIRMATION_BEEP, LANGUAGE, LCD_CONTRAST, DATE_FORMAT) VALUES (@p0, 0, 0, 1, 180, 30, 0, 0, 30, 0, 1, 0, 3, 2)", id)
+            db.ExecuteSql("INSERT INTO FACTORY2012 (ID, ALARM_PATTERN, HC_MODE, LUNCH_BREAK, ALARM_SILENCE, DATA_LOG_CLEAR, LBMODE, BARHOLE_TIME)" &
+                          " VALUES (@p0, 0, 0, 0, 0, 0, 0, 0)", id)
+            db.ExecuteSql("INSERT INTO OTHER2012 (ID, OXY_ALARM_TYPE, BUMP_FUNC, BATTERY, BOARD_TYPE) VALUES (@p0, 0, 0, 0, 0)", id)
+        Finally
+            db.Disconnect()
+        End Try
+    End Sub
+
+    Private Function Field(ByVal name As String) As Object
+        Return GetType(frmMain).GetField(name, Flags).GetValue(m_Main)
+    End Function
+
+    Private ReadOnly Property List As ListView
+        Get
+            Return m_Main.lvwDevice
+        End Get
+    End Property
+
+    ''' <summary>The listed serials, top to bottom.</summary>
+    Private Function Serials() As String()
+        Dim l As New List(Of String)
+        For Each lvi As ListViewItem In List.Items
+            l.Add(lvi.SubItems(m_Main.chdSerialNo.Index).Text)
+        Next
+        Return l.ToArray()
+    End Function
+
+    ''' <summary>F5 reloads the list: a later download of a serial replaces its row.</summary>
+    <Test>
+    Public Sub F5ListsEachSerialsLatestDownload()
+        StoreDownload(3, "3R0001", "STATION-NEW", "USER-NEW", #6/1/2024 8:00:00 AM#)
+        GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(m_Main, New Object() {New KeyEventArgs(Keys.F5)})
+        Assert.AreEqual(2, List.Items.Count)
+        For Each lvi As ListViewItem In List.Items
+            If lvi.SubItems(m_Main.chdSerialNo.Index).Text = "3R0001" Then
+                Assert.AreEqual("STATION-NEW", lvi.SubItems(m_Main.chdStationID.Index).Text)
+                Assert.AreEqual("GX-3R", lvi.SubItems(m_Main.chdModel.Index).Text)
+                Assert.AreEqual("3", lvi.SubItems(lvi.SubItems.Count - 1).Text, "the hidden last cell is the record ID")
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Connected devices only: instruments that no cradle holds leave the list, and come back.</summary>
+    <Test>
+    Public Sub ConnectedOnlyHidesUndockedInstruments()
+        m_Main.chkConnectedDevice.Checked = True
+        CollectionAssert.DoesNotContain(Serials(), "3R0001")
+        CollectionAssert.DoesNotContain(Serials(), "3R0002")
+        m_Main.chkConnectedDevice.Checked = False
+        CollectionAssert.AreEquivalent(New String() {"3R0001", "3R0002"}, Serials())
+    End Sub
+
+    ''' <summary>A click on the serial header sorts by serial; a second click reverses the order.</summary>
+    <Test>
+    Public Sub SecondClickOnTheSerialHeaderReversesTheList()
+        Dim click As MethodInfo = GetType(ListView).GetMethod("OnColumnClick", Flags)
+        click.Invoke(List, New Object() {New ColumnClickEventArgs(m_Main.chdSerialNo.Index)})
+        Assert.AreEqual(New String() {"3R0001", "3R0002"}, Serials())
+        click.Invoke(List, New Object() {New ColumnClickEventArgs(m_Main.chdSerialNo.Index)})
+        Assert.AreEqual(New String() {"3R0002", "3R0001"}, Serials())
+    End Sub
+
+    ''' <summary>The view toggle: large icons disable printing; details bring it back with the hidden columns kept hidden.</summary>
+    <Test>
+    Public Sub ViewToggleSwitchesIconsAndDetails()
+        Dim large As RadioButton = Field("rdoLargeIcon")
+        large.Checked = True
+        Assert.AreEqual(View.LargeIcon, List.View)
+        Assert.IsFalse(m_Main.btnPrint.Enabled)
+        m_Main.rdoDetails.Checked = True
+        Assert.AreEqual(View.Details, List.View)
+        Assert.IsTrue(m_Main.btnPrint.Enabled)
+        Assert.AreEqual(0, List.Columns(0).Width)
+        Assert.AreEqual(0, List.Columns(11).Width)
+        Assert.Greater(List.Columns(m_Main.chdSerialNo.Index).Width, 0)
+    End Sub
+
+    ''' <summary>Save CSV: the list as filled from the database, title, header and one line per instrument.</summary>
+    <Test>
+    Public Sub SaveCsvWritesOneLinePerInstrument()
+        Dim ms As MemoryStream = GetType(frmMain).GetMethod("MakeDeviceListStream", Flags).Invoke(m_Main, New Object() {separator()})
+        Dim lines As String() = New StreamReader(ms).ReadToEnd().Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.AreEqual(4, lines.Length)
+        Assert.AreEqual(g_ClsAppMessage.GetMessage("String191"), lines(0))
+        Dim rows As New List(Of String)
+        For i As Integer = 2 To 3
+            Dim f As String() = lines(i).Split(New String() {separator()}, StringSplitOptions.None)
+            Assert.AreEqual(8, f.Length)
+            rows.Add(String.Join("|", f, 0, 4))
+        Next
+        CollectionAssert.AreEquivalent(New String() {"3R0001|GX-3R|STATION-A|USER-A", "3R0002|GX-3R|STATION-B|USER-B"}, rows)
+    End Sub
+
+    ''' <summary>Closing the window stops the discovery and automatic-process threads its Load started.</summary>
+    <Test>
+    Public Sub ClosingStopsTheWindowsThreads()
+        Dim threads As Thread() = {Field("m_ComCheckThread"), Field("m_AutoProcThread")}
+        Assert.IsTrue(threads(0).IsAlive AndAlso threads(1).IsAlive)
+        m_Main.Close()
+        For Each t As Thread In threads
+            Assert.IsTrue(t.Join(5000), t.Name & " still running")
+        Next
+    End Sub
+End Class
