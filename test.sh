@@ -15,7 +15,7 @@ export LD_PRELOAD="$CRADLESIM_DIR/libptyshim.so /tmp/libgdipshim.so"
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
 out=tests/DockingE2.Tests/bin/Debug/net48
 set +e
-xvfb-run -a mono "$runner" "$out/DockingE2.Tests.dll" --noresult --work="$out" | tee "$out/console.txt"
+xvfb-run -a mono "$runner" "$out/DockingE2.Tests.dll" --noresult --timeout=180000 --labels=Before --work="$out" | tee "$out/console.txt"
 rc=${PIPESTATUS[0]}
 set -e
 # the plain closing line: "N passed, N failed"

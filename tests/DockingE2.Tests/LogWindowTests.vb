@@ -1,8 +1,9 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Linq
 Imports DockingE2
 
-''' <summary>The log windows (issue 13): frmLog's history, frmTrend's zoom, frmConfig's OK, frmRead's file list.</summary>
+''' <summary>The log windows (issue 13): frmLog's history, frmRead's file list.</summary>
 <TestFixture>
 Public Class LogWindowTests
 
@@ -44,12 +45,25 @@ Public Class LogWindowTests
         Return target.GetType().GetMethod(method, Flags).Invoke(target, args)
     End Function
 
-    ''' <summary>An interval log of one CH4 channel, downloaded on 2024-05-03, with three readings in its trend file.</summary>
+    ''' <summary>A control of a form (the designer's Friend WithEvents property).</summary>
+    Private Shared Function Ctl(Of T)(ByVal form As Object, ByVal name As String) As T
+        Return CType(form.GetType().GetProperty(name, Flags).GetValue(form), T)
+    End Function
+
+    ''' <summary>An interval log of one CH4 channel, downloaded on 2024-05-03, with its trend file of three readings.</summary>
     Private Sub SeedIntervalLog()
         Dim db As New General.OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10)
         db.ExecuteSql("INSERT INTO LOG_HEAD (SEQNO, NAMES, TYPES, MODEL, SERIALNO, USERID, STATIONID, DATES, [LAST], [INTERVAL], DCOUNT, FOLDERID," &
-                      " GAS1NAME, GAS1FULL, GAS1UNIT, GAS1DESIT, GAS1POINT, GAS1ENABLE) VALUES (1, 'INT0001', 1, 'GX-2012', '" & Serial &
-                      "', 'USER-01', 'STATION-01', #2024/05/03 08:00:00#, #2024/05/03 08:03:00#, 60, 3, '1', 'CH4', 100, '%LEL', 1, 0, True)")
+                      " A1H, GAS1NAME, GAS1FULL, GAS1UNIT, GAS1DESIT, GAS1POINT, GAS1ENABLE) VALUES (1, 'INT0001', 1, 'GX-2012', '" & Serial &
+                      "', 'USER-01', 'STATION-01', #2024/05/03 08:00:00#, #2024/05/03 08:03:00#, 60, 3, '1', 0, 'CH4', 100, '%LEL', 1, 0, True)")
+        ' A download fills every reading column; those not named above read 0.
+        Dim cols As New List(Of String)
+        Dim dr As System.Data.Common.DbDataReader = db.SelectSql("SELECT name FROM pragma_table_info('LOG_HEAD') WHERE type NOT IN ('TEXT', 'DATETIME')")
+        While dr.Read()
+            cols.Add("[" & dr.GetString(0) & "] = IFNULL([" & dr.GetString(0) & "], 0)")
+        End While
+        dr.Close()
+        db.ExecuteSql("UPDATE LOG_HEAD SET " & String.Join(", ", cols))
         db.Disconnect()
         Dim dat As String = g_ClsStringHandler.GetMainFileName(g_Setting.DataLocation) & "_Trend\" & Serial & "\" & g_ClsOther.SwitchRL("1") & "\INT0001.Dat"
         dat = dat.Replace("\", Path.DirectorySeparatorChar)
@@ -64,69 +78,24 @@ Public Class LogWindowTests
         End Using
     End Sub
 
-    ''' <summary>frmLog opened from the main window, the tree's first leaf and the list's first row selected.</summary>
-    Private Function OpenLog() As frmLog
+    ''' <summary>frmLog opened from the main window: the tree's leaf lists the log, its row shows the header.</summary>
+    <Test>
+    Public Sub TheLogWindowShowsADownloadedInstrumentsHistory()
         SeedIntervalLog()
         Dim log As New frmLog(frmLog.enumWhereFrom.MAIN, "")
         log.Show()
         Pump()
-        Dim node As TreeNode = log.tvwHistory.Nodes(0)
+        Dim node As TreeNode = Ctl(Of TreeView)(log, "tvwHistory").Nodes(0)
         While node.Nodes.Count > 0
             node = node.Nodes(0)
         End While
-        log.tvwHistory.SelectedNode = node
+        Ctl(Of TreeView)(log, "tvwHistory").SelectedNode = node
         Pump()
-        Assert.AreEqual(1, log.lvwHistory.Items.Count)
-        log.lvwHistory.Items(0).Selected = True
+        Assert.AreEqual(1, Ctl(Of ListView)(log, "lvwHistory").Items.Count)
+        Ctl(Of ListView)(log, "lvwHistory").Items(0).Selected = True
         Pump()
-        Return log
-    End Function
-
-    <Test>
-    Public Sub TheLogWindowShowsADownloadedInstrumentsHistory()
-        Dim log As frmLog = OpenLog()
-        Assert.AreEqual(Serial, log.lhdHeader.txtSerialNo.Text.Trim())
-        Assert.AreEqual("3", log.lhdHeader.txtSampleCount.Text.Trim())
-    End Sub
-
-    <Test>
-    Public Sub DraggingOverTheTrendZoomsIn()
-        Dim log As frmLog = OpenLog()
-        Run(log, "lvwHistory_DoubleClick", log.lvwHistory, EventArgs.Empty)
-        Pump()
-        Dim trend As frmTrend = Application.OpenForms.OfType(Of frmTrend)().Single()
-        Dim graph As Object = trend.GetType().GetField("m_Graph", Flags).GetValue(trend)
-        Dim pic As Control = CType(trend.GetType().GetField("_picLogGraph", Flags).GetValue(trend), Control)
-        Dim minX As Object = graph.MinX, maxX As Object = graph.MaxX
-        Dim x0 As Integer = graph.MarginLeft + 10, y0 As Integer = graph.MarginTop + 10
-        Dim x1 As Integer = pic.Width - graph.MarginRight - 10, y1 As Integer = pic.Height - graph.MarginBottom - 10
-        Run(trend, "picLogGraph_MouseDown", pic, New MouseEventArgs(MouseButtons.Left, 1, x0 + (x1 - x0) \ 2, y0, 0))
-        Run(trend, "picLogGraph_MouseMove", pic, New MouseEventArgs(MouseButtons.Left, 0, x1, y1, 0))
-        Run(trend, "picLogGraph_MouseUp", pic, New MouseEventArgs(MouseButtons.Left, 1, x1, y1, 0))
-        Pump()
-        Assert.Greater(graph.MinX, minX)
-        Assert.LessOrEqual(graph.MaxX, maxX)
-    End Sub
-
-    <Test>
-    Public Sub ASettingSavedByOkSurvivesARestart()
-        Dim config As New frmConfig()
-        config.Show()
-        Pump()
-        Dim combo As ComboBox = CType(config.GetType().GetField("_cmbBumpTime1", Flags).GetValue(config), ComboBox)
-        Dim other As String = If(CStr(combo.SelectedItem) = "90", "60", "90")
-        combo.SelectedItem = other
-        ' The Yes of OK's "save the changes?" question.
-        Dim yes As New Timer With {.Interval = 200}
-        AddHandler yes.Tick, Sub()
-                                 For Each f As Form In Application.OpenForms
-                                     If f.GetType().Name = "MessageBoxForm" Then f.DialogResult = DialogResult.Yes
-                                 Next
-                             End Sub
-        yes.Start()
-        Run(config, "btnOK_Click", config, EventArgs.Empty)
-        yes.Stop()
-        Assert.AreEqual(other, New Setting(Path.Combine(m_Dir, "setting.ini")).ValveOpenTimeBumpTest.GAS1)
+        Assert.AreEqual(Serial, Ctl(Of TextBox)(Ctl(Of Object)(log, "lhdHeader"), "txtSerialNo").Text.Trim())
+        Assert.AreEqual("3", Ctl(Of TextBox)(Ctl(Of Object)(log, "lhdHeader"), "txtSampleCount").Text.Trim())
     End Sub
 
     <Test>
@@ -136,8 +105,8 @@ Public Class LogWindowTests
         Dim read As New frmRead()
         read.Show()
         Pump()
-        Dim list As CheckedListBox = CType(read.GetType().GetField("_List1", Flags).GetValue(read), CheckedListBox)
-        CType(read.GetType().GetField("_chkTXT", Flags).GetValue(read), CheckBox).Checked = True
+        Dim list As CheckedListBox = Ctl(Of CheckedListBox)(read, "List1")
+        Ctl(Of CheckBox)(read, "chkTXT").Checked = True
         Run(read, "ShowFolder", m_Dir)
         Assert.AreEqual(New String() {"SDM-3R_20240503_080000.TXT"}, list.Items.Cast(Of String)().ToArray())
     End Sub

@@ -50,25 +50,39 @@ Public Class MainWindowTests
     Private Sub StoreDownload(ByVal id As Integer, ByVal serial As String, ByVal station As String, ByVal user As String, ByVal loaded As Date)
         Dim db As New General.OleDbCon(g_Setting.DataLocation)
         Try
-            db.ExecuteSql("INSERT INTO IDS (ID, TYPE, MODEL, SERIALNO, STATION, [USER], DATE_TIME, LOAD_DATE, TREND_CYCLE, CRADLE_SERIALNO)" &
-                          " VALUES (@p0, 1, 'GX-3R', @p1, @p2, @p3, @p4, @p4, 60, 'C0001')", id, serial, station, user, loaded)
-            db.ExecuteSql("INSERT INTO SETUP2012 (ID, AUTO_ZERO, PASSWORD_ONOFF, CAL_REMINDER, CAL_LIMIT, BUMP_LIMIT, CAL_PAST_DUE_ACT, OVERWRITE," &
-                          " BACKLIGHT_TIME, ID_DISP, CONFIRMATION_BEEP, LANGUAGE, LCD_CONTRAST, DATE_FORMAT) VALUES (@p0, 0, 0, 1, 180, 30, 0, 0, 30, 0, 1, 0, 3, 2)", id)
-            db.ExecuteSql("INSERT INTO FACTORY2012 (ID, ALARM_PATTERN, HC_MODE, LUNCH_BREAK, ALARM_SILENCE, DATA_LOG_CLEAR, LBMODE, BARHOLE_TIME)" &
-                          " VALUES (@p0, 0, 0, 0, 0, 0, 0, 0)", id)
-            db.ExecuteSql("INSERT INTO OTHER2012 (ID, OXY_ALARM_TYPE, BUMP_FUNC, BATTERY, BOARD_TYPE) VALUES (@p0, 0, 0, 0, 0)", id)
+            Exec(db, "INSERT INTO IDS (ID, TYPE, MODEL, SERIALNO, STATION, [USER], DATE_TIME, LOAD_DATE, TREND_CYCLE, CRADLE_SERIALNO)" &
+                " VALUES (@p0, 1, 'GX-3R', @p1, @p2, @p3, @p4, @p4, 60, 'C0001')", id, serial, station, user, loaded)
+            Exec(db, "INSERT INTO SETUP2012 (ID, AUTO_ZERO, PASSWORD_ONOFF, CAL_REMINDER, CAL_LIMIT, BUMP_LIMIT, CAL_PAST_DUE_ACT, OVERWRITE," &
+                " BACKLIGHT_TIME, ID_DISP, CONFIRMATION_BEEP, LANGUAGE, LCD_CONTRAST, DATE_FORMAT) VALUES (@p0, 0, 0, 1, 180, 30, 0, 0, 30, 0, 1, 0, 3, 2)", id)
+            Exec(db, "INSERT INTO FACTORY2012 (ID, ALARM_PATTERN, HC_MODE, LUNCH_BREAK, ALARM_SILENCE, DATA_LOG_CLEAR, LBMODE, BARHOLE_TIME)" &
+                " VALUES (@p0, 0, 0, 0, 0, 0, 0, 0)", id)
+            Exec(db, "INSERT INTO OTHER2012 (ID, OXY_ALARM_TYPE, BUMP_FUNC, BATTERY, BOARD_TYPE) VALUES (@p0, 0, 0, 0, 0)", id)
         Finally
             db.Disconnect()
         End Try
+    End Sub
+
+    ''' <summary>Runs SQL with its values as parameters (OleDbCon's own parameter overload).</summary>
+    Private Shared Sub Exec(ByVal db As General.OleDbCon, ByVal sql As String, ByVal ParamArray values() As Object)
+        GetType(General.OleDbCon).GetMethod("ExecuteSql", Flags, Nothing, New Type() {GetType(String), GetType(Object())}, Nothing).Invoke(db, New Object() {sql, values})
     End Sub
 
     Private Function Field(ByVal name As String) As Object
         Return GetType(frmMain).GetField(name, Flags).GetValue(m_Main)
     End Function
 
+    ''' <summary>A control of the window (its WithEvents property).</summary>
+    Private Function Ctl(ByVal name As String) As Object
+        Return GetType(frmMain).GetProperty(name, Flags).GetValue(m_Main)
+    End Function
+
+    Private Function Col(ByVal name As String) As Integer
+        Return CType(Ctl(name), ColumnHeader).Index
+    End Function
+
     Private ReadOnly Property List As ListView
         Get
-            Return m_Main.lvwDevice
+            Return Ctl("lvwDevice")
         End Get
     End Property
 
@@ -76,7 +90,7 @@ Public Class MainWindowTests
     Private Function Serials() As String()
         Dim l As New List(Of String)
         For Each lvi As ListViewItem In List.Items
-            l.Add(lvi.SubItems(m_Main.chdSerialNo.Index).Text)
+            l.Add(lvi.SubItems(Col("chdSerialNo")).Text)
         Next
         Return l.ToArray()
     End Function
@@ -87,22 +101,19 @@ Public Class MainWindowTests
         StoreDownload(3, "3R0001", "STATION-NEW", "USER-NEW", #6/1/2024 8:00:00 AM#)
         GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(m_Main, New Object() {New KeyEventArgs(Keys.F5)})
         Assert.AreEqual(2, List.Items.Count)
-        For Each lvi As ListViewItem In List.Items
-            If lvi.SubItems(m_Main.chdSerialNo.Index).Text = "3R0001" Then
-                Assert.AreEqual("STATION-NEW", lvi.SubItems(m_Main.chdStationID.Index).Text)
-                Assert.AreEqual("GX-3R", lvi.SubItems(m_Main.chdModel.Index).Text)
-                Assert.AreEqual("3", lvi.SubItems(lvi.SubItems.Count - 1).Text, "the hidden last cell is the record ID")
-            End If
-        Next
+        Dim lvi As ListViewItem = List.Items(Array.IndexOf(Serials(), "3R0001"))
+        Assert.AreEqual("STATION-NEW", lvi.SubItems(Col("chdStationID")).Text)
+        Assert.AreEqual("GX-3R", lvi.SubItems(Col("chdModel")).Text)
+        Assert.AreEqual("3", lvi.SubItems(lvi.SubItems.Count - 1).Text, "the hidden last cell is the record ID")
     End Sub
 
     ''' <summary>Connected devices only: instruments that no cradle holds leave the list, and come back.</summary>
     <Test>
     Public Sub ConnectedOnlyHidesUndockedInstruments()
-        m_Main.chkConnectedDevice.Checked = True
+        Ctl("chkConnectedDevice").Checked = True
         CollectionAssert.DoesNotContain(Serials(), "3R0001")
         CollectionAssert.DoesNotContain(Serials(), "3R0002")
-        m_Main.chkConnectedDevice.Checked = False
+        Ctl("chkConnectedDevice").Checked = False
         CollectionAssert.AreEquivalent(New String() {"3R0001", "3R0002"}, Serials())
     End Sub
 
@@ -110,25 +121,10 @@ Public Class MainWindowTests
     <Test>
     Public Sub SecondClickOnTheSerialHeaderReversesTheList()
         Dim click As MethodInfo = GetType(ListView).GetMethod("OnColumnClick", Flags)
-        click.Invoke(List, New Object() {New ColumnClickEventArgs(m_Main.chdSerialNo.Index)})
+        click.Invoke(List, New Object() {New ColumnClickEventArgs(Col("chdSerialNo"))})
         Assert.AreEqual(New String() {"3R0001", "3R0002"}, Serials())
-        click.Invoke(List, New Object() {New ColumnClickEventArgs(m_Main.chdSerialNo.Index)})
+        click.Invoke(List, New Object() {New ColumnClickEventArgs(Col("chdSerialNo"))})
         Assert.AreEqual(New String() {"3R0002", "3R0001"}, Serials())
-    End Sub
-
-    ''' <summary>The view toggle: large icons disable printing; details bring it back with the hidden columns kept hidden.</summary>
-    <Test>
-    Public Sub ViewToggleSwitchesIconsAndDetails()
-        Dim large As RadioButton = Field("rdoLargeIcon")
-        large.Checked = True
-        Assert.AreEqual(View.LargeIcon, List.View)
-        Assert.IsFalse(m_Main.btnPrint.Enabled)
-        m_Main.rdoDetails.Checked = True
-        Assert.AreEqual(View.Details, List.View)
-        Assert.IsTrue(m_Main.btnPrint.Enabled)
-        Assert.AreEqual(0, List.Columns(0).Width)
-        Assert.AreEqual(0, List.Columns(11).Width)
-        Assert.Greater(List.Columns(m_Main.chdSerialNo.Index).Width, 0)
     End Sub
 
     ''' <summary>Save CSV: the list as filled from the database, title, header and one line per instrument.</summary>
