@@ -73,6 +73,7 @@ Partial Public Class frmMain
             ' Try.
             oConn = New OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10)
             Dim strTmpSerialNo As String = ""
+            Dim serials As New List(Of String)
             Dim strIDs As String = ""
             Dim Comma As String = ""
             Dim strModel As String
@@ -82,6 +83,7 @@ Partial Public Class frmMain
                 ' such rows collects no IDs and ends at the empty-list check below.
                 If Not (strModel = "SDM-E2" Or strModel = "SDM-2012" Or strModel = "SDM-2009" Or strModel = "SDM-CX2" Or strModel = "SDM-03") Then
                     strTmpSerialNo = oItem.SubItems(chdSerialNo.Index).Text
+                    serials.Add(strTmpSerialNo)
 
                     ' If a selected serial still belongs to a device in g_Cradles, the whole
                     ' delete stops before any SQL runs, even when other selected rows would
@@ -171,12 +173,13 @@ Partial Public Class frmMain
             sSql &= " WHERE ID IN (" & strIDs & ")"
             oConn.ExecuteSql(sSql)
 
-            ' This table is keyed by SERIALNO, not ID. It uses strTmpSerialNo as the loop above
-            ' left it.
-            sSql = "DELETE"
-            sSql &= " FROM CLATESTHIST"
-            sSql &= " WHERE SERIALNO = '" & Replace(strTmpSerialNo, "'", "''") & "'"
-            oConn.ExecuteSql(sSql)
+            ' This table is keyed by SERIALNO, not ID: each selected serial's rows go.
+            For Each strTmpSerialNo In serials
+                sSql = "DELETE"
+                sSql &= " FROM CLATESTHIST"
+                sSql &= " WHERE SERIALNO = '" & Replace(strTmpSerialNo, "'", "''") & "'"
+                oConn.ExecuteSql(sSql)
+            Next
 
             sSql = "DELETE"
             sSql &= " FROM SETUP2012"

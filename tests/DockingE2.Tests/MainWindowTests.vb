@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Linq
 Imports System.Reflection
 Imports System.Threading
 Imports DockingE2
@@ -141,6 +142,95 @@ Public Class MainWindowTests
             rows.Add(String.Join("|", f, 0, 4))
         Next
         CollectionAssert.AreEquivalent(New String() {"3R0001|GX-3R|STATION-A|USER-A", "3R0002|GX-3R|STATION-B|USER-B"}, rows)
+    End Sub
+
+    Private Sub PressKey(ByVal key As Keys)
+        GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(m_Main, New Object() {New KeyEventArgs(key)})
+    End Sub
+
+    Private Function Scalar(ByVal sql As String) As Object
+        Dim db As New General.OleDbCon(g_Setting.DataLocation)
+        Try
+            Return db.SelectSqlScalar(sql)
+        Finally
+            db.Disconnect()
+        End Try
+    End Function
+
+    ''' <summary>Large icons and back to details: Print is only offered in the details view.</summary>
+    <Test>
+    Public Sub ViewToggleSwitchesTheListAndPrint()
+        Ctl("rdoLargeIcon").Checked = True
+        Assert.AreEqual(View.LargeIcon, List.View)
+        Assert.IsFalse(Ctl("btnPrint").Enabled)
+        Ctl("rdoDetails").Checked = True
+        Assert.AreEqual(View.Details, List.View)
+        Assert.IsTrue(Ctl("btnPrint").Enabled)
+    End Sub
+
+    ''' <summary>F12 compacts the log database: the room that deleted rows left is given back.</summary>
+    <Test>
+    Public Sub F12CompactsTheLogDatabase()
+        Dim db As New General.OleDbCon(g_Setting.DataLocation)
+        Try
+            For i As Integer = 1 To 60
+                Exec(db, "INSERT INTO TABLE_DATA (ID, STATION) VALUES (9, @p0)", New String("x"c, 8000))
+            Next
+            Exec(db, "DELETE FROM TABLE_DATA")
+        Finally
+            db.Disconnect()
+        End Try
+        Dim before As Long = New FileInfo(g_Setting.DataLocation).Length
+        PressKey(Keys.F12)
+        Assert.Less(New FileInfo(g_Setting.DataLocation).Length, before - 400000)
+        Assert.AreEqual(2, Scalar("SELECT COUNT(*) FROM IDS"))
+    End Sub
+
+    ''' <summary>Copy puts the list on the clipboard as tab-separated text, one line per instrument.</summary>
+    <Test>
+    Public Sub CopyPutsTheListOnTheClipboard()
+        Ctl("btnClipBoard").PerformClick()
+        Dim lines As String() = Clipboard.GetText().Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.AreEqual(4, lines.Length)
+        Assert.AreEqual(g_ClsAppMessage.GetMessage("String191"), lines(0))
+        CollectionAssert.AreEquivalent(New String() {"3R0001", "3R0002"}, New String() {lines(2).Split(vbTab)(0), lines(3).Split(vbTab)(0)})
+    End Sub
+
+    ''' <summary>
+    ''' Delete with two instruments selected: the password (none set: empty) and the confirmation are
+    ''' answered as a user would; both instruments' records leave the database and the list.
+    ''' </summary>
+    <Test>
+    Public Sub DeleteRemovesEverySelectedInstrument()
+        Dim db As New General.OleDbCon(g_Setting.DataLocation)
+        Try
+            Exec(db, "INSERT INTO CLATESTHIST (SERIALNO, SEQNO) VALUES ('3R0001', 1), ('3R0002', 1)")
+        Finally
+            db.Disconnect()
+        End Try
+        For Each lvi As ListViewItem In List.Items
+            lvi.Selected = True
+        Next
+        Dim answer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+                                        If TypeOf f Is frmPassword Then
+                                            CType(f.AcceptButton, Button).PerformClick()
+                                        ElseIf f.Modal Then
+                                            f.DialogResult = DialogResult.OK
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Try
+            PressKey(Keys.Delete)
+        Finally
+            answer.Dispose()
+        End Try
+        Assert.AreEqual(0, Serials().Length)
+        Assert.AreEqual(0, Scalar("SELECT COUNT(*) FROM IDS"))
+        Assert.AreEqual(0, Scalar("SELECT COUNT(*) FROM SETUP2012"))
+        Assert.AreEqual(0, Scalar("SELECT COUNT(*) FROM CLATESTHIST"))
     End Sub
 
     ''' <summary>Closing the window stops the discovery and automatic-process threads its Load started.</summary>
