@@ -29,7 +29,7 @@ Public Class Device3RTests
         Dim dir As String = Path.Combine(Path.GetTempPath(), "dockinge2-test-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm
-        Dim cradle As CradleGX3R = Nothing, frm As frmDevice3R = Nothing, copied As String = Nothing
+        Dim cradle As CradleGX3R = Nothing, frm As frmDevice3R = Nothing
         Cradle95("SDM-3R 95")
         Try
             g_Setting = New Setting(Path.Combine(dir, "setting.ini"))
@@ -70,15 +70,6 @@ Public Class Device3RTests
                 db.Disconnect()
             End Try
 
-            ' the window loads its images from bmp beside the program, here the test runner
-            Dim bmp As String = Path.Combine(Application.StartupPath, "bmp")
-            If Not Directory.Exists(bmp) Then
-                Directory.CreateDirectory(bmp)
-                For Each f As String In Directory.GetFiles(Path.Combine(TestContext.CurrentContext.TestDirectory, "bmp"))
-                    File.Copy(f, Path.Combine(bmp, Path.GetFileName(f)))
-                Next
-                copied = bmp
-            End If
             frm = New frmDevice3R(95)
             frm.Show()
             Application.DoEvents()
@@ -100,7 +91,6 @@ Public Class Device3RTests
                 g_Cradles.RemoveByPort(cradle.CommPort)
             End If
             Cradle95("stop 95")
-            If copied IsNot Nothing Then Directory.Delete(copied, True)
             g_MainForm = oldMain
             g_Setting = oldSetting
         End Try
