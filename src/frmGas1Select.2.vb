@@ -7,7 +7,8 @@ Partial Public Class frmGas1Select
     ''' Builds dtbGasGroup for initGrid from the instruments waiting for a calibration (type 0) or a
     ''' bump test (type 1), in the layout setGasGroup leaves: "Unit SerialNo", "STD=", then one
     ''' column per distinct gas string with the gas in row 0, the one header row (g_MixCnt = 1).
-    ''' The sensors are filtered as setGasGroup filters them.
+    ''' The sensors are filtered as setGasGroup filters them. A gas a standard cylinder can hold
+    ''' (isSTD) gets the caption "STD=" &amp; gas, which initGrid pre-checks while M_STDGAS is empty.
     ''' </summary>
     Private Sub getGasGroup(ByVal type As Int16)
         dtbGasGroup.TableName = "GasGroup"
@@ -34,6 +35,7 @@ Partial Public Class frmGas1Select
                             If Not dtbGasGroup.Columns.Contains(gas) Then
                                 dtbGasGroup.Columns.Add(gas, System.Type.GetType("System.String"))
                                 colItem(gas) = gas
+                                If isSTD(idx, objDevice) Then dtbGasGroup.Columns(gas).Caption = "STD=" & gas
                             End If
                         End If
                     End If

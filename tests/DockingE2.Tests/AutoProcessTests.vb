@@ -1,0 +1,99 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports DockingE2
+
+''' <summary>
+''' The automatic process of the main window (frmMain.AutoProcessCheck) against an SDM-3R cradle
+''' stand-in with a docked GX-3R, plugged in on /dev/ttyUSB96 with stubs/start-cradle.sh.
+''' </summary>
+<TestFixture>
+Public Class AutoProcessTests
+
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    Private Shared Sub Cradle96(ByVal args As String)
+        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
+        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
+            dir = dir.Parent
+        Loop
+        If dir Is Nothing Then dir = New DirectoryInfo(Environment.CurrentDirectory)
+        Assume.That(Environment.GetEnvironmentVariable("CRADLESIM_DIR") IsNot Nothing)
+        Dim psi As New ProcessStartInfo(Path.Combine(dir.FullName, "stubs/start-cradle.sh"), args) With {.UseShellExecute = False}
+        psi.EnvironmentVariables.Remove("LD_PRELOAD")
+        Process.Start(psi).WaitForExit()
+    End Sub
+
+    ''' <summary>
+    ''' A docked instrument whose bump test is due is bump-tested on the gases its sensors take,
+    ''' with no gas selection saved before (M_STDGAS empty), and frmStatus shows the result.
+    ''' </summary>
+    <Test>
+    Public Sub ADueBumpTestRunsOnDockingWithTheInstrumentsGases()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "dockinge2-test-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm, oldSys As String = g_SysDataLocation
+        Dim cradle As CradleGX3R = Nothing, auto As Thread = Nothing, main As frmMain = Nothing
+        Cradle96("SDM-3R 96")
+        Try
+            g_Setting = New Setting(Path.Combine(dir, "setting.ini"))
+            g_Setting.DataLocation = Path.Combine(dir, "SDMLog.mdb")
+            g_SysDataLocation = Path.Combine(dir, "SDMSystem.mdb")
+            CreateLogDbIfMissing(g_Setting.DataLocation)
+            CreateSystemDbIfMissing(g_SysDataLocation)
+            ' no bump or calibration stored yet, so the bump is due on docking
+            g_Setting.AutoBumpTest = True
+            g_Setting.ValveOpenTimeAirCalibration = 5
+            g_Setting.ValveOpenTimePurgeCalibration = 5
+            g_Setting.ValveOpenTimeBumpTest.GAS1 = "5"
+            main = New frmMain()
+            g_MainForm = main
+            Dim handle As IntPtr = main.Handle
+            Dim isSDM As MethodInfo = GetType(frmMain).GetMethod("FTDIisSDM", Flags)
+            Dim until As Date = Now.AddSeconds(10)
+            Do Until CBool(isSDM.Invoke(main, New Object() {"/dev/ttyUSB96"})) OrElse Now > until
+            Loop
+            Assert.Less(Now, until, "no SDM-3R answered")
+            cradle = New CradleGX3R("/dev/ttyUSB96")
+            g_Cradles.Add(cradle)
+
+            ' as frmMain's Load starts it
+            main.Status = frmMain.EnumStatus.STANDBY
+            GetType(frmMain).GetField("m_EnableAutoProcess", Flags).SetValue(main, True)
+            auto = New Thread(Sub() GetType(frmMain).GetMethod("AutoProcessCheck", Flags).Invoke(main, Nothing))
+            auto.IsBackground = True
+            auto.Start()
+
+            ' until the run shows its result (frmStatus, owned by the main window)
+            until = Now.AddSeconds(120)
+            Do Until main.OwnedForms.Length > 0 OrElse Now > until
+                Application.DoEvents()
+                Thread.Sleep(5)
+            Loop
+            Dim bumped As Integer
+            Dim db As New General.OleDbCon(g_Setting.DataLocation)
+            Try
+                bumped = CInt(db.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE PROCESS_ERR = 0 AND GAS1JUDGE = 2 AND GAS2JUDGE = 2 AND GAS3JUDGE = 2 AND GAS4JUDGE = 2"))
+            Finally
+                db.Disconnect()
+            End Try
+            Assert.AreEqual(1, bumped, "no bump test of the four gases was stored")
+            Dim result As frmStatus = CType(main.OwnedForms(0), frmStatus)
+            Assert.AreEqual(Color.LawnGreen, CType(GetType(frmStatus).GetProperty("lblBump", Flags).GetValue(result), Label).BackColor)
+        Finally
+            If auto IsNot Nothing Then auto.Abort()
+            If cradle IsNot Nothing Then
+                g_Cradles.RemoveByPort(cradle.CommPort)
+            End If
+            Cradle96("stop 96")
+            If main IsNot Nothing Then main.Dispose()
+            g_MainForm = oldMain
+            g_Setting = oldSetting
+            g_SysDataLocation = oldSys
+            Try
+                Directory.Delete(dir, True)
+            Catch ex As IOException
+            End Try
+        End Try
+    End Sub
+End Class
