@@ -1188,12 +1188,13 @@ Partial Public Class sereis03
         blankFound = 0
         dataFound = 0
 
-        ' recsize must be greater than zero, and IRDA_GETN must be a whole multiple of it.
-        ' Otherwise buffer(i + j) runs past the page on the last record.
+        ' recsize must be greater than zero and, when shorter than the page, divide IRDA_GETN. A
+        ' record longer than the page (128-byte calibration records, 64-byte pages) is checked
+        ' over the page alone.
         For i = 0 To IRDA_GETN - 1 Step recsize
 
             hasData = False
-            For j = 0 To recsize - 1
+            For j = 0 To Math.Min(recsize, IRDA_GETN) - 1
                 If buffer(i + j) <> &HFF Then
                     hasData = True
                     Exit For

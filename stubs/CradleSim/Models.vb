@@ -320,10 +320,11 @@ Partial Friend Class Station
     ''' <summary>A GX-3R log record header as GX3R.SetHeader reads it, into r: EE EE, number, type,
     ''' user (5), station (21), serial (38), interval (58); per sensor a 28-byte block gas+slot with
     ''' name, full scale, resolution, decimals | unit &lt;&lt; 4, A1 A2 STEL TWA, LEL factor, A3; an end
-    ''' byte, the date (binary yy MM dd HH mm ss), lunch break, A1 hold. Returns the offset after it.</summary>
-    Private Function Header3R(ByVal r() As Byte, ByVal n As Integer, ByVal typ As Byte, ByVal gas As Integer, ByVal d As Date) As Integer
+    ''' byte, the date (binary yy MM dd HH mm ss), lunch break, A1 hold. Returns the offset after it.
+    ''' The other models' headers have 26-byte gas blocks (no A3).</summary>
+    Private Function Header3R(ByVal r() As Byte, ByVal n As Integer, ByVal typ As Byte, ByVal gas As Integer, ByVal d As Date, Optional ByVal blockSize As Integer = 28) As Integer
         For i As Integer = 0 To 255 : r(i) = &HFF : Next
-        Dim id = Function(k As String) If(Values.ContainsKey(k & ":00"), Values(k & ":00"), If(Values.ContainsKey(k & ":**"), Values(k & ":**"), ""))
+        Dim id = Function(k As String) If(Values.ContainsKey(k & ":00"), Values(k & ":00"), If(Values.ContainsKey(k & ":**"), Values(k & ":**"), If(Values.ContainsKey(k & ":****"), Values(k & ":****"), If(Values.ContainsKey(k), Values(k), ""))))
         r(0) = &HEE : r(1) = &HEE : Put2(r, 2, n) : r(4) = typ
         PutText(r, 5, id("02XZ"), 16) : PutText(r, 21, id("02XS"), 16) : r(37) = 0
         PutText(r, 38, InstSerial, 20) : Put2(r, 58, 60)
@@ -335,8 +336,8 @@ Partial Friend Class Station
             r(o + 15) = CByte(s.Decimals Or (Array.IndexOf({"vol%", "%LEL", "ppm"}, s.Unit) << 4))
             Put2(r, o + 16, Code(s.Alarms(0), s)) : Put2(r, o + 18, Code(s.Alarms(1), s))
             Put2(r, o + 20, Code(s.Alarms(3), s)) : Put2(r, o + 22, Code(s.Alarms(4), s))
-            r(o + 24) = &HDD : r(o + 25) = &HDD : Put2(r, o + 26, Code(s.Alarms(2), s))
-            o += 28
+            r(o + 24) = &HDD : r(o + 25) = &HDD : If blockSize > 26 Then Put2(r, o + 26, Code(s.Alarms(2), s))
+            o += blockSize
         Next
         r(o) = 0
         r(o + 1) = CByte(d.Year Mod 100) : r(o + 2) = CByte(d.Month) : r(o + 3) = CByte(d.Day)
@@ -361,8 +362,9 @@ Partial Friend Class Station
     ''' free slot of 0x70000-0x9FFFF, as GX3R.CalibrationHistoryFileRead reads it: a header with gas
     ''' blocks 0x42+slot, the cradle serial, two bytes, then 7-byte entries (0x60+slot calibration /
     ''' 0x70+slot bump, two readings, judge 1 passed / 0 failed, sign) and 0xFF.
-    ''' entries: slot, first reading, second reading, failed.</summary>
+    ''' entries: slot, first reading, second reading, failed. The other models keep theirs in their own layout (OldHistory).</summary>
     Private Sub AddHistory(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
+        If CradleModel <> "SDM-3R" Then OldHistory(bump, entries) : Return
         Dim a As Integer = &H70000
         While a < &HA0000 AndAlso Flash(a) <> &HFF : a += &H100 : End While
         If a >= &HA0000 OrElse entries.Count = 0 Then Return
@@ -389,7 +391,7 @@ Partial Friend Class Station
     Private Sub AddSdRecord(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
         Dim row = Function(label As String, f As Func(Of Sensor, Tuple(Of Integer, Double, Double, Boolean), String)) label & vbTab & String.Join(vbTab, entries.Select(Function(e) f(Sensors(e.Item1), e).Trim)) & vbCrLf
         Dim d As Date = InstNow()
-        m_sdLog.Add("MODEL        :" & vbTab & InstModel & vbCrLf & "SERIAL NO    :" & vbTab & InstSerial.Trim & vbCrLf &
+        m_sdLog.Add("MODEL        :" & vbTab & InstModel & vbCrLf & "SERIAL NO    :" & vbTab & InstSerial & vbCrLf &
             "SDM SERIAL NO:" & vbTab & sdm & vbCrLf & "DATE TIME    :" & vbTab & d.ToString("yyyy/MM/dd") & vbTab & d.ToString("HH:mm:ss") & vbCrLf &
             "ITEM         :" & vbTab & If(bump, "BUMP TEST", "CALIBRATION") & vbCrLf & row("GAS NAME     :", Function(s, e) s.Name) &
             row("FULL SCALE   :", Function(s, e) s.Fmt(s.FullScale)) &

@@ -91,6 +91,7 @@ Partial Friend Class Station
     Friend Sub SpanCal(ByVal flags As String, ByVal gas As Func(Of Integer, Double))
         m_spanRes.Clear()
         Dim now As Date = InstNow()
+        Dim hist As New List(Of Tuple(Of Integer, Double, Double, Boolean))
         For i As Integer = 0 To Sensors.Count - 1
             If flags IsNot Nothing AndAlso (i >= flags.Length OrElse flags(i) <> "1"c) Then m_spanRes.Add(-1) : Continue For
             Dim s = Sensors(i), g As Double = If(gas Is Nothing, s.CalGas, gas(i))
@@ -102,7 +103,10 @@ Partial Friend Class Station
             m_lastCal(i) = Stamp(now) & "," & s.Fmt(before) & "," & s.Fmt(after)
             m_lastCalOld(i) = Stamp(now) & FmtV(s, before) & FmtV(s, after)
             m_calLog.Add((i + 1).ToString("00") & Stamp(now) & FmtV(s, before).PadLeft(5) & If(ok, FmtV(s, after).PadLeft(5), " FAIL"))
+            hist.Add(Tuple.Create(i, before, after, Not ok))
         Next
+        ' the instrument keeps the run in its own history too (the CX-2's is m_calLog above)
+        If CradleModel <> "SDM-CX2" Then OldHistory(False, hist)
     End Sub
 
     Private m_lastCalOld() As String = Enumerable.Repeat("000101000000" & "    0" & "    0", 7).ToArray()
@@ -114,6 +118,7 @@ Partial Friend Class Station
     Friend Function OldBump() As String
         Dim judge As String = "", fields As New List(Of String)
         Dim now As String = Stamp(InstNow())
+        Dim hist As New List(Of Tuple(Of Integer, Double, Double, Boolean))
         For i As Integer = 0 To Slots - 1
             If i >= Sensors.Count Then
                 judge &= "0" : fields.Add("*****") : fields.Add("*****") : Continue For
@@ -125,7 +130,9 @@ Partial Friend Class Station
             Dim fg As String = g.ToString("F" & s.Decimals, Globalization.CultureInfo.InvariantCulture).PadLeft(5)
             fields.Add(fr) : fields.Add(fg)
             m_lastBumpOld(i) = now & fg & fr
+            hist.Add(Tuple.Create(i, r, g, Not ok))
         Next
+        OldHistory(True, hist)
         Return judge & "," & String.Join(",", fields) & "," & now
     End Function
 
@@ -200,6 +207,53 @@ Partial Friend Class Station
         Return True
     End Function
 
+    ''' <summary>Where the instrument keeps its calibration/bump history (CalibrationSectorSp up to
+    ''' CalibrationSectorEp + CalibrationSectorSz, LG_CALIBRATION_SZ), as its instrument class reads
+    ''' it, and how many records it holds (EAGLE2: its first sector, as its pointers say).</summary>
+    Friend Function HistoryArea(ByRef base As Integer, ByRef last As Integer, ByRef recSize As Integer, ByRef used As Integer) As Boolean
+        Select Case CradleModel
+            Case "SDM-E2" : base = &H2F0000 : last = &H300000 : recSize = &H100
+            Case "SDM-2012", "SDM-2009" : base = &H70000 : last = &H80000 : recSize = &H100
+            Case "SDM-03" : base = &H6500 : last = &H6F00 : recSize = &H80
+            Case Else : Return False
+        End Select
+        used = 0
+        While base + used * recSize < last AndAlso Flash(base + used * recSize) <> &HFF : used += 1 : End While
+        Return True
+    End Function
+
+    ''' <summary>A test's history in the instrument's own layout, as its CalibrationHistoryFileRead
+    ''' and SetCalData read it: a record in the next free place of HistoryArea with the log header
+    ''' (26-byte gas blocks 0x22+slot), two skipped bytes (03 series: TWA type, 2-byte version), then per sensor
+    ''' 0x60+slot, before, after (FE FE: failed) for a calibration or 0x70+slot, reading, gas, judge
+    ''' (1 passed, 0 failed) for a bump, values as signed 16-bit codes, and 0xFF. The 03 series puts
+    ''' two bytes before each entry; EAGLE2 five after it (IR high range, DD DD: none) and keeps no
+    ''' bump history. CX-2 keeps its calibration history for IH,R.</summary>
+    Private Sub OldHistory(ByVal bump As Boolean, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
+        Dim now As Date = InstNow()
+        If CradleModel = "SDM-CX2" AndAlso Not bump Then
+            For Each e In entries
+                m_calLog.Add((e.Item1 + 1).ToString("00") & Stamp(now) & FmtV(Sensors(e.Item1), e.Item2).PadLeft(5) & If(e.Item4, " FAIL", FmtV(Sensors(e.Item1), e.Item3).PadLeft(5)))
+            Next
+        End If
+        Dim base, last, size, used As Integer
+        If entries.Count = 0 OrElse (bump AndAlso CradleModel = "SDM-E2") OrElse Not HistoryArea(base, last, size, used) Then Return
+        If base + used * size >= last Then Return
+        Dim r(255) As Byte
+        Dim o As Integer = Header3R(r, used + 1, 0, &H22, now, 26) + If(CradleModel = "SDM-03", 2, 1)
+        Dim c = Function(x As Sensor, v As Double) CInt(Math.Round(v * 10 ^ x.Decimals)) And &HFFFF
+        For Each e In entries
+            Dim s As Sensor = Sensors(e.Item1)
+            If CradleModel = "SDM-03" Then r(o) = 0 : r(o + 1) = 0 : o += 2
+            r(o) = CByte(If(bump, &H70, &H60) + e.Item1)
+            Put2(r, o + 1, c(s, e.Item2)) : Put2(r, o + 3, If(e.Item4 AndAlso Not bump, &HFEFE, c(s, e.Item3)))
+            o += 5
+            If bump Then r(o) = CByte(If(e.Item4, 0, 1)) : o += 1
+            If CradleModel = "SDM-E2" Then r(o) = &HDD : r(o + 1) = &HDD : o += 5
+        Next
+        Array.Copy(r, 0, Flash, base + used * size, size)
+    End Sub
+
     ''' <summary>EAGLE2's per-sensor reads of gas name (8 names, the 8th in second place), full
     ''' scale, resolution (2 hex digits), decimal point, unit, sensor type and combination.</summary>
     Private Function E2Special(ByVal cmd As String) As String
@@ -220,7 +274,9 @@ Partial Friend Class Station
                 ' logger pointers: logger and power counts, interval sector and offset, alarm head
                 ' page, power records to read, calibration/alarm/trouble counts, wrap, sector flags
                 Dim pw As String = Hex(LogCount * 2).PadLeft(4, "0"c)
-                Return "0000," & pw & ",00,0000,00," & pw & ",00,00,00,00,00,00,00,00"
+                Dim b, l, z, cal As Integer
+                HistoryArea(b, l, z, cal)
+                Return "0000," & pw & ",00,0000,00," & pw & "," & Hex(cal).PadLeft(2, "0"c) & ",00,00,00,00,00,00,00"
         End Select
         Return Nothing
     End Function

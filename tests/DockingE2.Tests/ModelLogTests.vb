@@ -126,6 +126,26 @@ Public Class ModelLogTests
         AssertPowerRows("EAGLE2", "E20001")
     End Sub
 
+    ''' <summary>GX-2012 calibration history record (header with a CH4 channel, a failed calibration:
+    ''' before 50, after FE FE) read as a download reads it.</summary>
+    <Test>
+    Public Sub GX2012CalibrationHistoryIsStored()
+        Dim dev As BaseDevice = Docked(New GX2012(), "120001")
+        Dim file As String = PowerDump(&H80000, 0, &H100)
+        Dim dump() As Byte = IO.File.ReadAllBytes(file)
+        Dim put As Action(Of Integer, Byte()) = Sub(ByVal at As Integer, ByVal b() As Byte) Array.Copy(b, 0, dump, &H70000 + at, b.Length)
+        put(0, New Byte() {&HEE, &HEE, 0, 1, 0})
+        put(38, Text.Encoding.ASCII.GetBytes("120001".PadRight(20))) : put(58, New Byte() {0, 60, &H22})
+        put(61, Text.Encoding.ASCII.GetBytes("CH4".PadRight(10)))
+        put(71, New Byte() {0, 100, 0, 1, &H10, 0, 10, 0, 50, &HDD, &HDD, &HDD, &HDD, &HDD, &HDD, 0, 24, 5, 3, 8, 0, 0, 0, 0, 0, &H60, 0, 50, &HFE, &HFE})
+        IO.File.WriteAllBytes(file, dump)
+        m_Db.BeginTrans()
+        Assert.AreEqual(0, Run(dev, "CalibrationHistoryFileRead", "", New DateTime(1899, 12, 31), m_Db, file, True))
+        m_Db.CommitTrans()
+        Assert.AreEqual(New String() {"Calibration Histories 3 120001 2024-05-03 08:00 CH4 50 -118"},
+            Rows("SELECT H.NAMES, H.TYPES, C.SERIALNO, C.DATES, C.GAS1NAME, C.GAS1BEFORE, C.GAS1AFTER FROM CHISTORY C, LOG_HEAD H WHERE C.RELNO = H.SEQNO"))
+    End Sub
+
     ''' <summary>03 series interval log (header with a CH4 channel, three readings of 5 %LEL, trailer),
     ''' stored once however often it is downloaded.</summary>
     <Test>
