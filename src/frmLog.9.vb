@@ -197,7 +197,7 @@ Partial Public Class frmLog
 
                 If LogType = 1 Then
 
-                    ModelNo = Reader.GetValue(Reader.GetOrdinal("A1H"))
+                    ModelNo = g_ClsStringHandler.DBNull2Zero(Reader.GetValue(Reader.GetOrdinal("A1H")))
 
                     Dim folderIndex, namesIndex As Integer
                     Dim strFolderId, strName As String
@@ -223,7 +223,7 @@ Partial Public Class frmLog
                 .txtUserID.Text = g_ClsStringHandler.DBNull2NullStr(Reader.GetValue(Reader.GetOrdinal("USERID")))
 
                 If LogType = 4 Or LogType = 7 Then
-                    ModelNo = Reader.GetValue(Reader.GetOrdinal("A1H"))
+                    ModelNo = g_ClsStringHandler.DBNull2Zero(Reader.GetValue(Reader.GetOrdinal("A1H")))
                     ' #1/1/1900# in LAST means no end time, and the range is shown open after " to
                     ' ".
                     If Reader.GetValue(Reader.GetOrdinal("LAST")) <> #1/1/1900# Then

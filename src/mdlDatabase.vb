@@ -4,7 +4,8 @@ Imports DockingE2.General
 ''' The schema of the program's databases: the log database (also an export file) with its device
 ''' configuration tables and its log tables, and the system database. Each table is a name and its
 ''' columns; "{n}" in a column name stands for the channels 1 to 7 (OXY_INERT_{n}: 1 and 2). A column
-''' without a type keeps the value as written. Text compares without case, as in Jet.
+''' without a type keeps the value as written. Text compares without case and a BIT
+''' column not written is False, as in Jet.
 ''' </summary>
 Public Module mdlDatabase
 
@@ -191,7 +192,7 @@ Public Module mdlDatabase
                 Dim defs As New List(Of String)
                 For Each col As String In Columns(tables(i + 1))
                     Dim name As String = col.Split(" "c)(0)
-                    Dim def As String = "[" & name & "]" & col.Substring(name.Length) & If(col.EndsWith(" TEXT"), " COLLATE NOCASE", "")
+                    Dim def As String = "[" & name & "]" & col.Substring(name.Length) & If(col.EndsWith(" TEXT"), " COLLATE NOCASE", "") & If(col.EndsWith(" BIT"), " DEFAULT 0", "")
                     If have.Count = 0 Then
                         defs.Add(def)
                     ElseIf Not have.Contains(name) Then

@@ -33,6 +33,8 @@ Public Class DatabaseTests
         Assert.AreEqual(100.0F, dr.GetValue(2))
         Assert.AreEqual(True, dr.GetValue(3))
         dr.Close()
+        ' a Yes/No column the insert leaves out is False, as Jet has it (frmLog.SimpleJudge compares it with True)
+        Assert.AreEqual(False, m_Db.SelectSqlScalar("SELECT GAS2ENABLE FROM LOG_HEAD WHERE SEQNO = 1"))
         Assert.AreEqual(1, CInt(m_Db.SelectSqlScalar("SELECT COUNT(*) FROM LOG_HEAD WHERE DATES >= #2024-03-01# AND DATES < #2024-04-01#")))
     End Sub
 

@@ -78,10 +78,11 @@ Public Class LogWindowTests
         End Using
     End Sub
 
-    ''' <summary>frmLog opened from the main window: the tree's leaf lists the log, its row shows the header.</summary>
-    <Test>
-    Public Sub TheLogWindowShowsADownloadedInstrumentsHistory()
-        SeedIntervalLog()
+    ''' <summary>
+    ''' frmLog opened from the main window, its tree's first leaf selected and the detail of the leaf's first log shown. The
+    ''' row is selected with the list's handlers off, so a failing detail throws here instead of showing Message000.
+    ''' </summary>
+    Private Shared Function ShowFirstLog() As frmLog
         Dim log As New frmLog(frmLog.enumWhereFrom.MAIN, "")
         log.Show()
         Pump()
@@ -91,11 +92,73 @@ Public Class LogWindowTests
         End While
         Ctl(Of TreeView)(log, "tvwHistory").SelectedNode = node
         Pump()
+        Dim list As PropertyInfo = GetType(frmLog).GetProperty("lvwHistory", Flags)
+        Dim lv As ListView = CType(list.GetValue(log), ListView)
+        list.SetValue(log, Nothing)
+        lv.Items(0).Selected = True
+        list.SetValue(log, lv)
+        Run(log, "RefreshHistoryDetail")
+        Return log
+    End Function
+
+    ''' <summary>frmLog opened from the main window: the tree's leaf lists the log, its row shows the header.</summary>
+    <Test>
+    Public Sub TheLogWindowShowsADownloadedInstrumentsHistory()
+        SeedIntervalLog()
+        Dim log As frmLog = ShowFirstLog()
         Assert.AreEqual(1, Ctl(Of ListView)(log, "lvwHistory").Items.Count)
-        Ctl(Of ListView)(log, "lvwHistory").Items(0).Selected = True
-        Pump()
         Assert.AreEqual(Serial, Ctl(Of TextBox)(Ctl(Of Object)(log, "lhdHeader"), "txtSerialNo").Text.Trim())
         Assert.AreEqual("3", Ctl(Of TextBox)(Ctl(Of Object)(log, "lhdHeader"), "txtSampleCount").Text.Trim())
+    End Sub
+
+    ''' <summary>An interval trend as the models other than the GX-3R store it (A1H and the third alarm left empty) shows its detail.</summary>
+    <Test>
+    Public Sub AnotherModelsIntervalTrendShowsItsDetail()
+        Dim db As New General.OleDbCon(g_Setting.DataLocation, "<DB_PASSWORD>", 1000, 10)
+        db.ExecuteSql("INSERT INTO LOG_HEAD (SEQNO, NAMES, TYPES, MODEL, SERIALNO, USERID, STATIONID, DATES, [LAST], [INTERVAL], DCOUNT, FOLDERID," &
+                      " GAS1NAME, GAS1FULL, GAS1UNIT, GAS1DESIT, GAS1POINT, GAS1ENABLE, GAS1AVR, GAS1MAX, GAS1MIN, GAS1WARNING, GAS1ALARM, GAS1STEL," &
+                      " GAS1TWA, GAS1RATIO, GAS1_IRHIFS, GAS1_IRHICHG, GAS1_IRHIPNT) VALUES (1, 'INT0001', 9, 'GX-2012', '" & Serial & "', 'USER-01'," &
+                      " 'STATION-01', #2024/05/03 08:00:00#, #2024/05/03 08:30:00#, 60, 30, '1', 'CH4', 50, '%LEL', 1, 0, True, 1, 2, 0, 10, 20, 0, 0," &
+                      " 0, -101, -101, -101)")
+        db.Disconnect()
+        Dim sensors As ListView = Ctl(Of ListView)(Ctl(Of Object)(ShowFirstLog(), "lhdHeader"), "lvwSensor")
+        Assert.AreEqual(1, sensors.Items.Count)
+        Assert.AreEqual(g_ClsAppMessage.GetMessage("String044"), sensors.Columns(sensors.Columns.Count - 1).Text)
+    End Sub
+
+    ''' <summary>
+    ''' A calibration the SDM-3R station ran by itself, read over the LAN as frmNetwork reads it, is listed in the log
+    ''' window frmDevice3R opens for the instrument's serial (20 characters, as the instrument and the download give it).
+    ''' </summary>
+    <Test>
+    Public Sub AStationsTestReadOverTheLanIsListedForTheInstrument()
+        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
+        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
+            dir = dir.Parent
+        Loop
+        Dim script As String = Path.Combine(If(dir Is Nothing, Environment.CurrentDirectory, dir.FullName), "stubs/start-cradle.sh")
+        Dim sim As String = Environment.GetEnvironmentVariable("CRADLESIM_DIR")
+        Assume.That(File.Exists(script) AndAlso sim IsNot Nothing)
+        Dim psi As New ProcessStartInfo(script, "SDM-3R 79 --tcp") With {.UseShellExecute = False}
+        psi.EnvironmentVariables.Remove("LD_PRELOAD")
+        Process.Start(psi).WaitForExit()
+        Try
+            File.AppendAllText(Path.Combine(sim, "cradle79.ctl"), "test cal" & vbLf)
+            Dim station As New CradleGX3R(0) With {.IPaddress = "127.0.0.1"}
+            Dim until As Date = Now.AddSeconds(10)
+            Do
+                System.Threading.Thread.Sleep(300)
+                station.SDMLogRead(Path.Combine(m_Dir, "SDM-3R.TXT"))
+            Loop Until ReadLog(m_Dir & Path.DirectorySeparatorChar, "SDM-3R.TXT") OrElse Now > until
+            Run(station, "SocketClose")
+        Finally
+            psi.Arguments = "stop 79"
+            Process.Start(psi).WaitForExit()
+        End Try
+        Dim log As New frmLog(frmLog.enumWhereFrom.DEVICE, "3R0079I".PadRight(20))
+        log.Show()
+        log.SelectDevice("3R0079I".PadRight(20), False)
+        Assert.IsNotNull(Ctl(Of TreeView)(log, "tvwHistory").SelectedNode)
     End Sub
 
     <Test>
