@@ -361,7 +361,8 @@ Partial Friend Class Station
     ''' <summary>GX-3R calibration/bump history: one 256-byte record per gas application in the next
     ''' free slot of 0x70000-0x9FFFF, as GX3R.CalibrationHistoryFileRead reads it: a header with gas
     ''' blocks 0x42+slot, the cradle serial, two bytes, then 7-byte entries (0x60+slot calibration /
-    ''' 0x70+slot bump, two readings, judge 1 passed / 0 failed, sign) and 0xFF.
+    ''' 0x70+slot bump, two readings, judge 1 passed / 0 failed, sign) and 0xFF. A failed calibration
+    ''' has no after reading (FE FE, which the reader stores as -118 and frmStatus lists as failed).
     ''' entries: slot, first reading, second reading, failed. The other models keep theirs in their own layout (OldHistory).</summary>
     Private Sub AddHistory(ByVal bump As Boolean, ByVal sdm As String, ByVal entries As List(Of Tuple(Of Integer, Double, Double, Boolean)))
         If CradleModel <> "SDM-3R" Then OldHistory(bump, entries) : Return
@@ -375,7 +376,7 @@ Partial Friend Class Station
         For Each e In entries
             Dim s As Sensor = Sensors(e.Item1)
             r(o) = CByte(If(bump, &H70, &H60) + e.Item1)
-            Put2(r, o + 1, Code(e.Item2, s)) : Put2(r, o + 3, Code(e.Item3, s))
+            Put2(r, o + 1, Code(e.Item2, s)) : Put2(r, o + 3, If(e.Item4 AndAlso Not bump, &HFEFE, Code(e.Item3, s)))
             r(o + 5) = CByte(If(e.Item4, 0, 1)) : r(o + 6) = CByte(If(e.Item2 < 0, 1, 0))
             o += 7
         Next

@@ -30,9 +30,41 @@ Public Class AutoProcessTests
     ''' </summary>
     <Test>
     Public Sub ADueBumpTestRunsOnDockingWithTheInstrumentsGases()
+        RunOnDocking("", Sub() g_Setting.AutoBumpTest = True,
+            Sub(result, db)
+                Assert.AreEqual(1, CInt(db.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE PROCESS_ERR = 0 AND GAS1JUDGE = 2 AND GAS2JUDGE = 2 AND GAS3JUDGE = 2 AND GAS4JUDGE = 2")), "no bump test of the four gases was stored")
+                Assert.AreEqual(Color.LawnGreen, CType(GetType(frmStatus).GetProperty("lblBump", Flags).GetValue(result), Label).BackColor)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A due calibration on docking whose CH4 sensor reads 15 of its 50 %LEL gas: the history row
+    ''' of the run keeps no after value for it, and frmStatus lists the sensor with the run's date.
+    ''' </summary>
+    <Test>
+    Public Sub AFailedCalibrationOnDockingListsTheFailedSensor()
+        RunOnDocking("drift 1 0.3", Sub() g_Setting.AutoCalibration = True,
+            Sub(result, db)
+                Dim runDate As Object = db.SelectSqlScalar("SELECT CAL_DATE_PC FROM CHISTORY WHERE PROCESS_ERR = 0 AND GAS1AFTER < -101 AND GAS2AFTER >= 0")
+                Assert.IsInstanceOf(Of Date)(runDate, "no calibration with a failed CH4 was stored")
+                Assert.Greater(CDate(runDate), Now.AddMinutes(-3))
+                Dim failed As ListView = CType(GetType(frmStatus).GetProperty("lvwCal", Flags).GetValue(result), ListView)
+                Assert.AreEqual(1, failed.Items.Count)
+                StringAssert.StartsWith("CH4", failed.Items(0).SubItems(3).Text)
+                Assert.AreEqual(CStr(CDate(runDate)), failed.Items(0).SubItems(4).Text)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Plugs in the stand-in (ctl: a control line for it), fresh databases, prepare picks the job;
+    ''' runs AutoProcessCheck until frmStatus shows and hands it and the log database to check.
+    ''' </summary>
+    Private Sub RunOnDocking(ByVal ctl As String, ByVal prepare As Action, ByVal check As Action(Of frmStatus, General.OleDbCon))
         Dim dir As String = Path.Combine(Path.GetTempPath(), "dockinge2-test-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm, oldSys As String = g_SysDataLocation
+        ' the instrument's flash is read into log\ beside the program (AirCal)
+        Directory.CreateDirectory(Path.Combine(dir, "log"))
+        Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm, oldSys As String = g_SysDataLocation, oldStartup As String = StartupDirectory
+        StartupDirectory = dir
         Dim cradle As CradleGX3R = Nothing, auto As Thread = Nothing, main As frmMain = Nothing
         Cradle96("SDM-3R 96")
         Try
@@ -41,11 +73,12 @@ Public Class AutoProcessTests
             g_SysDataLocation = Path.Combine(dir, "SDMSystem.mdb")
             CreateLogDbIfMissing(g_Setting.DataLocation)
             CreateSystemDbIfMissing(g_SysDataLocation)
-            ' no bump or calibration stored yet, so the bump is due on docking
-            g_Setting.AutoBumpTest = True
+            ' no bump or calibration stored yet, so both are due on docking
+            prepare()
             g_Setting.ValveOpenTimeAirCalibration = 5
             g_Setting.ValveOpenTimePurgeCalibration = 5
             g_Setting.ValveOpenTimeBumpTest.GAS1 = "5"
+            g_Setting.ValveOpenTimeCalibration.GAS1 = "5"
             main = New frmMain()
             g_MainForm = main
             Dim handle As IntPtr = main.Handle
@@ -54,6 +87,7 @@ Public Class AutoProcessTests
             Do Until CBool(isSDM.Invoke(main, New Object() {"/dev/ttyUSB96"})) OrElse Now > until
             Loop
             Assert.Less(Now, until, "no SDM-3R answered")
+            If ctl <> "" Then File.AppendAllText(Path.Combine(Environment.GetEnvironmentVariable("CRADLESIM_DIR"), "cradle96.ctl"), ctl & vbLf)
             cradle = New CradleGX3R("/dev/ttyUSB96")
             g_Cradles.Add(cradle)
 
@@ -70,19 +104,17 @@ Public Class AutoProcessTests
                 Application.DoEvents()
                 Thread.Sleep(5)
             Loop
-            Dim bumped As Integer
+            Assert.Less(Now, until, "no result shown")
             Dim db As New General.OleDbCon(g_Setting.DataLocation)
             Try
-                bumped = CInt(db.SelectSqlScalar("SELECT COUNT(*) FROM BUMP WHERE PROCESS_ERR = 0 AND GAS1JUDGE = 2 AND GAS2JUDGE = 2 AND GAS3JUDGE = 2 AND GAS4JUDGE = 2"))
+                check(CType(main.OwnedForms(0), frmStatus), db)
             Finally
                 db.Disconnect()
             End Try
-            Assert.AreEqual(1, bumped, "no bump test of the four gases was stored")
-            Dim result As frmStatus = CType(main.OwnedForms(0), frmStatus)
-            Assert.AreEqual(Color.LawnGreen, CType(GetType(frmStatus).GetProperty("lblBump", Flags).GetValue(result), Label).BackColor)
         Finally
             If auto IsNot Nothing Then auto.Abort()
             If cradle IsNot Nothing Then
+                GetType(BaseCradle).GetMethod("AbortPolling", Flags).Invoke(cradle, Nothing)
                 g_Cradles.RemoveByPort(cradle.CommPort)
             End If
             Cradle96("stop 96")
@@ -90,6 +122,7 @@ Public Class AutoProcessTests
             g_MainForm = oldMain
             g_Setting = oldSetting
             g_SysDataLocation = oldSys
+            StartupDirectory = oldStartup
             Try
                 Directory.Delete(dir, True)
             Catch ex As IOException
