@@ -11,6 +11,7 @@ Namespace General
 
         Private m_Con As DbConnection
         Private m_Trans As DbTransaction
+        Private m_InTrans As Boolean
         Private m_SubCount As Integer
         Private m_SubOwnsTrans As Boolean
 
@@ -29,6 +30,7 @@ Namespace General
         Private Function NewCommand(ByVal sql As String, ByVal values() As Object) As DbCommand
             Dim cmd As DbCommand = m_Con.CreateCommand()
             cmd.CommandText = JetSqlite.JetEngine.Translate(sql)
+            If m_InTrans AndAlso m_Trans Is Nothing Then m_Trans = m_Con.BeginTransaction()
             cmd.Transaction = m_Trans
             For i As Integer = 0 To values.Length - 1
                 Dim p As DbParameter = cmd.CreateParameter()
@@ -80,28 +82,32 @@ Namespace General
         End Function
 
         Public Sub BeginTrans()
-            ' Deferred, as Jet's BeginTrans: SQLite's default (BEGIN IMMEDIATE) takes the write lock at
-            ' once, and a caller then waiting at a SyncLock holds it against the writer inside.
-            m_Trans = m_Con.BeginTransaction(IsolationLevel.ReadCommitted)
+            ' Jet's BeginTrans takes no lock, so a caller may wait at a SyncLock after it. SQLite's
+            ' transaction (BEGIN IMMEDIATE: the write lock, waiting for it up to the busy timeout) is
+            ' begun at the first statement (NewCommand). A deferred BEGIN failed at once with "database
+            ' is locked" where it read, then wrote while another connection committed.
+            m_InTrans = True
             m_SubCount = 0
             m_SubOwnsTrans = False
         End Sub
 
         Public Sub CommitTrans()
-            m_Trans.Commit()
+            If m_Trans IsNot Nothing Then m_Trans.Commit()
             m_Trans = Nothing
+            m_InTrans = False
             m_SubCount = 0
         End Sub
 
         Public Sub RollbackTrans()
-            m_Trans.Rollback()
+            If m_Trans IsNot Nothing Then m_Trans.Rollback()
             m_Trans = Nothing
+            m_InTrans = False
             m_SubCount = 0
         End Sub
 
         ''' <summary>Opens a transaction nested in the outer one; without one, it opens its own.</summary>
         Public Sub Begin()
-            If m_Trans Is Nothing Then
+            If Not m_InTrans Then
                 BeginTrans()
                 m_SubOwnsTrans = True
             End If
@@ -112,7 +118,7 @@ Namespace General
         ''' <summary>Ends the innermost nested transaction, keeping its work; with none, the outer one.</summary>
         Public Sub CommitSubTrans()
             If m_SubCount = 0 Then
-                If m_Trans IsNot Nothing Then CommitTrans()
+                If m_InTrans Then CommitTrans()
                 Return
             End If
             ExecuteSql("RELEASE SAVEPOINT sub" & m_SubCount)
@@ -122,7 +128,7 @@ Namespace General
         ''' <summary>Undoes the innermost nested transaction; with none, the outer one.</summary>
         Public Sub RollbackSubTrans()
             If m_SubCount = 0 Then
-                If m_Trans IsNot Nothing Then RollbackTrans()
+                If m_InTrans Then RollbackTrans()
                 Return
             End If
             ExecuteSql("ROLLBACK TO SAVEPOINT sub" & m_SubCount)

@@ -2,7 +2,11 @@
 ' A database file is an SQLite database opened through Mono.Data.Sqlite. The program's Jet SQL is
 ' run as it is, translated where SQLite has no form of its own for it: #date# literals, a SELECT
 ' in parentheses after UNION, the ORDER BY of a UNION, and Jet's FORMAT(). The database password
-' has no place here.
+' has no place here. The file is kept in SQLite's WAL journal mode: as in Jet, a connection reads
+' while another writes or commits (in rollback-journal mode a commit waits for every reader, and a
+' reader that opens a second connection meanwhile waited for that commit: "database is locked").
+' Each commit is checkpointed into the file (as far as no reader still reads older pages), so the
+' file itself holds the data, grows and shrinks (compact) as Jet's does.
 Imports System.Data.Common
 Imports System.Globalization
 Imports System.Text
@@ -29,8 +33,12 @@ Public NotInheritable Class JetEngine
     ''' <param name="busyTimeout">milliseconds a statement waits for another connection's lock</param>
     Public Shared Function Open(ByVal path As String, ByVal busyTimeout As Integer) As DbConnection
         If IO.Path.DirectorySeparatorChar = "/"c Then path = path.Replace("\"c, "/"c)
-        Dim con As New SqliteConnection("Data Source=" & path & ";Default Timeout=" & Math.Max(1, busyTimeout \ 1000))
+        Dim con As New SqliteConnection("Data Source=" & path & ";Default Timeout=" & Math.Max(1, busyTimeout \ 1000) & ";Journal Mode=Wal")
         con.Open()
+        Using cmd As DbCommand = con.CreateCommand()
+            cmd.CommandText = "PRAGMA wal_autocheckpoint=1"
+            cmd.ExecuteNonQuery()
+        End Using
         Return con
     End Function
 

@@ -55,6 +55,29 @@ Public Class DatabaseTests
     End Sub
 
     <Test>
+    Public Sub ATransactionThatReadsThenWritesWaitsForAnotherWriter()
+        ' two cradle threads: one holds the write lock until it commits; the other's transaction
+        ' reads (as MAX(SEQNO)+1 does), then writes, and waits for it instead of "database is locked"
+        m_Db.BeginTrans()
+        m_Db.ExecuteSql("INSERT INTO IDS (ID, SERIALNO) VALUES (1, 'A')")
+        Dim other As New General.OleDbCon(m_File, "<DB_PASSWORD>", 1000, 10)
+        Dim commit As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub()
+                                                                          Threading.Thread.Sleep(500)
+                                                                          m_Db.CommitTrans()
+                                                                      End Sub)
+        Try
+            other.BeginTrans()
+            Dim id As Integer = CInt(other.SelectSqlScalar("SELECT COUNT(*)+1 FROM IDS"))
+            other.ExecuteSql("INSERT INTO IDS (ID, SERIALNO) VALUES (" & id & ", 'B')")
+            other.CommitTrans()
+        Finally
+            other.Disconnect()
+            commit.Wait()
+        End Try
+        Assert.AreEqual(2, CInt(m_Db.SelectSqlScalar("SELECT COUNT(DISTINCT ID) FROM IDS")))
+    End Sub
+
+    <Test>
     Public Sub TheLogTreeQueryGroupsByMonthOverAUnion()
         m_Db.ExecuteSql("INSERT INTO LOG_HEAD (SEQNO, MODEL, TYPES, DATES) VALUES (2, 'GX-2012', 2, #2024/04/10 09:00:00#)")
         m_Db.ExecuteSql("INSERT INTO IDS (ID, SERIALNO, MODEL, [NOTE], LOAD_DATE) VALUES (1, 'A', 'GX-2012', 'n', #2024/03/05 10:00:00#)")
