@@ -669,7 +669,7 @@ Partial Public Class frmMain
                             Try
                                 dev.booleanTmp2 = False
 
-                                CType(dev, GX3R).debugCommanIn("停止依頼")
+                                TryCast(dev, GX3R)?.debugCommanIn("停止依頼")
                                 dev.WaitSendControl = True   '依頼したら待機↓＊＊＊＊
                                 dev.WaitSendStatus = True
                                 ' Both wait flags are raised, then the loop polls once a second
@@ -681,7 +681,7 @@ Partial Public Class frmMain
                                     Thread.Sleep(1000)
                                     Application.DoEvents()
                                 End While
-                                CType(dev, GX3R).debugCommanIn("依頼完了")
+                                TryCast(dev, GX3R)?.debugCommanIn("依頼完了")
 
                                 retc = dev.BalvePompWrite(False)
                                 If retc <> 0 Then
@@ -691,7 +691,7 @@ Partial Public Class frmMain
                                     dev.err = EnumErrCode.BAVLE_ON_ERR
                                     Err.Raise(vbObjectError + 513, , Message)
                                 End If
-                                CType(dev, GX3R).debugCommanIn("再開依頼")
+                                TryCast(dev, GX3R)?.debugCommanIn("再開依頼")
                                 ' Clearing WaitSendStatus releases the handshake after the pump is
                                 ' off. The loop below then waits for the flash read thread to end.
                                 dev.WaitSendStatus = False

@@ -52,17 +52,17 @@ Partial Friend Class Station
         Return String.Join(",", l)
     End Function
 
-    ''' <summary>Per-sensor check result of a zero or span calibration: GX-3R and most models say
-    ''' "1" for done well, "0" for failed, one character each; EAGLE2 says "0" well, "1" failed,
-    ''' "2" not done, comma-separated.</summary>
+    ''' <summary>Per-sensor check result of a zero or span calibration, as each model's
+    ''' ZeroCalibrationCheck reads it: most models say "1" for failed, else "0" (an empty slot has
+    ''' nothing to fail), one character each; EAGLE2 says "1" well, "0" failed, "2" not done, comma-separated.</summary>
     Friend Function CheckString(ByVal res As List(Of Integer)) As String
         Dim l As New List(Of String)
         For i As Integer = 0 To Slots - 1
             Dim r As Integer = If(i < res.Count, res(i), -1)
             If CradleModel = "SDM-E2" Then
-                l.Add(If(r = 1, "0", If(r = 0, "1", "2")))
+                l.Add(If(r = 1, "1", If(r = 0, "0", "2")))
             Else
-                l.Add(If(r = 1, "1", If(r = 0, "0", "-")))
+                l.Add(If(r = 0, "1", "0"))
             End If
         Next
         Return String.Join(If(CradleModel = "SDM-E2", ",", ""), l)
@@ -101,7 +101,7 @@ Partial Friend Class Station
             m_spanRes.Add(If(ok, 1, 0))
             Dim after As Double = s.Reading(g)
             m_lastCal(i) = Stamp(now) & "," & s.Fmt(before) & "," & s.Fmt(after)
-            m_lastCalOld(i) = Stamp(now) & FmtV(s, before) & FmtV(s, after)
+            m_lastCalOld(i) = Stamp(now) & FmtV(s, before).PadLeft(5) & FmtV(s, after).PadLeft(5)   ' SO,R: 5 wide also on the CX-2
             m_calLog.Add((i + 1).ToString("00") & Stamp(now) & FmtV(s, before).PadLeft(5) & If(ok, FmtV(s, after).PadLeft(5), " FAIL"))
             hist.Add(Tuple.Create(i, before, after, Not ok))
         Next
@@ -121,7 +121,7 @@ Partial Friend Class Station
         Dim hist As New List(Of Tuple(Of Integer, Double, Double, Boolean))
         For i As Integer = 0 To Slots - 1
             If i >= Sensors.Count Then
-                judge &= "0" : fields.Add("*****") : fields.Add("*****") : Continue For
+                judge &= "0" : fields.Add("    0") : fields.Add("    0") : Continue For   ' BumpExec parses every slot as a number
             End If
             Dim s = Sensors(i), g As Double = s.CalGas, r As Double = s.Reading(g)
             Dim ok As Boolean = Math.Abs(r - g) <= Math.Abs(g - s.Air) * 0.3
@@ -150,7 +150,7 @@ Partial Friend Class Station
             Case "SDM-2012" : Return s.Name.PadRight(10) & " " & w5(s.FullScale) & w5(s.Resolution) & s.Unit.PadRight(4)
             Case "SDM-03" : Return s.Short3.PadRight(4) & w5(s.FullScale) & w5(s.Resolution) & s.Unit.PadRight(4)
             Case "SDM-E2"
-                Dim unitCode As Integer = If(s.Unit = "ppm", 1, If(s.Unit = "vol%", 2, 0))
+                Dim unitCode As Integer = Array.IndexOf({"vol%", "%LEL", "ppm"}, s.Unit)
                 Return s.Short3 & "," & FmtV(s, s.FullScale) & "," & Hex(CInt(Math.Round(s.Resolution * 10 ^ s.Decimals))).PadLeft(2, "0"c) & "," & Hex(unitCode)
             Case Else : Return s.Short3 & " " & w5(s.FullScale) & w5(s.Resolution) & s.Unit.PadRight(4)
         End Select
@@ -165,17 +165,26 @@ Partial Friend Class Station
         End If
         Select Case cmd & subc
             Case "GJR" : Return String.Join(",", Enumerable.Range(0, Slots).Select(Function(i) GasRecord(i)))
-            Case "DNR" : Return Values7(Function(s) FmtV(s, s.Reading(Concentration(s))))
+            Case "DNR"
+                ' CX-2 (NowDensityValueRead): 4 hex digits of the reading without its decimal point
+                If CradleModel = "SDM-CX2" Then Return Values7(Function(s) Hex(CInt(Math.Round(s.Reading(Concentration(s)) * 10 ^ s.Decimals)) And &HFFFF).PadLeft(4, "0"c))
+                Return Values7(Function(s) FmtV(s, s.Reading(Concentration(s))))
             Case "SAR" : Return Values7(Function(s) FmtV(s, s.CalGas))
             Case "SZW", "SZE" : ZeroCal() : Return ACK
             Case "SZC" : Return CheckString(m_zeroRes)
-            Case "S1W", "S1E" : SpanCal(Nothing, Nothing) : Return ACK
+            Case "S1W", "S1E"
+                ' GX-2009 and 03 series: S1,W carries the sensors' flags and its reply their results
+                SpanCal(If(subc = "W" AndAlso data <> "", data, Nothing), Nothing)
+                Return If(subc = "W", CheckString(m_spanRes), ACK)
             Case "S1C", "S2C" : Return CheckString(m_spanRes)
+            Case "S1R"
+                ' CX-2 (AutoCALDensityRead): calibration gas per sensor, 4 hex digits, in 10-character slots
+                If CradleModel = "SDM-CX2" Then Return Values7(Function(s) Hex(CInt(Math.Round(s.CalGas * 10 ^ s.Decimals))).PadLeft(4, "0"c) & ",0000")
             Case "S2W"
                 ' EAGLE2: "flags,values": the flagged sensors are calibrated with the instrument's gas
                 Dim flags As String = If(data.Contains(","), data.Substring(0, data.IndexOf(","c)), data)
                 SpanCal(flags, Nothing)
-                Return ACK
+                Return If(CradleModel = "SDM-E2", ACK, CheckString(m_spanRes))   ' GX-2012 reads the results here
             Case "D1W" : Return OldBump()
             Case "SOR"
                 If CradleModel = "SDM-E2" Then
@@ -186,10 +195,11 @@ Partial Friend Class Station
             Case "EXW" : Return ACK
             Case "HAR"
                 ' A/D channels as 4 hex digits; the battery voltage on every channel the battery
-                ' check reads. The GX-2012 adds an external A/D value and two data words.
+                ' check reads, a good pump flow (1000) on the channel the flow check reads (GX-2012
+                ' 0, EAGLE2 6). The GX-2012 adds an external A/D value and two data words.
                 Dim ch As String = Hex(Battery).PadLeft(4, "0"c)
-                If CradleModel = "SDM-2012" Then Return String.Join(",", Enumerable.Repeat(ch, 7)) & ",00000000,0000,0000"
-                Return String.Join(",", Enumerable.Repeat(ch, 14))
+                If CradleModel = "SDM-2012" Then Return "03E8," & String.Join(",", Enumerable.Repeat(ch, 6)) & ",00000000,0000,0000"
+                Return String.Join(",", Enumerable.Repeat(ch, 6)) & If(CradleModel = "SDM-E2", ",03E8,", "," & ch & ",") & String.Join(",", Enumerable.Repeat(ch, 7))
             Case "XCE" : LogCount = 0 : m_calLog.Clear() : BuildFlash() : Return ACK
         End Select
         Return Nothing
@@ -266,9 +276,11 @@ Partial Friend Class Station
             Case "GF" : Return per(Function(s) FmtV(s, s.FullScale), "0000")
             Case "GD" : Return per(Function(s) Hex(CInt(Math.Round(s.Resolution * 10 ^ s.Decimals))).PadLeft(2, "0"c), "00")
             Case "GP" : Return per(Function(s) s.Decimals.ToString, "0")
-            Case "GU" : Return per(Function(s) Hex(If(s.Unit = "ppm", 1, If(s.Unit = "vol%", 2, 0))), "0")
-            Case "IT" : Return per(Function(s) "1", "0")
-            Case "UG" : Return per(Function(s) "1", "0")
+            Case "GU" : Return per(Function(s) Hex(Array.IndexOf({"vol%", "%LEL", "ppm"}, s.Unit)), "0")
+            Case "IT" : Return per(Function(s) If(s.Air > 0, "1", "2"), "0")   ' sensor type: 1 oxygen (judged against air in a bump), 2 other
+            Case "UG"
+                ' gas combination: a bit mask of the channels each sensor feeds, as a character "0" + mask
+                Return String.Join(",", Enumerable.Range(0, Slots).Select(Function(i) If(i < Sensors.Count, ChrW(&H30 + (1 << i)), "0"c)))
             Case "US" : Return per(Function(s) "0", "0")
             Case "UA"
                 ' logger pointers: logger and power counts, interval sector and offset, alarm head

@@ -5,14 +5,15 @@ Imports DockingE2
 
 ''' <summary>
 ''' The automatic process of the main window (frmMain.AutoProcessCheck) against an SDM-3R cradle
-''' stand-in with a docked GX-3R, plugged in on /dev/ttyUSB96 with stubs/start-cradle.sh.
+''' stand-in with a docked GX-3R, plugged in on /dev/ttyUSB96 with stubs/start-cradle.sh (an
+''' SDM-2012 with a GX-2012 on /dev/ttyUSB98).
 ''' </summary>
 <TestFixture>
 Public Class AutoProcessTests
 
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
-    Private Shared Sub Cradle96(ByVal args As String)
+    Private Shared Sub StandIn(ByVal args As String)
         Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
         Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
             dir = dir.Parent
@@ -56,17 +57,32 @@ Public Class AutoProcessTests
     End Sub
 
     ''' <summary>
+    ''' A due calibration of a GX-2012 on docking passes (the run's end must not take it for a
+    ''' GX-3R) and keeps one history row, read back from the instrument.
+    ''' </summary>
+    <Test>
+    Public Sub ADueCalibrationOfAGX2012OnDockingPassesWithOneHistoryRow()
+        RunOnDocking("", Sub() g_Setting.AutoCalibration = True,
+            Sub(result, db)
+                Assert.AreEqual(1, CInt(db.SelectSqlScalar("SELECT COUNT(*) FROM CHISTORY")))
+                Assert.AreEqual(1, CInt(db.SelectSqlScalar("SELECT COUNT(*) FROM CHISTORY WHERE PROCESS_ERR = 0 AND GAS1AFTER = 50 AND GAS4AFTER = 50 AND DATES >= CAL_DATE_PC")))
+                Assert.AreEqual(Color.LawnGreen, CType(GetType(frmStatus).GetProperty("lblCal", Flags).GetValue(result), Label).BackColor)
+            End Sub, "SDM-2012")
+    End Sub
+
+    ''' <summary>
     ''' Plugs in the stand-in (ctl: a control line for it), fresh databases, prepare picks the job;
     ''' runs AutoProcessCheck until frmStatus shows and hands it and the log database to check.
     ''' </summary>
-    Private Sub RunOnDocking(ByVal ctl As String, ByVal prepare As Action, ByVal check As Action(Of frmStatus, General.OleDbCon))
+    Private Sub RunOnDocking(ByVal ctl As String, ByVal prepare As Action, ByVal check As Action(Of frmStatus, General.OleDbCon), Optional ByVal model As String = "SDM-3R")
+        Dim n As String = If(model = "SDM-3R", "96", "98"), port As String = "/dev/ttyUSB" & n
         Dim dir As String = Path.Combine(Path.GetTempPath(), "dockinge2-test-" & Guid.NewGuid().ToString("N"))
         ' the instrument's flash is read into log\ beside the program (AirCal)
         Directory.CreateDirectory(Path.Combine(dir, "log"))
         Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm, oldSys As String = g_SysDataLocation, oldStartup As String = StartupDirectory
         StartupDirectory = dir
-        Dim cradle As CradleGX3R = Nothing, auto As Thread = Nothing, main As frmMain = Nothing
-        Cradle96("SDM-3R 96")
+        Dim cradle As BaseCradle = Nothing, auto As Thread = Nothing, main As frmMain = Nothing
+        StandIn(model & " " & n)
         Try
             g_Setting = New Setting(Path.Combine(dir, "setting.ini"))
             g_Setting.DataLocation = Path.Combine(dir, "SDMLog.mdb")
@@ -84,11 +100,11 @@ Public Class AutoProcessTests
             Dim handle As IntPtr = main.Handle
             Dim isSDM As MethodInfo = GetType(frmMain).GetMethod("FTDIisSDM", Flags)
             Dim until As Date = Now.AddSeconds(10)
-            Do Until CBool(isSDM.Invoke(main, New Object() {"/dev/ttyUSB96"})) OrElse Now > until
+            Do Until model <> "SDM-3R" OrElse CBool(isSDM.Invoke(main, New Object() {port})) OrElse Now > until
             Loop
             Assert.Less(Now, until, "no SDM-3R answered")
-            If ctl <> "" Then File.AppendAllText(Path.Combine(Environment.GetEnvironmentVariable("CRADLESIM_DIR"), "cradle96.ctl"), ctl & vbLf)
-            cradle = New CradleGX3R("/dev/ttyUSB96")
+            If ctl <> "" Then File.AppendAllText(Path.Combine(Environment.GetEnvironmentVariable("CRADLESIM_DIR"), "cradle" & n & ".ctl"), ctl & vbLf)
+            cradle = If(model = "SDM-3R", CType(New CradleGX3R(port), BaseCradle), New CradleGX2012(port))
             g_Cradles.Add(cradle)
 
             ' as frmMain's Load starts it
@@ -117,7 +133,7 @@ Public Class AutoProcessTests
                 GetType(BaseCradle).GetMethod("AbortPolling", Flags).Invoke(cradle, Nothing)
                 g_Cradles.RemoveByPort(cradle.CommPort)
             End If
-            Cradle96("stop 96")
+            StandIn("stop " & n)
             If main IsNot Nothing Then main.Dispose()
             g_MainForm = oldMain
             g_Setting = oldSetting
