@@ -53,8 +53,9 @@ Partial Friend Class Station
     Private Sub SetupCX2(ByVal n As String)
         InstModel = "CX-2" : InstRc = "CX-2"
         CradleSerial = ("CX" & n & "C").PadRight(20) : InstSerial = ("CX" & n & "I").PadRight(20)
+        ' the CX-2's second channel is its oxygen sensor (CX2 gives channel 1 the oxygen type)
         Sensors.Add(NewSensor("CO", "CO", "ppm", 500, 1, 0, 50, 25, 50, 0, 200, 25))
-        Sensors.Add(NewSensor("H2S", "H2S", "ppm", 100, 0.1, 0, 25, 1, 10, 0, 5, 1))
+        Sensors.Add(NewSensor("O2", "OXYGEN", "vol%", 40, 0.1, 20.9, 12, 19.5, 18, 23.5, 0, 0))
         FlashSize = 0 : BlockSize = 0
     End Sub
 
