@@ -133,7 +133,7 @@ Partial Friend Class Station
 
     Public Sub New(ByVal model As String, ByVal device As String)
         CradleModel = model
-        Dim n As String = New String(device.Where(Function(c) Char.IsDigit(c)).ToArray())
+        Dim n As String = New String(IO.Path.GetFileName(device).Where(Function(c) Char.IsDigit(c)).ToArray())
         If n = "" Then n = "0"
         n = n.Substring(Math.Max(0, n.Length - 4)).PadLeft(4, "0"c)
         Select Case model
