@@ -13,18 +13,6 @@ Public Class AutoProcessTests
 
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
-    Private Shared Sub StandIn(ByVal args As String)
-        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
-        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
-            dir = dir.Parent
-        Loop
-        If dir Is Nothing Then dir = New DirectoryInfo(Environment.CurrentDirectory)
-        Assume.That(Environment.GetEnvironmentVariable("CRADLESIM_DIR") IsNot Nothing)
-        Dim psi As New ProcessStartInfo(Path.Combine(dir.FullName, "stubs/start-cradle.sh"), args) With {.UseShellExecute = False}
-        psi.EnvironmentVariables.Remove("LD_PRELOAD")
-        Process.Start(psi).WaitForExit()
-    End Sub
-
     ''' <summary>
     ''' A docked instrument whose bump test is due is bump-tested on the gases its sensors take,
     ''' with no gas selection saved before (M_STDGAS empty), and frmStatus shows the result.
@@ -82,7 +70,7 @@ Public Class AutoProcessTests
         Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm, oldSys As String = g_SysDataLocation, oldStartup As String = StartupDirectory
         StartupDirectory = dir
         Dim cradle As BaseCradle = Nothing, auto As Thread = Nothing, main As frmMain = Nothing
-        StandIn(model & " " & n)
+        StartCradle(model & " " & n)
         Try
             g_Setting = New Setting(Path.Combine(dir, "setting.ini"))
             g_Setting.DataLocation = Path.Combine(dir, "SDMLog.mdb")
@@ -133,7 +121,7 @@ Public Class AutoProcessTests
                 GetType(BaseCradle).GetMethod("AbortPolling", Flags).Invoke(cradle, Nothing)
                 g_Cradles.RemoveByPort(cradle.CommPort)
             End If
-            StandIn("stop " & n)
+            StartCradle("stop " & n)
             If main IsNot Nothing Then main.Dispose()
             g_MainForm = oldMain
             g_Setting = oldSetting

@@ -16,17 +16,6 @@ Public Class CradleJobTests
     Private m_OldSetting As Setting, m_OldMain As frmMain, m_OldSys As String, m_OldStartup As String
     Private m_Cradle As CradleGX3R, m_Serial As String
 
-    Private Shared Sub Cradle97(ByVal args As String)
-        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
-        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
-            dir = dir.Parent
-        Loop
-        If dir Is Nothing Then dir = New DirectoryInfo(Environment.CurrentDirectory)
-        Dim psi As New ProcessStartInfo(Path.Combine(dir.FullName, "stubs/start-cradle.sh"), args) With {.UseShellExecute = False}
-        psi.EnvironmentVariables.Remove("LD_PRELOAD")
-        Process.Start(psi).WaitForExit()
-    End Sub
-
     <OneTimeSetUp>
     Public Sub DockTheInstrument()
         Assume.That(Environment.GetEnvironmentVariable("CRADLESIM_DIR") IsNot Nothing)
@@ -39,7 +28,7 @@ Public Class CradleJobTests
         StartupDirectory = m_Dir
         CreateLogDbIfMissing(g_Setting.DataLocation)
         CreateSystemDbIfMissing(g_SysDataLocation)
-        Cradle97("SDM-3R 97")
+        StartCradle("SDM-3R 97")
         g_MainForm = New frmMain()
         ' the cradle's thread refreshes the device list through Invoke onto this thread, as onto the UI thread
         Dim handle As IntPtr = g_MainForm.Handle
@@ -63,7 +52,7 @@ Public Class CradleJobTests
             GetType(BaseCradle).GetMethod("AbortPolling", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(m_Cradle, Nothing)
             g_Cradles.RemoveByPort(Port)
         End If
-        Cradle97("stop 97")
+        StartCradle("stop 97")
         g_MainForm = m_OldMain : g_Setting = m_OldSetting : g_SysDataLocation = m_OldSys : StartupDirectory = m_OldStartup
         Try
             Directory.Delete(m_Dir, True)

@@ -10,19 +10,6 @@ Imports DockingE2
 <TestFixture>
 Public Class Device3RTests
 
-    Private Shared Sub Cradle95(ByVal args As String)
-        ' the repository: above the test assembly, or the directory test.sh runs in
-        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
-        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
-            dir = dir.Parent
-        Loop
-        If dir Is Nothing Then dir = New DirectoryInfo(Environment.CurrentDirectory)
-        Assume.That(dir IsNot Nothing AndAlso Environment.GetEnvironmentVariable("CRADLESIM_DIR") IsNot Nothing)
-        Dim psi As New ProcessStartInfo(Path.Combine(dir.FullName, "stubs/start-cradle.sh"), args) With {.UseShellExecute = False}
-        psi.EnvironmentVariables.Remove("LD_PRELOAD")
-        Process.Start(psi).WaitForExit()
-    End Sub
-
     ''' <summary>Edit mode: a changed sampling interval goes to the instrument through the window's write code.</summary>
     <Test>
     Public Sub TheWindowWritesAChangedSettingToTheInstrument()
@@ -30,7 +17,7 @@ Public Class Device3RTests
         Directory.CreateDirectory(dir)
         Dim oldSetting As Setting = g_Setting, oldMain As frmMain = g_MainForm
         Dim cradle As CradleGX3R = Nothing, frm As frmDevice3R = Nothing
-        Cradle95("SDM-3R 95")
+        StartCradle("SDM-3R 95")
         Try
             g_Setting = New Setting(Path.Combine(dir, "setting.ini"))
             g_Setting.DataLocation = Path.Combine(dir, "SDMLog.mdb")
@@ -90,7 +77,7 @@ Public Class Device3RTests
             If cradle IsNot Nothing Then
                 g_Cradles.RemoveByPort(cradle.CommPort)
             End If
-            Cradle95("stop 95")
+            StartCradle("stop 95")
             g_MainForm = oldMain
             g_Setting = oldSetting
         End Try

@@ -132,16 +132,8 @@ Public Class LogWindowTests
     ''' </summary>
     <Test>
     Public Sub AStationsTestReadOverTheLanIsListedForTheInstrument()
-        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
-        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
-            dir = dir.Parent
-        Loop
-        Dim script As String = Path.Combine(If(dir Is Nothing, Environment.CurrentDirectory, dir.FullName), "stubs/start-cradle.sh")
         Dim sim As String = Environment.GetEnvironmentVariable("CRADLESIM_DIR")
-        Assume.That(File.Exists(script) AndAlso sim IsNot Nothing)
-        Dim psi As New ProcessStartInfo(script, "SDM-3R 79 --tcp") With {.UseShellExecute = False}
-        psi.EnvironmentVariables.Remove("LD_PRELOAD")
-        Process.Start(psi).WaitForExit()
+        StartCradle("SDM-3R 79 --tcp")
         Try
             File.AppendAllText(Path.Combine(sim, "cradle79.ctl"), "test cal" & vbLf)
             Dim station As New CradleGX3R(0) With {.IPaddress = "127.0.0.1"}
@@ -152,8 +144,7 @@ Public Class LogWindowTests
             Loop Until ReadLog(m_Dir & Path.DirectorySeparatorChar, "SDM-3R.TXT") OrElse Now > until
             Run(station, "SocketClose")
         Finally
-            psi.Arguments = "stop 79"
-            Process.Start(psi).WaitForExit()
+            StartCradle("stop 79")
         End Try
         Dim log As New frmLog(frmLog.enumWhereFrom.DEVICE, "3R0079I".PadRight(20))
         log.Show()

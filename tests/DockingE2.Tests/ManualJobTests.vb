@@ -19,17 +19,6 @@ Public Class ManualJobTests
     Private m_OldSetting As Setting, m_OldMain As frmMain, m_OldSys As String, m_OldStartup As String
     Private m_Main As frmMain, m_Cradle As CradleGX3R, m_Serial As String
 
-    Private Shared Sub Cradle99(ByVal args As String)
-        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
-        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
-            dir = dir.Parent
-        Loop
-        If dir Is Nothing Then dir = New DirectoryInfo(Environment.CurrentDirectory)
-        Dim psi As New ProcessStartInfo(Path.Combine(dir.FullName, "stubs/start-cradle.sh"), args) With {.UseShellExecute = False}
-        psi.EnvironmentVariables.Remove("LD_PRELOAD")
-        Process.Start(psi).WaitForExit()
-    End Sub
-
     <OneTimeSetUp>
     Public Sub DockTheInstrument()
         Assume.That(Environment.GetEnvironmentVariable("CRADLESIM_DIR") IsNot Nothing)
@@ -47,7 +36,7 @@ Public Class ManualJobTests
         g_Setting.ValveOpenTimePurgeCalibration = 5
         g_Setting.ValveOpenTimeBumpTest.GAS1 = "5"
         g_Setting.ValveOpenTimeCalibration.GAS1 = "5"
-        Cradle99("SDM-3R 99")
+        StartCradle("SDM-3R 99")
         m_Main = New frmMain()
         g_MainForm = m_Main
         Dim handle As IntPtr = m_Main.Handle
@@ -72,7 +61,7 @@ Public Class ManualJobTests
             GetType(BaseCradle).GetMethod("AbortPolling", Flags).Invoke(m_Cradle, Nothing)
             g_Cradles.RemoveByPort(Port)
         End If
-        Cradle99("stop 99")
+        StartCradle("stop 99")
         If m_Main IsNot Nothing Then m_Main.Dispose()
         g_MainForm = m_OldMain : g_Setting = m_OldSetting : g_SysDataLocation = m_OldSys : StartupDirectory = m_OldStartup
         Try

@@ -26,3 +26,19 @@ Public Class TestSetUp
         If m_Copied IsNot Nothing Then Directory.Delete(m_Copied, True)
     End Sub
 End Class
+
+''' <summary>Runs stubs/start-cradle.sh ("MODEL N [--tcp]" plugs a cradle stand-in in on /dev/ttyUSBN, "stop N"
+''' unplugs it): the repository is above the test assembly, or the directory test.sh runs in.</summary>
+Friend Module StandIn
+    Friend Sub StartCradle(ByVal args As String)
+        Dim dir As New DirectoryInfo(TestContext.CurrentContext.TestDirectory)
+        Do Until dir Is Nothing OrElse File.Exists(Path.Combine(dir.FullName, "stubs/start-cradle.sh"))
+            dir = dir.Parent
+        Loop
+        If dir Is Nothing Then dir = New DirectoryInfo(Environment.CurrentDirectory)
+        Assume.That(Environment.GetEnvironmentVariable("CRADLESIM_DIR") IsNot Nothing)
+        Dim psi As New ProcessStartInfo(Path.Combine(dir.FullName, "stubs/start-cradle.sh"), args) With {.UseShellExecute = False}
+        psi.EnvironmentVariables.Remove("LD_PRELOAD")
+        Process.Start(psi).WaitForExit()
+    End Sub
+End Module
